@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.IO.Ports
 
-Module bmRALVENEX
+Public Module bmRALVENEX
 
     ''' <summary>
     ''' Coin counts per denomination, in the same order as the piC50, piC10, piC05 and piC01
@@ -17,7 +17,7 @@ Module bmRALVENEX
     End Structure
 
     ' CRC signature checksum
-    Private moCRC As CRC16CCITT
+    Private moCRC As New CRC16CCITT(CRC16CCITT.InitialCRCValue.NonZero1)
     ''' <summary>
     ''' Seconds allowed for AcceptPay and L70Accept. AcceptPay sets it back to 90 on every call.
     ''' </summary>
@@ -1051,6 +1051,7 @@ errHandle:
             End If
 
             If piPaidAmt >= piPayAmt Then
+                bRC = True
                 Exit Do
             End If
 ExitLoop:
@@ -1621,11 +1622,12 @@ errHandle:
 
     End Function
     '
-    Public Function CheckEpsonERR() As String
+    Public Function CheckEpsonERR(Optional ByVal psPort As String = "") As String
 
-        ' Same query as CheckEpson, returning "" on success and the message plus the status byte
-        ' in hex on error.
+        ' Same query as CheckEpson on psPort (RPT_PORT when none is given), returning "" on success
+        ' and the message plus the status byte in hex on error.
         On Error GoTo errHandle
+        If psPort = "" Then psPort = RPT_PORT
 
         Dim sState As String = "XX"
         Dim sMsg As String = ""
@@ -1637,8 +1639,8 @@ errHandle:
 
         bBuff = New Byte(9) {}
 
-        If Not bmBase.PortOpen(RPT_PORT, lPort, 9600, 0, 1000) Then
-            sMsg = bmBase._T("連接出單機失敗:" & RPT_PORT, "")
+        If Not bmBase.PortOpen(psPort, lPort, 9600, 0, 1000) Then
+            sMsg = bmBase._T("連接出單機失敗:" & psPort, "")
             sState = "01" & sMsg
             bmBase.WriteLog(sState)
             GoTo PortErr

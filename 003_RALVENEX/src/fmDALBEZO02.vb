@@ -876,7 +876,7 @@ L1:
         Dim piPAY_BILL, piPAY_COIN As Integer
         Dim piACCEPT_PAY, piACCEPT_COIN As Integer
         Dim piIN_ANOUNT, piOutAmount, piIN_ACTUAL As Integer
-        Dim IN_Unit, OUT_Unit As bmDALBEZO02.COIN_BOX
+        Dim IN_Unit, OUT_Unit As bmRALVENEX.COIN_BOX
         Dim piRemainPAY As Integer
         piACCEPT_PAY = 0
         piRemainPAY = 0

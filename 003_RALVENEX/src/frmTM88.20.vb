@@ -6,8 +6,6 @@ Partial Public Class frmTM88
 
     Dim mvTblPreFix As Object
 
-    Private Property sMsg As String
-
 #Region "2014-06-14 Counter 4"
     Function PrintKPortShortSize(ByRef pRST As FitsRS, pvPrintSNo As String, pvSplitCount As Integer, pvCustTotal As Integer, pvKPName As String) As Object
         On Error GoTo Err_Label

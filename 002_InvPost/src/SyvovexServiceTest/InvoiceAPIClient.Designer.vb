@@ -43,7 +43,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As ApplyInvoiceNumberResponse = CType(Me,InvoiceAPI).ApplyInvoiceNumber(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -58,7 +58,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As UploadVoidInvoiceResponse = CType(Me,InvoiceAPI).UploadVoidInvoice(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -73,7 +73,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As TakeInvoiceNumberResponse = CType(Me,InvoiceAPI).TakeInvoiceNumber(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -88,7 +88,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As UploadAllowanceResponse = CType(Me,InvoiceAPI).UploadAllowance(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -103,7 +103,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As UploadCancelInvoiceResponse = CType(Me,InvoiceAPI).UploadCancelInvoice(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -119,7 +119,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As QueryInvoiceStatusResponse = CType(Me,InvoiceAPI).QueryInvoiceStatus(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -133,7 +133,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As QueryOfficeInfoResponse = CType(Me,InvoiceAPI).QueryOfficeInfo(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -148,7 +148,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As CheckInvoiceNumberResponse = CType(Me,InvoiceAPI).CheckInvoiceNumber(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -162,7 +162,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As QueryLoveCodeResponse = CType(Me,InvoiceAPI).QueryLoveCode(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -177,7 +177,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As UploadCancelAllowanceResponse = CType(Me,InvoiceAPI).UploadCancelAllowance(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -192,7 +192,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As UploadInvoiceResponse = CType(Me,InvoiceAPI).UploadInvoice(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -209,7 +209,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As RegisterInvoiceNumberResponse = CType(Me,InvoiceAPI).RegisterInvoiceNumber(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
@@ -223,7 +223,7 @@ Namespace SyvovexServiceTest
             inValue.posno = posno
             inValue.posid = posid
             Dim retVal As DateTimeSyncResponse = CType(Me,InvoiceAPI).DateTimeSync(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
     End Class
     
