@@ -279,7 +279,7 @@ ErrorHandler:
         ' Only on the first day of an odd month. If the highest invoice number with an OPDate
         ' after the previous day still has the prefix of the next number, staff are told to set
         ' the new range; printing is not blocked.
-        If Day(gOPDate) = 1 Then
+        If DateAndTime.Day(gOPDate) = 1 Then
             If Month(gOPDate) Mod 2 = 1 Then
                 ls_Msg = _T("月初檢查發票字軌是否有修改.", "")
                 WriteLog(ls_Msg)

@@ -85,7 +85,6 @@ Partial Public Class frmTM88
         Dim lvCardFee, lvCardNo, lvDiscNO As String
         Dim lvCardFeeAmt As Integer
         Dim lvCardDisc As Decimal
-        Dim lvRtnCode As ENUM_READ_CARD_RTNCODE
         Dim lvCurrDate, lvReportDate As String
         Dim lvInvCardType As String
 
