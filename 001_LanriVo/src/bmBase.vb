@@ -327,6 +327,7 @@ Public Module bmBase
     ''' dates or numbers held in strings.
     ''' </summary>
     Public Function FormatFS(ByVal pvValue As Object, ByVal psFormat As String) As String
+        If pvValue Is Nothing OrElse IsDBNull(pvValue) OrElse pvValue.ToString = "" Then Return ""
         Dim sFormat As String = psFormat.Replace("YYYY", "yyyy").Replace("DD", "dd")
         If Not sFormat.ToUpper.Contains("AM/PM") Then sFormat = sFormat.Replace("h", "H")
         If TypeOf pvValue Is String Then
@@ -516,9 +517,13 @@ Public Module bmBase
         End Try
     End Function
 
-    ''' <summary>Opens a program or document in its own folder.</summary>
+    ''' <summary>
+    ''' Opens a program or document in its own folder. The path goes to the system as it is, so
+    ''' its "\" become this machine's separator.
+    ''' </summary>
     Public Function StartDoc(ByVal psFile As String, ByVal piStyle As Integer) As Boolean
         Try
+            psFile = psFile.Replace("\"c, Path.DirectorySeparatorChar)
             Dim oInfo As New ProcessStartInfo(psFile)
             oInfo.UseShellExecute = False
             oInfo.WorkingDirectory = Path.GetDirectoryName(Path.GetFullPath(psFile))
