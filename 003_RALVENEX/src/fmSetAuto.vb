@@ -74,7 +74,7 @@ L2:
             mQtyTextList(li).Visible = False
         Next
         For li = 0 To mButtonList.Count - 1
-            Dim setItem As ISetItem = levObj.Item(li)
+            Dim setItem As ISetItem = levObj.Items(li)
             ' A Nothing item marks an empty slot on this page, and its controls stay hidden.
             If setItem Is Nothing Then Continue For
 

@@ -43,7 +43,7 @@ ErrorHandler:
         Me.KeyPreview = True
         initCaption(Me)
         Me.lblVersion.Text = msVERSION_ID
-        Me.picImage.Load(App.Path & "\Welcome.jpg")
+        Me.picImage.Load(IO.Path.Combine(App.Path, "Welcome.jpg"))
         ' 88 and 99 are only defaults for a new table row; CheckTbl replaces them with the stored
         ' numbers when the name already exists.
         msTblName1 = _T("內用AM", "")
