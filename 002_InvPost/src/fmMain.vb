@@ -275,7 +275,7 @@ ErrorSave:
         Dim a2() As String
         SendInvoice = False
 
-        Dim lsArr() As String = lsData.Split(vbCrLf)
+        Dim lsArr() As String = Split(lsData, vbCrLf)
         Dim lsSplit() As String
         Dim lsQ As String = """"
 
@@ -573,7 +573,6 @@ ErrorSave:
         End If
         On Error GoTo ErrorSave
         SendInvoice = CheckReturnCode(lsMsg, lsInvoiceno)
-        SendInvoice = True
 now:
 
         On Error Resume Next

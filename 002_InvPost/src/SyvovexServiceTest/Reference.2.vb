@@ -1,7 +1,7 @@
 Imports System.Xml.Serialization
 Imports System.ServiceModel
 
-Namespace SyvovexServiceTest
+Namespace SyvovexService
     
     ''' <summary>
     ''' The wrapper element is named "UploadAllowance" in the service namespace, so the wire name
@@ -141,6 +141,7 @@ Namespace SyvovexServiceTest
         End Sub
     End Class
     
+#If False Then ' The same class stands in SyvovexService\Reference.vb, the copy that is built.
     ''' <summary>
     ''' Only the response wrapper is declared in this file for the status query. The result comes
     ''' back as a single string in "return".
@@ -164,6 +165,7 @@ Namespace SyvovexServiceTest
             Me.[return] = [return]
         End Sub
     End Class
+#End If
     
     ''' <summary>
     ''' A donation code query carries only the office and register identity, at Order 0 to 2, with
@@ -285,6 +287,7 @@ Namespace SyvovexServiceTest
         End Sub
     End Class
     
+#If False Then ' The same class stands in SyvovexService\Reference.vb, the copy that is built.
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
      System.Diagnostics.DebuggerStepThroughAttribute(),  _
      System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
@@ -369,6 +372,7 @@ Namespace SyvovexServiceTest
             Me.[return] = [return]
         End Sub
     End Class
+#End If
     
     ''' <summary>
     ''' The clock sync request carries only the office and register identity. The wrapper name

@@ -7,7 +7,7 @@ Imports System.Diagnostics
 Imports System.Xml.Serialization
 Imports System.ServiceModel
 
-Namespace SyvovexServiceTest
+Namespace SyvovexService
     
     ''' <summary>
     ''' This type is separate from InvPosService.IOException despite the shared name and XML
@@ -198,6 +198,7 @@ Namespace SyvovexServiceTest
         End Sub
     End Class
     
+#If False Then ' The same class stands in SyvovexService\Reference.vb, the copy that is built.
     '''<remarks/>
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
      System.ServiceModel.MessageContractAttribute(WrapperName:="UploadVoidInvoiceResponse", WrapperNamespace:="http://webservice.syvovex.com/", IsWrapped:=true),  _
@@ -218,6 +219,7 @@ Namespace SyvovexServiceTest
             Me.[return] = [return]
         End Sub
     End Class
+#End If
     
     '''<remarks/>
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
