@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Runtime.InteropServices
 Imports System.Threading
 Imports Xunit
 
@@ -17,6 +18,13 @@ Public Class KioskFixture
     Public ReadOnly RootDir As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", ".."))
     Private ReadOnly moUI As Thread
     Private moInvoker As Control
+
+    ' The kiosk finds its files from App.Path, the folder of the program Mono was started with. In
+    ' the test host that is the test runner's; this makes it RALVENEX.exe's in out/test/bin, as when
+    ' the kiosk is started there.
+    <DllImport("__Internal")>
+    Private Shared Function mono_runtime_set_main_args(ByVal argc As Integer, <MarshalAs(UnmanagedType.LPArray, ArraySubType:=UnmanagedType.LPStr)> ByVal argv As String()) As Integer
+    End Function
 
     Public Sub New()
         For Each sDir As String In {"DAT", "DB"}
@@ -40,6 +48,7 @@ Public Class KioskFixture
         Catch ex As Exception
         End Try
         Environment.SetEnvironmentVariable("VSPRINTER_OUT", Path.Combine(TestDir, "VSP"))
+        mono_runtime_set_main_args(1, {Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RALVENEX.exe")})
         Devices = New DeviceFixture
 
         Dim oReady As New ManualResetEvent(False)
