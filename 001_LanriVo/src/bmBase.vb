@@ -391,12 +391,14 @@ Public Module bmBase
 
 #Region " Files and ini "
 
+    ' MONO_IOMAP does not reach Mono's File.Exists and Directory.Exists, so a Windows path's "\"
+    ' become this machine's separator here.
     Public Function DirExists(ByVal psPath As String) As Boolean
-        Return Directory.Exists(psPath)
+        Return Directory.Exists(psPath.Replace("\"c, Path.DirectorySeparatorChar))
     End Function
 
     Public Function FileExists(ByVal psPath As String) As Boolean
-        Return File.Exists(psPath)
+        Return File.Exists(psPath.Replace("\"c, Path.DirectorySeparatorChar))
     End Function
 
     Public Function AddBackslash(ByVal psPath As String, Optional ByVal psSep As String = "\") As String
