@@ -33,6 +33,8 @@ Public Class KioskFixture
         For Each sDir As String In {"C:/APClient", "C:/Image", "C:/CTK"}
             Directory.CreateDirectory(sDir)
         Next
+        ' The LINE Pay bridge's stand-in, where bmCTK starts it.
+        File.Copy(Path.Combine(RootDir, "stubs", "ctk", "ctk.py"), "C:/CTK/CTK.EXE", True)
         For Each sDB As String In {"BKSQL", "BK35MENU"}
             Dim sFile As String = Path.Combine(TestDir, "DB", sDB & ".db")
             File.Delete(sFile)
