@@ -260,6 +260,8 @@ L1:
         ' txtQty is read-only, so only the plus and minus buttons change this value.
         msQty = txtQty.Text
         mbInputOK = True
+        ' Under Mono a dialog ended by Hide alone leaves the other forms disabled.
+        Me.DialogResult = DialogResult.OK
         Call Me.Hide()
 
 L0:
