@@ -126,10 +126,10 @@ Public Class KioskFixture
         Loop
     End Function
 
-    ''' <summary>The kiosk's own forms, as its code reaches them.</summary>
+    ''' <summary>The kiosk's own forms, as its code reaches them on its UI thread (My.Forms is per thread).</summary>
     Friend ReadOnly Property Forms As RALVENEX.My.MyProject.MyForms
         Get
-            Return RALVENEX.My.MyProject.Forms
+            Return Read(Function() RALVENEX.My.MyProject.Forms)
         End Get
     End Property
 
