@@ -118,7 +118,7 @@ Partial Public Class frmTM88
         sBuf = Chr(27) & "a" & Chr(0)
         bmBase.EP_Put(pvPrinter, lPrinter, sBuf)
         Dim sUser As Object
-        sUser = rs.Item("UserID") & ""
+        sUser = rs.Item("OrderUserID") & ""
         If (pvCopy <> "" AndAlso pvCopy = "Y") Then
         ElseIf pvOrderTime = "" Then
             mvPrintSNo = _T("補印明細")
