@@ -66,6 +66,12 @@ L1:
         Resume L0
     End Sub
 
+    ' Mono's ShowDialog disables every open form, this one too once ShowForm has shown it (Hide
+    ' keeps it open), so the dialog would take no answer: it enables itself when shown modal.
+    Private Sub fmDalbezoMsg_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
+        If Me.Modal AndAlso Me.Visible Then Me.Enabled = True
+    End Sub
+
     Public Sub New()
         InitializeComponent()
         InitForm()
