@@ -250,7 +250,7 @@ L1:
         On Error Resume Next
 
         mbInputOK = False
-
+        Me.DialogResult = DialogResult.Cancel
         Call Me.Hide()
     End Sub
 

@@ -122,7 +122,9 @@ L1:     ErrorProc("InitForm:")
 
     Private Sub cmdExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit.Click
         On Error Resume Next
-        ' Hiding ends ShowDialog with mbOK still False, and the form can be shown again.
+        ' Hiding ends ShowDialog with mbOK still False, and the form can be shown again. Under Mono a
+        ' dialog ended by Hide alone leaves the other forms disabled.
+        Me.DialogResult = DialogResult.Cancel
         Me.Hide()
 
 
@@ -145,6 +147,7 @@ L1:     ErrorProc("InitForm:")
         objBtn = TryCast(sender, Button)
         msPickNote = objBtn.Text
         mbOK = True
+        Me.DialogResult = DialogResult.OK
         Me.Hide()
 L0:
         On Error Resume Next

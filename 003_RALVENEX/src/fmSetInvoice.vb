@@ -46,12 +46,15 @@ L1:
     End Sub
 
     Private Sub cmdCancel_Click(sender As System.Object, e As System.EventArgs) Handles cmdCancel.Click
+        ' Under Mono a dialog ended by Hide alone leaves the other forms disabled.
+        Me.DialogResult = DialogResult.Cancel
         Me.Hide()
     End Sub
 
     Private Sub cmdNoBNo_Click(sender As System.Object, e As System.EventArgs) Handles cmdNoBNo.Click
         mbOK = True
         txtBNo.Text = ""
+        Me.DialogResult = DialogResult.OK
         Me.Hide()
     End Sub
 
@@ -70,6 +73,7 @@ L1:
             Exit Sub
         End If
         mbOK = True
+        Me.DialogResult = DialogResult.OK
         Me.Hide()
 L0:
         On Error Resume Next
