@@ -1077,7 +1077,7 @@ L1:
                 Select Case vFormName
                     ' The designer sets this form's Name to "fmRALVENEX", so this case keeps the menu
                     ' form open along with fmList and fmWelcome.
-                    Case "fmavm01"
+                    Case "fmralvenex"
 
                     Case "fmlist"
 
