@@ -240,11 +240,10 @@ Public Class S1Set
                 If _orderS2 = True Then
                     loS1LV.OrderItems(0).Qty = 0
                 Else
-                    ' Unlike the Qty setter, limit 0 multiplies the current quantity by Qty
-                    ' instead of setting it to Qty.
+                    ' With limit 0 the quantity the Qty setter gave for Qty sets stands; scaling
+                    ' it by Qty again would count each set Qty times.
                     Dim liQty As Integer = loS1LV.LimitsCount
                     If liQty = 0 Then
-                        loS1LV.OrderItems(0).Qty *= Me.Qty
                     Else
                         loS1LV.OrderItems(0).Qty = liQty * Me.Qty
                     End If
