@@ -57,7 +57,8 @@ Module bmDALBEZO
         Dim lsFile As String
         lsFile = "C:\Image\POS.ON"
         If bmBase.FileExists(lsFile) Then
-            System.IO.File.Delete(lsFile)
+            ' MONO_IOMAP does not reach Mono's File.Delete: "\" becomes this machine's separator.
+            System.IO.File.Delete(lsFile.Replace("\"c, IO.Path.DirectorySeparatorChar))
         End If
     End Sub
 
