@@ -1,8 +1,9 @@
--- A small menu so that a new kiosk shows something: three categories, items with prices, a set
--- meal with two option levels, a tea that asks for its sweetness (Remark AN), a few notes, the
--- kitchen printer codes, and one staff user (001 / 1234). Load after schema.sql.
+-- A small menu so that a new kiosk shows something: three categories and the ranking list (the
+-- category named 排行榜 shows the best sellers), items with prices, a set meal with two option
+-- levels, a tea that asks for its sweetness (Remark AN), a few notes, the kitchen printer codes,
+-- and one staff user (001 / 1234). Load after schema.sql.
 
-INSERT INTO MENUTYPE (TypeNo, TypeName) VALUES (1, '主餐'), (2, '飲料'), (3, '套餐');
+INSERT INTO MENUTYPE (TypeNo, TypeName) VALUES (1, '主餐'), (2, '飲料'), (3, '套餐'), (9, '排行榜');
 
 INSERT INTO MENUITEM (TypeNo, ItemNo, ItemName, ItemCode, KPType, Price1, Remark) VALUES
   (1, 1, '牛肉麵', 'A01', 'K1', 150, ''),

@@ -108,7 +108,7 @@ Partial Class fmItemNote
         Me.cmdKB.TabIndex = 2
         Me.cmdKB.Text = "附加說明"
         Me.cmdKB.UseVisualStyleBackColor = True
-        Me.cmdKB.Visible = False
+        Me.cmdKB.Visible = True
         '
         'txtMenuNote
         '
