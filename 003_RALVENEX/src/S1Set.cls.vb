@@ -251,16 +251,15 @@ Public Class S1Set
 
             End If
 
-            ldMItemAddAmt = 0
 
             ''先做主品項的加價動作....
             For jdx As Integer = 0 To loS1LV.OrderItems.Count - 1
                 ''指定數量.若為限制數量改為實際數量
                 If loS1LV.OrderItems(jdx).Qty <> 0 Then
-                    ' An A1 choice is a surcharge. Its amount is moved onto the main row's price,
-                    ' and the choice itself is written with price 0.
+                    ' An A1 choice is a surcharge. Its amount for one set is moved onto the main
+                    ' row's price, and the choice itself is written with price 0.
                     If loS1LV.OrderItems(jdx).ItemType = "A1" Then
-                        ldMItemAddAmt += loS1LV.OrderItems(jdx).Amt
+                        ldMItemAddAmt += loS1LV.OrderItems(jdx).Amt / Me.Qty
                         loS1LV.OrderItems(jdx).Price = 0
                     End If
 

@@ -318,8 +318,10 @@ Public Class KioskOrderTests
 
     <Fact>
     Public Sub ASetMealTakesItsChoicesLevelByLevelWithinItsLimits()
-        ' A third level with one choice (a soup) comes with each set without being asked.
-        K.Sqlite(msDB, "INSERT INTO MENUITEM (TypeNo, ItemNo, ItemName, ItemCode, KPType, CtrlFlag, Remark) VALUES (1101, 13, '例湯', 'SOUP', 'K1', 'LV3', '套餐A');")
+        ' Two more levels of one choice each come with every set without being asked: a surcharge
+        ' of 20 (ItemType A1, moved onto the set's price) and a soup.
+        K.Sqlite(msDB, "INSERT INTO MENUITEM (TypeNo, ItemNo, ItemName, ItemCode, ItemType, KPType, CtrlFlag, Remark, Price1) VALUES " &
+                 "(1101, 13, '加大', 'SOUP', 'A1', 'K1', 'LV3', '套餐A', 20), (1101, 19, '例湯', 'SOUP', '', 'K1', 'LV4', '套餐A', 0);")
         Try
             StartOrder()
             Press(Menu, "套餐")
@@ -345,13 +347,13 @@ Public Class KioskOrderTests
             Press(oSet, "紅茶")
             K.WaitFor(Function() oSet.Controls.Find("txtQty01", True)(0).Text = "1")
             Press(oSet, "紅茶")
-            ExpectRows("套餐A 2 320", "牛肉麵 1 0", "排骨飯 1 0", "紅茶 2 0", "例湯 2 0")
-            Assert.Equal({"", "(附)", "(附)", "(附)", "(附)"}, K.Read(Function() Enumerable.Range(1, 5).Select(Function(i) CStr(K.Forms.fmList.fgTmp(i, 2))).ToArray()))
+            ExpectRows("套餐A 2 360", "牛肉麵 1 0", "排骨飯 1 0", "紅茶 2 0", "加大 2 0", "例湯 2 0")
+            Assert.Equal({"", "(附)", "(附)", "(附)", "(附)", "(附)"}, K.Read(Function() Enumerable.Range(1, 6).Select(Function(i) CStr(K.Forms.fmList.fgTmp(i, 2))).ToArray()))
             ' Cancelling a set takes its row off again.
             Order("套餐A")
             Press(Dialog("fmSetAuto"), "cmdCancel")
             Idle()
-            Assert.Equal(5, Rows.Length)
+            Assert.Equal(6, Rows.Length)
         Finally
             K.Sqlite(msDB, "DELETE FROM MENUITEM WHERE ItemCode = 'SOUP';")
             Done()
