@@ -10,11 +10,9 @@ Imports Xunit
 Public Class KioskOrderTests
 
     Private ReadOnly K As KioskFixture
-    Private ReadOnly msDB As String
 
     Public Sub New(ByVal poKiosk As KioskFixture)
         K = poKiosk
-        msDB = Path.Combine(K.TestDir, "DB", "BKSQL.db")
     End Sub
 
 #Region " Helpers "
@@ -87,6 +85,16 @@ Public Class KioskOrderTests
                    K.Forms.fmDALBEZOInput = Nothing
                    K.Forms.fmPickBtn = Nothing
                    K.Forms.fmSetInvoice = Nothing
+                   Return True
+               End Function)
+    End Sub
+
+    ''' <summary>Changes the test's data through the kiosk's own connection, which no lock of its own holds up.</summary>
+    Private Sub Exec(ByVal ParamArray psSQL() As String)
+        K.Read(Function()
+                   For Each sSQL As String In psSQL
+                       RALVENEX.FitsDB.goFC.Execute(sSQL)
+                   Next
                    Return True
                End Function)
     End Sub
@@ -185,9 +193,9 @@ Public Class KioskOrderTests
     Public Sub CategoriesPageTheirItemsAndTheRankingListsBestSellers()
         ' 29 more mains make 31: one page of 30 tiles and one more. The ranking sums ORDERI's
         ' quantities of rows with a price.
-        K.Sqlite(msDB, "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM n WHERE i < 29) " &
-                 "INSERT INTO MENUITEM (TypeNo, ItemNo, ItemName, ItemCode, KPType, Price1) SELECT 1, 9 + i, printf('小菜%02d', i), 'T', 'K1', 10 FROM n;" &
-                 "INSERT INTO ORDERI (RefCheckNo, TypeNo, ItemName, ItemCode, Price, Qty) VALUES ('RANK', 2, '咖啡', 'B02', 50, 900), ('RANK', 1, '排骨飯', 'A02', 120, 800), ('RANK', 1, '贈品', 'X', 0, 5000);")
+        Exec("WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM n WHERE i < 29) " &
+             "INSERT INTO MENUITEM (TypeNo, ItemNo, ItemName, ItemCode, KPType, Price1) SELECT 1, 9 + i, printf('小菜%02d', i), 'T', 'K1', 10 FROM n",
+             "INSERT INTO ORDERI (RefCheckNo, TypeNo, ItemName, ItemCode, Price, Qty) VALUES ('RANK', 2, '咖啡', 'B02', 50, 900), ('RANK', 1, '排骨飯', 'A02', 120, 800), ('RANK', 1, '贈品', 'X', 0, 5000)")
         Try
             StartOrder()
             Press(Menu, "主餐")
@@ -210,7 +218,7 @@ Public Class KioskOrderTests
             Idle()
             Assert.Empty(Rows)
         Finally
-            K.Sqlite(msDB, "DELETE FROM MENUITEM WHERE ItemCode = 'T'; DELETE FROM ORDERI WHERE RefCheckNo = 'RANK';")
+            Exec("DELETE FROM MENUITEM WHERE ItemCode = 'T'", "DELETE FROM ORDERI WHERE RefCheckNo = 'RANK'")
             Done()
         End Try
     End Sub
@@ -283,27 +291,27 @@ Public Class KioskOrderTests
             StartOrder()
             Press(Menu, "主餐")
             For Each oCase In {New With {.Avail = sLater, .Msg = "本品項可點時段:"}, New With {.Avail = "[DC]" & (iDay Mod 7 + 1), .Msg = "本品項可點日期:"}}
-                K.Sqlite(msDB, "UPDATE MENUITEM SET AvailTime = '" & oCase.Avail & "' WHERE ItemName = '牛肉麵' AND TypeNo = 1;")
+                Exec("UPDATE MENUITEM SET AvailTime = '" & oCase.Avail & "' WHERE ItemName = '牛肉麵' AND TypeNo = 1")
                 Order("牛肉麵")
                 Assert.StartsWith(oCase.Msg & oCase.Avail, Message())
                 Idle()
                 Assert.Empty(Rows)
             Next
-            K.Sqlite(msDB, "UPDATE MENUITEM SET AvailTime = '" & sNow & "' WHERE ItemName = '牛肉麵' AND TypeNo = 1;")
+            Exec("UPDATE MENUITEM SET AvailTime = '" & sNow & "' WHERE ItemName = '牛肉麵' AND TypeNo = 1")
             Order("牛肉麵")
             ExpectRows("牛肉麵 1 150")
-            K.Sqlite(msDB, "UPDATE MENUITEM SET AvailTime = '[DC]" & iDay & "' WHERE ItemName = '牛肉麵' AND TypeNo = 1;")
+            Exec("UPDATE MENUITEM SET AvailTime = '[DC]" & iDay & "' WHERE ItemName = '牛肉麵' AND TypeNo = 1")
             Order("牛肉麵")
             ExpectRows("牛肉麵 1 150", "牛肉麵 1 150")
         Finally
-            K.Sqlite(msDB, "UPDATE MENUITEM SET AvailTime = '' WHERE ItemName = '牛肉麵' AND TypeNo = 1;")
+            Exec("UPDATE MENUITEM SET AvailTime = '' WHERE ItemName = '牛肉麵' AND TypeNo = 1")
             Done()
         End Try
     End Sub
 
     <Fact>
     Public Sub ACategoryDiscountRoundsThePriceHalfUp()
-        K.Sqlite(msDB, "UPDATE MENUTYPE SET Discount = 85 WHERE TypeNo = 2;")
+        Exec("UPDATE MENUTYPE SET Discount = 85 WHERE TypeNo = 2")
         Try
             StartOrder()
             Press(Menu, "飲料")
@@ -311,7 +319,7 @@ Public Class KioskOrderTests
             ' 50 at 85 % is 42.5, rounded to 43.
             ExpectRows("咖啡 2 86")
         Finally
-            K.Sqlite(msDB, "UPDATE MENUTYPE SET Discount = 0 WHERE TypeNo = 2;")
+            Exec("UPDATE MENUTYPE SET Discount = 0 WHERE TypeNo = 2")
             Done()
         End Try
     End Sub
@@ -320,8 +328,8 @@ Public Class KioskOrderTests
     Public Sub ASetMealTakesItsChoicesLevelByLevelWithinItsLimits()
         ' Two more levels of one choice each come with every set without being asked: a surcharge
         ' of 20 (ItemType A1, moved onto the set's price) and a soup.
-        K.Sqlite(msDB, "INSERT INTO MENUITEM (TypeNo, ItemNo, ItemName, ItemCode, ItemType, KPType, CtrlFlag, Remark, Price1) VALUES " &
-                 "(1101, 13, '加大', 'SOUP', 'A1', 'K1', 'LV3', '套餐A', 20), (1101, 19, '例湯', 'SOUP', '', 'K1', 'LV4', '套餐A', 0);")
+        Exec("INSERT INTO MENUITEM (TypeNo, ItemNo, ItemName, ItemCode, ItemType, KPType, CtrlFlag, Remark, Price1) VALUES " &
+             "(1101, 13, '加大', 'SOUP', 'A1', 'K1', 'LV3', '套餐A', 20), (1101, 19, '例湯', 'SOUP', '', 'K1', 'LV4', '套餐A', 0)")
         Try
             StartOrder()
             Press(Menu, "套餐")
@@ -355,7 +363,7 @@ Public Class KioskOrderTests
             Idle()
             Assert.Equal(6, Rows.Length)
         Finally
-            K.Sqlite(msDB, "DELETE FROM MENUITEM WHERE ItemCode = 'SOUP';")
+            Exec("DELETE FROM MENUITEM WHERE ItemCode = 'SOUP'")
             Done()
         End Try
     End Sub
@@ -442,9 +450,9 @@ Public Class KioskOrderTests
 
     <Fact>
     Public Sub APreOrderIsPickedUpByItsNumber()
-        K.Sqlite(msDB, "INSERT INTO PO_H (OrderNo, ShipDate, Amt, UBNo) VALUES ('W-0037', '" & Now.ToString("yyyy\/MM\/dd") & "', 200, '12345678');" &
-                 "INSERT INTO PO_I (OrderNo, ListNo, TypeNo, ItemName, KPType, ItemCode, Qty, Price, Amt, Remark) VALUES " &
-                 "('W-0037', 1, 1, '牛肉麵', 'K1', 'A01', 1, 150, 150, '加辣'), ('W-0037', 2, 2, '紅茶', 'B1', 'B01', 2, 25, 50, '半糖');")
+        Exec("INSERT INTO PO_H (OrderNo, ShipDate, Amt, UBNo) VALUES ('W-0037', '" & Now.ToString("yyyy\/MM\/dd") & "', 200, '12345678')",
+             "INSERT INTO PO_I (OrderNo, ListNo, TypeNo, ItemName, KPType, ItemCode, Qty, Price, Amt, Remark) VALUES " &
+                 "('W-0037', 1, 1, '牛肉麵', 'K1', 'A01', 1, 150, 150, '加辣'), ('W-0037', 2, 2, '紅茶', 'B1', 'B01', 2, 25, 50, '半糖')")
         Try
             For Each oCase In {New With {.No = "99", .Answer = "", .Rows = 0}, New With {.No = "37", .Answer = "cmdExit", .Rows = 0}, New With {.No = "37", .Answer = "cmdOK", .Rows = 2}}
                 Press(Welcome, "cmdMPO_Pick2")
@@ -471,7 +479,7 @@ Public Class KioskOrderTests
             Assert.Equal(200, K.Read(Function() K.Forms.fmList.getTotal))
             Assert.Equal("[外帶AM] 小計:", Text(List, "lblTbl"))
         Finally
-            K.Sqlite(msDB, "DELETE FROM PO_H WHERE OrderNo = 'W-0037'; DELETE FROM PO_I WHERE OrderNo = 'W-0037';")
+            Exec("DELETE FROM PO_H WHERE OrderNo = 'W-0037'", "DELETE FROM PO_I WHERE OrderNo = 'W-0037'")
             Done()
         End Try
     End Sub
