@@ -240,11 +240,10 @@ Public Class S1Set
                 If _orderS2 = True Then
                     loS1LV.OrderItems(0).Qty = 0
                 Else
-                    ' Unlike the Qty setter, limit 0 multiplies the current quantity by Qty
-                    ' instead of setting it to Qty.
+                    ' With limit 0 the quantity the Qty setter gave for Qty sets stands; scaling
+                    ' it by Qty again would count each set Qty times.
                     Dim liQty As Integer = loS1LV.LimitsCount
                     If liQty = 0 Then
-                        loS1LV.OrderItems(0).Qty *= Me.Qty
                     Else
                         loS1LV.OrderItems(0).Qty = liQty * Me.Qty
                     End If
@@ -252,16 +251,15 @@ Public Class S1Set
 
             End If
 
-            ldMItemAddAmt = 0
 
             ''先做主品項的加價動作....
             For jdx As Integer = 0 To loS1LV.OrderItems.Count - 1
                 ''指定數量.若為限制數量改為實際數量
                 If loS1LV.OrderItems(jdx).Qty <> 0 Then
-                    ' An A1 choice is a surcharge. Its amount is moved onto the main row's price,
-                    ' and the choice itself is written with price 0.
+                    ' An A1 choice is a surcharge. Its amount for one set is moved onto the main
+                    ' row's price, and the choice itself is written with price 0.
                     If loS1LV.OrderItems(jdx).ItemType = "A1" Then
-                        ldMItemAddAmt += loS1LV.OrderItems(jdx).Amt
+                        ldMItemAddAmt += loS1LV.OrderItems(jdx).Amt / Me.Qty
                         loS1LV.OrderItems(jdx).Price = 0
                     End If
 
