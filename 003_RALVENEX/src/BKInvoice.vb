@@ -110,8 +110,8 @@ Public Class BKInvoice
 
         ' The check and its items.
         lsSql = "SELECT * FROM OCHECK"
-        lsSql &= " WHERE CheckNo = " & QuotStr(_checkNo)
-        loRS = goFC.Execute(lsSql, 0)
+        lsSql &= " WHERE CheckNo = ?"
+        loRS = goFC.ExecuteParam(lsSql, 0, _checkNo)
         If loRS.EOF Then
             _errorMsg = _T("無法讀取帳單資料:", "") & _checkNo
             GoTo Exit0
@@ -126,9 +126,9 @@ Public Class BKInvoice
         Dim loItems As New List(Of String())
         Dim ldeFree As Decimal = 0
         lsSql = "SELECT * FROM ORDERI"
-        lsSql &= " WHERE RefCheckNo = " & QuotStr(_checkNo)
+        lsSql &= " WHERE RefCheckNo = ?"
         lsSql &= " ORDER BY OrderPID, OrderTime, ListNo"
-        loRS = goFC.Execute(lsSql, 0)
+        loRS = goFC.ExecuteParam(lsSql, 0, _checkNo)
         Do While Not loRS.EOF
             If ValFS(loRS("Amt")) <> 0 Then
                 Dim lsMark As String = ""
@@ -170,22 +170,19 @@ Public Class BKInvoice
         goFC.BeginTrans()
         lbTrans = True
         lsSql = "INSERT INTO INVOICE (InvNo, InvDate, OPDate, CheckNo, BNo, InvAmt, Remark, VIPNo, DelMark, POSID, UserID)"
-        lsSql &= " VALUES (" & QuotStr(lsInvNo) & ", " & QuotStr(lsInvDate) & ", " & QuotStr(lsOPDate)
-        lsSql &= ", " & QuotStr(_checkNo) & ", " & QuotStr(_bNo) & ", " & CStr(ldeTotal)
-        lsSql &= ", " & QuotStr(If(_cardNo = "", "", "C/N:" & _cardNo)) & ", " & QuotStr(_vipNo)
-        lsSql &= ", '', " & QuotStr(gPOSID) & ", " & QuotStr(gUserID) & ")"
-        goFC.Execute(lsSql, liRec)
+        lsSql &= " VALUES (?, ?, ?, ?, ?, ?, ?, ?, '', ?, ?)"
+        goFC.ExecuteParam(lsSql, liRec, lsInvNo, lsInvDate, lsOPDate, _checkNo, _bNo, CStr(ldeTotal), _
+            If(_cardNo = "", "", "C/N:" & _cardNo), _vipNo, gPOSID, gUserID)
         If liRec < 1 Then
             _errorMsg = _T("新增發票失敗:", "") & lsInvNo
             GoTo Exit0
         End If
         If lbInvE Then
             lsSql = "INSERT INTO InvE (InvNo, InvDate, InvTime, OPDate, CheckNo, BuyerID, RandomNo, SaleAmt, TaxAmt, FreeAmt, TotalAmt)"
-            lsSql &= " VALUES (" & QuotStr(lsInvNo) & ", " & QuotStr(lsInvDate) & ", " & QuotStr(lsInvTime)
-            lsSql &= ", " & QuotStr(lsOPDate) & ", " & QuotStr(_checkNo) & ", " & QuotStr(_bNo) & ", " & QuotStr(lsRandom)
-            lsSql &= ", " & CStr(ldeSale) & ", " & CStr(ldeTax) & ", " & CStr(ldeFree) & ", " & CStr(ldeTotal) & ")"
+            lsSql &= " VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)"
             liRec = 0
-            goFC.Execute(lsSql, liRec)
+            goFC.ExecuteParam(lsSql, liRec, lsInvNo, lsInvDate, lsInvTime, lsOPDate, _checkNo, _bNo, lsRandom, _
+                CStr(ldeSale), CStr(ldeTax), CStr(ldeFree), CStr(ldeTotal))
             If liRec < 1 Then
                 _errorMsg = _T("新增電子發票失敗:", "") & lsInvNo
                 GoTo Exit0

@@ -122,8 +122,8 @@ ErrorHandler:
         Dim loRS As FitsRS
         pvLastInvDate = ""
         lsSql = "SELECT InvDate FROM INVOICE"
-        lsSql &= " WHERE InvNo = " & QuotStr(psInvNo)
-        loRS = goFC.Execute(lsSql, 0)
+        lsSql &= " WHERE InvNo = ?"
+        loRS = goFC.ExecuteParam(lsSql, 0, psInvNo)
         If Not loRS.EOF Then
             pvLastInvDate = loRS("InvDate") & ""
             CheckNextNoDup = True
