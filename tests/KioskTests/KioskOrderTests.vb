@@ -212,7 +212,8 @@ Public Class KioskOrderTests
             Press(Menu, "飲料")
             K.WaitFor(Function() TileNames.SequenceEqual({"紅茶", "咖啡"}))
             Press(Menu, "排行榜")
-            K.WaitFor(Function() TileNames.SequenceEqual({"咖啡", "排骨飯"}))
+            ' Orders of other tests rank below these; a row without a price is not counted.
+            K.WaitFor(Function() TileNames.Take(2).SequenceEqual({"咖啡", "排骨飯"}) AndAlso Not TileNames.Contains("贈品"))
             ' The ranking only shows: a tap on it orders nothing.
             Press(Menu, "咖啡")
             Idle()
