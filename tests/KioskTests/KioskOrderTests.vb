@@ -284,9 +284,10 @@ Public Class KioskOrderTests
 
     <Fact>
     Public Sub TimeWindowsAndWeekdaysDecideWhetherAnItemIsSold()
-        ' Times are the 24-hour clock: a window from an hour ago to an hour on holds now.
-        Dim sNow As String = Now.AddHours(-1).ToString("HHmm") & "~" & Now.AddHours(1).ToString("HHmm")
-        Dim sLater As String = Now.AddHours(2).ToString("HHmm") & "~" & Now.AddHours(3).ToString("HHmm")
+        ' Times are the 24-hour clock: a window from minutes ago to minutes on holds now (narrow,
+        ' so that it crosses midnight only just before it).
+        Dim sNow As String = Now.AddMinutes(-3).ToString("HHmm") & "~" & Now.AddMinutes(3).ToString("HHmm")
+        Dim sLater As String = Now.AddMinutes(10).ToString("HHmm") & "~" & Now.AddMinutes(20).ToString("HHmm")
         Dim iDay As Integer = Weekday(Now, FirstDayOfWeek.Monday)
         Try
             StartOrder()
