@@ -24,6 +24,13 @@ Public Class DeviceFixture
         Loop
     End Sub
 
+    ' What the customer inserts and what the dispenser and hopper hold (see devices.py). The
+    ' stand-in answers on its own time: give it a moment to finish with the last call first.
+    Public Shared Sub SetCash(ByVal psNotes As String, ByVal psCoins As String, ByVal piDispenser As Integer, ByVal psHopper As String)
+        Threading.Thread.Sleep(300)
+        File.WriteAllLines("devices.txt", {"notes=" & psNotes, "coins=" & psCoins, "dispenser=" & piDispenser, "hopper=" & psHopper})
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         moProc.StandardInput.Close()
         If Not moProc.WaitForExit(5000) Then moProc.Kill()
@@ -35,13 +42,6 @@ End Class
 Public Class CashDeviceTests
     Implements IClassFixture(Of DeviceFixture)
 
-    ' What the customer inserts and what the dispenser and hopper hold (see devices.py). The
-    ' stand-in answers on its own time: give it a moment to finish with the last call first.
-    Private Sub SetCash(ByVal psNotes As String, ByVal psCoins As String, ByVal piDispenser As Integer, ByVal psHopper As String)
-        Threading.Thread.Sleep(300)
-        File.WriteAllLines("devices.txt", {"notes=" & psNotes, "coins=" & psCoins, "dispenser=" & piDispenser, "hopper=" & psHopper})
-    End Sub
-
     Private Function CashLeft(ByVal psKey As String) As String
         Threading.Thread.Sleep(300)
         For Each sLine As String In File.ReadAllLines("devices.txt")
@@ -52,7 +52,7 @@ Public Class CashDeviceTests
 
     <Fact>
     Public Sub AcceptPayTakesNotesAndCoinsUntilPaid()
-        SetCash("100", "50 10 5 1 10", 5, "50:5 10:5 5:5 1:5")
+        DeviceFixture.SetCash("100", "50 10 5 1 10", 5, "50:5 10:5 5:5 1:5")
         Dim iPaid As Integer, iC50 As Integer = 2, iC10, iC05, iC01 As Integer
         Dim oLabel As New Label
         Assert.True(AcceptPay(166, iPaid, iC50, iC10, iC05, iC01, oLabel))
@@ -65,14 +65,14 @@ Public Class CashDeviceTests
 
     <Fact>
     Public Sub L70AcceptReturnsTrueOnlyWhenPaid()
-        SetCash("500 200 100", "50", 5, "50:5 10:5 5:5 1:5")
+        DeviceFixture.SetCash("500 200 100", "50", 5, "50:5 10:5 5:5 1:5")
         Dim iPaid As Integer
         Assert.True(L70Accept(600, iPaid))
         Assert.Equal(700, iPaid)
         Assert.Equal("100", CashLeft("notes"))
         Assert.Equal("50", CashLeft("coins"))
 
-        SetCash("", "", 5, "50:5 10:5 5:5 1:5")
+        DeviceFixture.SetCash("", "", 5, "50:5 10:5 5:5 1:5")
         giPayTimeOut = 1
         Try
             Assert.False(L70Accept(100, iPaid))
@@ -84,7 +84,7 @@ Public Class CashDeviceTests
 
     <Fact>
     Public Sub CashDPPaysNotesThenCoins()
-        SetCash("", "", 5, "50:5 10:5 5:5 1:5")
+        DeviceFixture.SetCash("", "", 5, "50:5 10:5 5:5 1:5")
         Dim iRefund As Integer = -1, iBill, iCoin, iC50, iC10, iC05, iC01 As Integer
         Assert.True(CashDP(385, iRefund, iBill, iCoin, iC50, iC10, iC05, iC01))
         Assert.Equal({-1, 300, 85}, {iRefund, iBill, iCoin})
@@ -94,7 +94,7 @@ Public Class CashDeviceTests
     ' No notes in the dispenser and one coin each of 50 and 10: the rest becomes a refund.
     <Fact>
     Public Sub CashDPGivesARefundForWhatTheHopperCannotPay()
-        SetCash("", "", 0, "50:1 10:1 5:0 1:5")
+        DeviceFixture.SetCash("", "", 0, "50:1 10:1 5:0 1:5")
         Dim iRefund, iBill, iCoin, iC50, iC10, iC05, iC01 As Integer
         Assert.False(CashDP(185, iRefund, iBill, iCoin, iC50, iC10, iC05, iC01))
         Assert.Equal({125, 0, 60}, {iRefund, iBill, iCoin})
@@ -103,7 +103,7 @@ Public Class CashDeviceTests
 
     <Fact>
     Public Sub StatusChecksPassAndNameTheFailingDevice()
-        SetCash("", "", 5, "50:5 10:5 5:5 1:5")
+        DeviceFixture.SetCash("", "", 5, "50:5 10:5 5:5 1:5")
         Dim sMsg As String = "x"
         Assert.True(QryDALBEZOStatus(sMsg))
         Assert.Equal("", sMsg)
@@ -111,7 +111,7 @@ Public Class CashDeviceTests
         Assert.Equal({True, True, True, False}, {CheckL70(), CheckNDE(), CheckEpson(), CheckNDELow()})
         Assert.True(bmBase.CheckPrinterStatus("Receipt", "COM2"))
 
-        SetCash("", "", 0, "50:5 10:5 5:5 1:5")
+        DeviceFixture.SetCash("", "", 0, "50:5 10:5 5:5 1:5")
         Assert.Equal("65H紙鈔不足,需補鈔", CheckNDEERR())
         File.Move("COM6", "COM6.off")
         Try
@@ -125,7 +125,7 @@ Public Class CashDeviceTests
     ' Both only log what the hopper answers; emptying shows in what the hopper holds.
     <Fact>
     Public Sub ResetCoinAndDumpCoinDriveTheHopper()
-        SetCash("", "", 5, "50:7 10:5 5:5 1:5")
+        DeviceFixture.SetCash("", "", 5, "50:7 10:5 5:5 1:5")
         gLOGFile = Path.GetFullPath("hopper.log")
         File.Delete(gLOGFile)
         Try

@@ -126,7 +126,7 @@ Public Class KioskInvoiceTests
     ''' tax id typed into the invoice form (or none); on to where the payment leaves the kiosk.
     ''' </summary>
     Private Sub OrderAndPay(ByVal psBNo As String)
-        File.WriteAllLines("devices.txt", {"notes=100", "coins=10 10", "dispenser=50", "hopper=50:50 10:50 5:50 1:50"})
+        DeviceFixture.SetCash("100", "10 10", 50, "50:50 10:50 5:50 1:50")
         K.Click(K.Forms.fmWelcome, "cmdTblType1")
         K.WaitFor(Function() K.Forms.fmDALBEZO02.Visible)
         K.Post(Sub() K.Forms.fmDALBEZO02.Controls.Find("pnlMenuItem", True)(0).Controls.OfType(Of Button).First(Function(b) CStr(b.Tag) = "排骨飯").PerformClick())

@@ -83,12 +83,6 @@ Public Class KioskPayTests
 
 #Region " Devices, printers and data "
 
-    ' What the customer inserts and what the dispenser and hopper hold (stubs/devices/devices.py).
-    Private Sub SetCash(ByVal psNotes As String, ByVal psCoins As String, ByVal piDispenser As Integer, ByVal psHopper As String)
-        Threading.Thread.Sleep(300)
-        File.WriteAllLines("devices.txt", {"notes=" & psNotes, "coins=" & psCoins, "dispenser=" & piDispenser, "hopper=" & psHopper})
-    End Sub
-
     Private Function CashLeft() As String
         Threading.Thread.Sleep(300)
         Return String.Join(" ; ", File.ReadAllLines("devices.txt").Where(Function(s) Not s.StartsWith("#")))
@@ -186,7 +180,7 @@ Public Class KioskPayTests
 
     <Fact>
     Public Sub CashPaymentSavesTheOrderPaysChangeAndPrintsTheReceipt()
-        SetCash("100 100", "10 50", 5, "50:5 10:5 5:5 1:5")
+        DeviceFixture.SetCash("100 100", "10 50", 5, "50:5 10:5 5:5 1:5")
         Order(False, "主餐/牛肉麵*1", "飲料/咖啡*2")
         Assert.StartsWith("本次點單共計250元", PayCheck())
         WaitWelcome()
@@ -219,7 +213,7 @@ Public Class KioskPayTests
     Public Sub ChangeTheDevicesCannotPayIsRefundedBySlipAndTheHopperReset()
         ' 500 for 200: 300 change, of which the dispenser pays 2 notes, the hopper one 50 and two
         ' 10s; the 30 left is refunded by slip, and the order is still saved and receipted.
-        SetCash("500", "", 2, "50:1 10:2 5:0 1:9")
+        DeviceFixture.SetCash("500", "", 2, "50:1 10:2 5:0 1:9")
         Dim iLog As Integer = DeviceLog().Length
         Order(True, "主餐/牛肉麵*1", "飲料/咖啡*1")
         PayCheck()
@@ -249,7 +243,7 @@ Public Class KioskPayTests
                    End Sub)
         Try
             ' Notes only: the coin is not taken; 200 for 150 gives a 50 coin back.
-            SetCash("200", "10", 5, "50:5 10:5 5:5 1:5")
+            DeviceFixture.SetCash("200", "10", 5, "50:5 10:5 5:5 1:5")
             Order(False, "主餐/牛肉麵*1")
             Assert.Contains("本機不收硬幣", PayCheck())
             WaitWelcome()
@@ -259,7 +253,7 @@ Public Class KioskPayTests
             Assert.Contains("  [收現: 200, 找零: 50]", Printout("COM2"))
 
             ' Short: 100 of 150 when the time is up; the 100 is refunded by slip and the order dropped.
-            SetCash("100", "", 5, "50:5 10:5 5:5 1:5")
+            DeviceFixture.SetCash("100", "", 5, "50:5 10:5 5:5 1:5")
             Order(False, "主餐/牛肉麵*1")
             PayCheck()
             WaitWelcome(40)
@@ -270,7 +264,7 @@ Public Class KioskPayTests
             Assert.Equal(iChecks + 1, K.Query("SELECT CheckNo FROM OCHECK").Count)
 
             ' Nothing inserted: a message only; the order stays on the screen, unsaved, unprinted.
-            SetCash("", "", 5, "50:5 10:5 5:5 1:5")
+            DeviceFixture.SetCash("", "", 5, "50:5 10:5 5:5 1:5")
             Order(False, "主餐/牛肉麵*1")
             PayCheck()
             K.WaitFor(Function() Application.OpenForms.OfType(Of LanriVo.frmMsg).Any(Function(f) f.Visible), 40)
@@ -301,7 +295,7 @@ Public Class KioskPayTests
     Public Sub TestModeTakesNoCashAndTheReceiptFollowsTheSettings()
         ' Test mode (LANRIVO=Y in AP7.ini, as the start reads it): no device is asked for money, the
         ' order is saved as paid with nothing received.
-        SetCash("100 100", "", 5, "50:5 10:5 5:5 1:5")
+        DeviceFixture.SetCash("100 100", "", 5, "50:5 10:5 5:5 1:5")
         Dim iLog As Integer = DeviceLog().Length
         SetGlobals(Sub() RALVENEX.bmDALBEZO.gsLANRIVO = "Y")
         Try
@@ -321,7 +315,7 @@ Public Class KioskPayTests
         Assert.Equal({"牛肉麵 x1                150", "----------------------------", "          <計: 1份>", "總計:150元", "  [收現: 0, 找零: 0]"}, oReceipt.Skip(7).Take(5))
 
         ' BK3\IP\WP-K650=Y: PrintCheck_K650's layout on the same port.
-        SetCash("100 100 100", "", 5, "50:5 10:5 5:5 1:5")
+        DeviceFixture.SetCash("100 100 100", "", 5, "50:5 10:5 5:5 1:5")
         SaveSetting("BK3", "IP", "WP-K650", "Y")
         Try
             Order(False, "主餐/牛肉麵*1", "飲料/咖啡*2")
@@ -345,7 +339,7 @@ Public Class KioskPayTests
                       "-------------------- cut --------------------"}, oReceipt650.Skip(4))
 
         ' AVMMODE=U: the bill goes to AP7\KP\BillPrinter by PrintCheck58mm (32 columns), none to COM2.
-        SetCash("100 100 100", "", 5, "50:5 10:5 5:5 1:5")
+        DeviceFixture.SetCash("100 100 100", "", 5, "50:5 10:5 5:5 1:5")
         SaveSetting("AP7", "KP", "BillPrinter", "COM3")
         SetGlobals(Sub() RALVENEX.bmDALBEZO.gsAVMMODE = "U")
         Try
@@ -383,7 +377,7 @@ Public Class KioskPayTests
                 For i As Integer = 0 To 3
                     SaveSetting("AP7", "KP", sKeys(i), {"ORDER", "KITCHEN", "BAR", "PACK"}(i))
                 Next
-                SetCash("500", "", 5, "50:5 10:5 5:5 1:5")
+                DeviceFixture.SetCash("500", "", 5, "50:5 10:5 5:5 1:5")
                 Order(True, "主餐/牛肉麵*2", "飲料/咖啡*1")
                 PayCheck()
                 WaitWelcome()
@@ -413,7 +407,7 @@ Public Class KioskPayTests
                 SaveSetting("AP7", "KP", "OB_Printer", "COM3")
                 SaveSetting("AP7", "KP", "PackPrinter", oNet.Address)
                 SetIni("CheckPrinterIP", oNet.Address)
-                SetCash("500", "", 5, "50:5 10:5 5:5 1:5")
+                DeviceFixture.SetCash("500", "", 5, "50:5 10:5 5:5 1:5")
                 Order(True, "主餐/牛肉麵*2", "飲料/咖啡*1")
                 PayCheck()
                 WaitWelcome()
@@ -481,7 +475,7 @@ Public Class KioskPayTests
         Using oNet As New NetPrinter
             Try
                 SetIni("CheckPrinterIP", oNet.Address)
-                SetCash("", "", 5, "50:5 10:5 5:5 1:5")
+                DeviceFixture.SetCash("", "", 5, "50:5 10:5 5:5 1:5")
                 SystemTest()
                 ' All well: no message, a test refund slip of 0, the network printer reached.
                 Assert.Empty(Messages())
@@ -493,7 +487,7 @@ Public Class KioskPayTests
 
                 ' The receipt printer gone, the dispenser empty, the network printer down: each
                 ' check says so, and the test goes on to the hopper reset.
-                SetCash("", "", 0, "50:5 10:5 5:5 1:5")
+                DeviceFixture.SetCash("", "", 0, "50:5 10:5 5:5 1:5")
                 SetGlobals(Sub() RALVENEX.bmDALBEZO.gsDALBEZO_PRN_PORT = "COM9")
                 oNet.Dispose()
                 SystemTest()
