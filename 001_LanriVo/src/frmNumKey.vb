@@ -100,6 +100,8 @@ Public Class frmNumKey
         End If
         ' In password mode the dot button enters "00".
         cmdNum00.Text = "00"
+        txtKey.Text = ""
+        lblMsg.Text = ""
         txtKey.PasswordChar = "*"
         If Me.ShowDialog = Windows.Forms.DialogResult.OK Then
             psInputText = txtKey.Text
@@ -120,6 +122,7 @@ Public Class frmNumKey
         txtKey.Text = psDefault
         If psDefault <> "" Then txtKey.SelectAll()
 
+        lblMsg.Text = ""
         ' The button text persists on this instance, so reset it to "." after a possible
         ' InputPassword call.
         cmdNum00.Text = Chr(46)
@@ -141,6 +144,7 @@ Public Class frmNumKey
             Me.Text = psTitle
         End If
         cmdNum00.Text = Chr(46)
+        lblMsg.Text = ""
         txtKey.Text = psDefault
 
         If psDefault <> "" Then txtKey.SelectAll()
