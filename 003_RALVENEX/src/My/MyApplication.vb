@@ -117,7 +117,7 @@ Namespace My
             If goFC_IDMENU.IsOpen = True Then
                 Call WriteLog("IDMENU connect OK. ")
             Else
-                sMsg = "IDMENU connect Error:" & gIDMENUCNTSTR
+                sMsg = "IDMENU connect Error:" & HidePassword(gIDMENUCNTSTR)
                 Call frmMsg.ShowMsg(sMsg, "", False)
                 End
             End If
