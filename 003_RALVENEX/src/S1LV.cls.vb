@@ -134,6 +134,7 @@ Public Class S1LV
 
             liItemNo -= liBaseItemNo
 
+            Dim lsRowRemark As String = lsRemark
             ' Every choice takes the set's item name as its remark, whatever the row held.
             lsRemark = _S1Item.ItemName
 
@@ -143,7 +144,7 @@ Public Class S1LV
 
 
             llQty = 0
-            Select Case lsRemark
+            Select Case lsRowRemark
                 Case _S1Item.ItemName, "V"
                     ' MM sets start with no quantities. Q1–Q9 and "10"–"50" give that number, and
                     ' QA–QF give 10 to 15. Unlisted types give 1 unless the name ends in "-" or
