@@ -297,7 +297,7 @@ L1:
             ' The function returns False as soon as one row exceeds its stock limit. The remaining
             ' rows are not totalled.
             If pvAvail > 0 Then
-                If CheckAvailQty(fgTmp(i, FGTMP_TypeNo), pvItemName, pvAvail, pvAmtD) = False Then
+                If CheckAvailQty(fgTmp(i, FGTMP_TypeNo), pvItemName, pvAvail, pvQty) = False Then
                     GoTo L4
                 End If
             End If
@@ -847,7 +847,9 @@ L2:
 
         pvErrorSave = True
         If iNewOrder = True Then
-            aoOrderH.AddNew(FitsDB.goFC)
+            If Not aoOrderH.AddNew(FitsDB.goFC) Then
+                GoTo L0
+            End If
         End If
         aoOrderI.OPDate = aoOrderH.OPDate
         aoOrderI.RefCheckNo = aoOrderH.CheckNo
@@ -1004,7 +1006,7 @@ L1:
         voItem.ItemType = trs("ItemType")
 
         ' A KPType starting with "-" marks the item as suspended from sale.
-        If voItem.KPType.Substring(0, 1) = "-" Then
+        If Mid(voItem.KPType, 1, 1) = "-" Then
             vMsg = "本品項已暫停銷售"
             frmMsg.ShowMsg(vMsg, "", False)
             GoTo L2
@@ -1216,7 +1218,7 @@ L1:
             End If
         Else
             aTimeSet = Split(psAvailTime, "/")
-            vTime = FormatFS(Now, "hhmm")
+            vTime = FormatFS(Now, "HHmm")
             pvOK = False
 
             For i = 0 To UBound(aTimeSet)
