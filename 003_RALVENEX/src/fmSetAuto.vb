@@ -33,6 +33,8 @@ Public Class fmSetAuto
             Return True                     'SET內容輸出到表單 物件.OrderGrid(表單)
         Else
             cmdNext.Visible = _SetItems.NextLevel     'SET的第二層是否有子選項，有繼續下一層
+            cmdPageDown.Visible = _SetItems.CurrentLevel.GotoFirstPage
+            cmdPageUP.Visible = False
             Call DisplayPage()
             Dim Result = Me.ShowDialog
             Select Case Result
@@ -58,8 +60,6 @@ L2:
         Dim levObj As S1LV = _SetItems.CurrentLevel
 
         Dim piPages As Integer = levObj.Pages
-        cmdPageDown.Visible = True
-        cmdPageUP.Visible = True
         ' A single-page level needs neither page button.
         If piPages = 1 Then
 
@@ -316,7 +316,7 @@ L1:
         If frmNumKey.ShowInput(psQTYNum, _T("請輸入主餐數量", ""), "") Then
             ' Val reads only the leading number, so "3x" gives 3 and "abc" gives 0. A zero result
             ' is rejected.
-            If Val(psQTYNum) = 0 Then
+            If CInt(Val(psQTYNum)) = 0 Then
                 frmSure.ShowMsg(_T("主餐數量不可為零", ""), _T("請輸入主餐數量", ""), "N", "", "")
                 Exit Sub
             End If
