@@ -131,7 +131,7 @@ PROC_ERR:
             vsp.CurrentY = 567
             vsp.FontSize = 10
             vsp.TableBorder = CType(0, VSPrinter8Lib.TableBorderSettings)
-            mvOrderBy = pvItemNote & "|" & "$" & pvPrice & ";"
+            mvOrderBy = ItemCommand & "|" & "$" & pvPrice & ";"
             ' The columns are a left-aligned note of 1500 twips and a right-aligned price of 550.
             ' Together they make 2050, the length of the rule above.
             vsp.AddTable("<1500|>550;", "", CStr(mvOrderBy), "", "", False)
@@ -190,7 +190,7 @@ PROC_ERR:
             .AbortWindow = False
             .MarginBottom = 0
             .MarginTop = 0
-            .MarginLeft = 0
+            .MarginLeft = mvXLT
             .MarginRight = 0
         End With
         ' Flags are upper-cased so a stored "y" passes the "Y" tests.
