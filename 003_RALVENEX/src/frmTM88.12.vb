@@ -61,6 +61,7 @@ Partial Public Class frmTM88 : Inherits System.Windows.Forms.Form
 
 
                 Case "NM" '納入小計 但不計算服務費
+                    mvTotPrice = mvTotPrice + mvAmt
                     mvCalcAmt = mvCalcAmt + mvAmt
                     '2015/07/30 - TakeOutService
                 Case "NS", "SN", "SX", "AN", "TN"
