@@ -194,7 +194,7 @@ Partial Public Class frmTM88
         lvTotalQty = 0
         lvSumQty = 0
         Do While Not lRS.EOF
-            lvListNo = ValFS(lRS("ListNo") & "")
+            If mvSortByType <> "Y" Then lvListNo = ValFS(lRS("ListNo") & "")
             lvItemName = lRS("ItemName") & ""
             lvItemType = lRS("ItemType") & ""
             lvQty = ValFS(lRS("Qty") & "")
@@ -286,6 +286,7 @@ Partial Public Class frmTM88
                    " Where OrderPID = " & QuotStr(psOrderPID, False)
             vSQL = vSQL & _
                    "   AND OPDate Is Null"
+            If psOrderTime <> "" Then _
             vSQL = vSQL & _
                    "   AND OrderTime = " & QuotStr(psOrderTime, False)
             vSQL = vSQL & _
