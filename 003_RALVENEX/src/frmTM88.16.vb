@@ -284,7 +284,9 @@ Partial Public Class frmTM88
                 vSQL = vSQL & " From ORDERI"
                 vSQL = vSQL & " Where OrderPID = " & QuotStr(psOrderPID, False)
                 vSQL = vSQL & "   AND OPDate Is Null"
-                vSQL = vSQL & "   AND OrderTime = " & QuotStr(psOrderTime, False)
+                If psOrderTime <> "" Then
+                    vSQL = vSQL & "   AND OrderTime = " & QuotStr(psOrderTime, False)
+                End If
                 vSQL = vSQL & "   AND ItemType <> 'A1' "
                 vSQL = vSQL & "   AND ItemType <> 'AN' "
                 vSQL = vSQL & "   AND ItemType <> 'T1' "
