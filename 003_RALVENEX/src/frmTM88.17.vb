@@ -751,7 +751,7 @@ PrintItemSlip:
         ' the group. The condition on the old KSMark limits it to rows that have not been numbered
         ' yet.
         If mvSortByType = "ITEM" Then
-            vSQL = "Select i.StoreID, i.OrderUserID, i.OrderTime ,i.TypeNo, mi.ItemNo, i.ItemName , i.ItemType ,  i.Price , i.PriceCap, i.ServType, i.RefKPType , i.Remark , Sum(Qty) as Qty , sum(Amt) as Amt "
+            vSQL = "Select i.StoreID, i.OrderUserID, i.OrderTime ,i.TypeNo, mi.ItemNo, i.ItemName , i.ItemType ,  i.Price , i.PriceCap, i.ServType, i.RefKPType , i.Remark , i.KSMark , Sum(Qty) as Qty , sum(Amt) as Amt "
             vSQL = vSQL & " From ORDERI i Left Join MenuItem mi "
             vSQL = vSQL & "   On i.TypeNo = mi.TypeNo and i.Itemname = mi.ItemName "
             vSQL = vSQL & " WHERE i.OrderPID = " & QuotStr(pvOrderPID)
@@ -759,8 +759,8 @@ PrintItemSlip:
             vSQL = vSQL & "   AND i.OrderTime = " & QuotStr(pvOrderTime)
             vSQL = vSQL & "   AND i.KPort = " & QuotStr(pvKPort)
             vSQL = vSQL & "   AND Left(i.ItemName, 1) <> '^' "
-            vSQL = vSQL & " Group by i.StoreID, i.OrderUserID, i.OrderTime , i.TypeNO, mi.ItemNo, i.ItemName , i.ItemType , i.Price , i.PriceCap, i.ServType, i.RefKPType , i.Remark"
-            vSQL = vSQL & " Order By i.StoreID, i.OrderUserID, i.OrderTime , i.TypeNO, mi.ItemNo, i.ItemName , i.ItemType , i.Price , i.PriceCap, i.ServType, i.RefKPType , i.Remark"
+            vSQL = vSQL & " Group by i.StoreID, i.OrderUserID, i.OrderTime , i.TypeNO, mi.ItemNo, i.ItemName , i.ItemType , i.Price , i.PriceCap, i.ServType, i.RefKPType , i.Remark , i.KSMark"
+            vSQL = vSQL & " Order By i.StoreID, i.OrderUserID, i.OrderTime , i.TypeNO, mi.ItemNo, i.ItemName , i.ItemType , i.Price , i.PriceCap, i.ServType, i.RefKPType , i.Remark , i.KSMark"
             rcd2 = goFC.Execute(vSQL)
             While rcd2.EOF = False
                 PrintItemCnt = PrintItemCnt + 1
@@ -839,6 +839,10 @@ PrintItemSlip:
                         vSQL = vSQL & "   AND Price = " & ValFS(rcd2!Price & "")
                         vSQL = vSQL & "   AND RefKPType = " & QuotStr(rcd2!RefKPType & "")
                         vSQL = vSQL & "   AND Remark = " & QuotStr(rcd2!Remark & "")
+                        vSQL = vSQL & "   AND StoreID = " & QuotStr(rcd2!StoreID & "")
+                        vSQL = vSQL & "   AND OrderUserID = " & QuotStr(rcd2!OrderUserID & "")
+                        vSQL = vSQL & "   AND TypeNo = " & QuotStr(rcd2!TypeNo & "")
+                        vSQL = vSQL & "   AND PriceCap = " & QuotStr(rcd2!PriceCap & "")
                         goFC.Execute(vSQL, vRecAffected)
                     End If
                 End If
