@@ -10,6 +10,7 @@ Partial Public Class frmTM88
         Dim vQty, vPrice, vAmt, vItemName, vLNO, vRTable, vOrderTime, vSQL, vStr, vRemark, vItemType, vPriceCap, vRNO, vOrderPID
         Dim vNextType
         Dim vNextItemName, vNextQty
+        Dim vErr As Boolean = False
         vRNO = pRST("RNo")
         vOrderPID = pRST("OrderPID")
         vRTable = "" & pRST("TblName")
@@ -146,15 +147,16 @@ L_STOP:
             .EndDoc()
             If mvLogMode = "Y" Then
                 sMsg = .DocName
-                WriteLog(vMsg, vsp.Device & ".log")
+                WriteLog(sMsg, vsp.Device & ".log")
             End If
             .DocName = App.EXEName
         End With
-        PrintKPortItem = True
+        PrintKPortItem = Not vErr
         On Error Resume Next
         Exit Function
 ErrHandler:
         ErrorSave("PrintKPortItem")
+        vErr = True
         Resume Next
     End Function
 
