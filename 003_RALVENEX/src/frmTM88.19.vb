@@ -271,7 +271,7 @@ Partial Public Class frmTM88
         End With
         If mvLogMode = "Y" Then
             sMsg = vsp.DocName
-            WriteLog(vMsg, vsp.Device & ".log")
+            WriteLog(sMsg, vsp.Device & ".log")
         End If
         ' The DocName is reset only after it has been logged.
         vsp.DocName = App.EXEName
