@@ -338,7 +338,7 @@ Partial Public Class frmTM88
 
             If mvLogMode = "Y" Then
                 sMsg = .DocName
-                Call WriteLog(vMsg, .Device & ".log")
+                Call WriteLog(sMsg, .Device & ".log")
             End If
 
             ' Restores the document name so later jobs do not carry this ticket's title.
