@@ -92,7 +92,7 @@ Partial Public Class frmTM88
         ' in all three queries.
         If mvSortByType = "Y" Then
             vSQL = "Select i.TypeNo, i.StoreID, mi.ItemNo, i.ItemName , i.ItemType ,  i.Price , i.PriceCap, i.ServType, i.RefKPType "
-            vSQL = vSQL & " , i.OrderUserID , i.Remark , Sum(Qty) as Qty , sum(Amt) as Amt "
+            vSQL = vSQL & " , i.OrderUserID , i.Remark , Sum(Qty) as Qty , sum(Amt) as Amt , Min(i.ListNo) as ListNo "
             vSQL = vSQL & " From ORDERI i Left Join MenuItem mi "
             vSQL = vSQL & "   On i.TypeNo = mi.TypeNo and i.Itemname = mi.ItemName "
             vSQL = vSQL & " WHERE i.OrderPID = " & QuotStr(pvOrderPID, False)
@@ -104,7 +104,7 @@ Partial Public Class frmTM88
                 vSQL = vSQL & "   AND ( i.RefKPType like 'K%' "
                 vSQL = vSQL & "     OR i.RefKPType = 'AK' ) "
             Else
-                vSQL = vSQL & "   AND i.RefKPType = 'B'  "
+                vSQL = vSQL & "   AND i.RefKPType like 'B%'  "
             End If
             If pvOrderTime = "" Then
             Else
@@ -124,7 +124,7 @@ Partial Public Class frmTM88
                 vSQL = vSQL & "   AND ( i.RefKPType like 'K%' "
                 vSQL = vSQL & "     OR i.RefKPType = 'AK' ) "
             Else
-                vSQL = vSQL & "   AND i.RefKPType = 'B'  "
+                vSQL = vSQL & "   AND i.RefKPType like 'B%'  "
             End If
             If pvOrderTime = "" Then
             Else
