@@ -72,7 +72,7 @@ ExitHandler:
         Exit Function
 ErrorHandler:
         ErrorProc("PrintChgNote")
-        Resume Next
+        Resume ExitHandler
     End Function
 
 End Class
