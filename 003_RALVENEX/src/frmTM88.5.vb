@@ -358,7 +358,7 @@ PrintM1:
 
             If oItem = "Y" Then
                 If sOrderTime = pvOrderTime Then
-                    If iCnt = 1 Then
+                    If iCnt = 0 Then
                         '不動作
                     Else
                         sValue = " ~~~~~~~~~~~~~~~~~~~~~~~~~~~~ "
@@ -445,17 +445,17 @@ PrintM1:
                             sItemAmt = sItemAmt - sKey3
 
                             sKey1 = sItemLine & "  x " & sKey2
-                            If LenB(sKey1) > 30 Then
-                                sCmd = FixLenLeft(sKey1, 30)
+                            If LenB(sKey1) > 24 Then
+                                sCmd = FixLenLeft(sKey1, 24)
                                 If msPrintOrderNoAmt <> "Y" Then
-                                    sCmd = sCmd & " " & FixLenRight(sKey5, 7)
+                                    sCmd = sCmd & " " & FixLenRight(sKey5, 5)
                                 Else
                                 End If
                                 EP_Put(pvPrinter, hTM88, sCmd + vbCrLf)
                             Else
-                                sCmd = FixLenLeft(sKey1, 30)
+                                sCmd = FixLenLeft(sKey1, 24)
                                 If msPrintOrderNoAmt <> "Y" Then
-                                    sCmd = sCmd & " " & FixLenRight(sKey5, 7)
+                                    sCmd = sCmd & " " & FixLenRight(sKey5, 5)
                                 Else
                                 End If
                                 EP_Put(pvPrinter, hTM88, sCmd + vbCrLf)
@@ -505,6 +505,7 @@ PrintM1:
         EP_Put(pvPrinter, hTM88, sValue + vbCrLf)
         sValue = "  [" & _T("共計", "") & iCnt & _T("項", "") & "] "
         sValue = FixLenLeft(sValue, 22)
+        EP_Put(pvPrinter, hTM88, sValue + vbCrLf)
         sTotalAmt = TrimAmtFS(sTotalAmt)
 
         ' The standing order remarks print in Code order. With none, nothing prints.
