@@ -202,7 +202,8 @@ Partial Public Class frmTM88
                 EscP_Text(phPrinter, ret) '條碼寬度
                 ret = Chr(29) & "H" & Chr(2)
                 EscP_Text(phPrinter, ret) '條碼下方字行
-                ret = Chr(29) & "kI" & Chr(14) & "{A" & Mid(vStore, 1, 7) & Chr(13) & Format(vAmt, "0000")
+                sCode = "{A" & Mid(vStore, 1, 7) & Chr(13) & Format(vAmt, "0000")
+                ret = Chr(29) & "kI" & Chr(Len(sCode)) & sCode
                 EscP_Text(phPrinter, ret) '條碼印表機編條碼I&後加十三個數字
                 ret = ""
                 EscP_Line(phPrinter, ret) '換行指令
