@@ -98,6 +98,7 @@ Partial Public Class frmTM88
         Dim sPrintCheckCustAddr As String
 
         Dim sRepString As String
+        Dim bDocOpen As Boolean = False
 
         If pvRePrintFlag = "" Then
             sRepString = ""
@@ -297,6 +298,7 @@ GetChkTBL:
                 End If
 
                 vsp.StartDoc()
+                bDocOpen = True
 
                 ' sOXPID is mvOrderPID up to the first "-": "A12-03" gives "A12". With no dash, or
                 ' a dash as the first character, the whole value is kept.
@@ -429,9 +431,9 @@ GetChkTBL:
                     ' from now while unsettled, then the last character of the check number.
                     If mvPrintCheckNoCheckNo = "Y" Then
                         If mvBillTime = "" Then
-                            sPhoto = Format(Now(), "hhmm") & Mid(pvCheckNo, Len(pvCheckNo), 1)
+                            sPhoto = Format(Now(), "HHmm") & Mid(pvCheckNo, Len(pvCheckNo), 1)
                         Else
-                            sPhoto = Format(mvBillTime, "hhmm") & Mid(pvCheckNo, Len(pvCheckNo), 1)
+                            sPhoto = Format(CDate(mvBillTime), "HHmm") & Mid(pvCheckNo, Len(pvCheckNo), 1)
                         End If
                     End If
 
@@ -1192,6 +1194,7 @@ NextItem:
 
                 ' TableBorder is restored to 4 once the document is closed.
                 vsp.EndDoc()
+                bDocOpen = False
                 vsp.TableBorder = 4
                 ' In preview the form itself is shown modally, so the function returns only after
                 ' it is closed.
@@ -1211,6 +1214,7 @@ NextItem:
         End If
 L1000:
         On Error Resume Next
+        If bDocOpen Then vsp.EndDoc()
 
         Exit Function
 
