@@ -40,7 +40,7 @@ Partial Public Class frmTM88
         If RDO.EOF Then
         Else
             Dim vRemark As String = ""
-            Dim vPriceTotal As Integer = 0
+            Dim vPriceTotal As Double = 0
 
             Dim vRNo As Object
             Dim vAmt As Object
