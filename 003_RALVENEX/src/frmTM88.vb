@@ -264,7 +264,6 @@ Partial Public Class frmTM88
         vsp.PhysicalPage = False
         ' Columns are split by "|" and rows by ";", matching the strings built for AddTable below.
         vsp.TableSep = "|;"
-        vsp.StartDoc()
         vsp.DocName = bmBase._T(".測試單號: ", "") & FormatFS(sQty, "0000")
         vsp.StartDoc()
         vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
