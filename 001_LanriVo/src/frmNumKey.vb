@@ -71,6 +71,7 @@ Public Class frmNumKey
 
     Public Function ShowInput(ByRef psInputText As String, Optional ByVal psTitle As String = "", Optional ByVal psDefault As String = "") As Boolean
         _inputType = "Num"
+        lblMsg.Text = ""
         If psTitle = "" Then
             Me.Text = _T("請輸入數字", "")
         Else
