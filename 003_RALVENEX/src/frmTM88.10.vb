@@ -286,7 +286,7 @@ Partial Public Class frmTM88
             End If
             If vOrderTimeFlag = "Y" Then
                 If vOrderTime = pvOrderTime Then
-                    If vRecordCount = 1 Then
+                    If vRecordCount = 0 Then
                         vOrderTimeFlag = ""
                     Else
                         vp = " ~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~ "

@@ -249,7 +249,7 @@ Partial Public Class frmTM88
 
             If sPrintAll = "Y" Then
                 If sOrderTime = pvOrderTime Then
-                    If iCount = 1 Then
+                    If iCount = 0 Then
                         sPrintAll = ""
                     Else
                         sBuf = " ~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~ "
