@@ -68,7 +68,8 @@ Partial Public Class frmTM88
                 If Not rs.EOF Then
                     vQty = Val(rs!Qty & "")
                 End If
-                ret = Chr(29) & "kI" & Chr(10) & "{A" & Format(vAmt, "0000") & Chr(13) & Format(vQty, "000")
+                sCode = "{A" & Format(vAmt, "0000") & Chr(13) & Format(vQty, "000")
+                ret = Chr(29) & "kI" & Chr(Len(sCode)) & sCode
                 EscP_Text(phPrinter, ret) '條碼印表機編條碼I&後加十一個數字
                 ret = ""
                 EscP_Line(phPrinter, ret) '換行指令
