@@ -275,7 +275,7 @@ Partial Public Class frmTM88
                     vxBillNo = pvCheckNo
                 End If
                 If mvPrintCheckNoCheckNo = "Y" Then
-                    vxBillNo = Format(vBillTime, "hhmm") & Mid(vxBillNo, Len(vxBillNo), 1)
+                    vxBillNo = FormatFS(vBillTime, "HHmm") & Mid(vxBillNo, Len(vxBillNo), 1)
                 End If
                 If gvHideTimeMark = "Y" Or gvHideTimeMark = "C" Then
                 Else
