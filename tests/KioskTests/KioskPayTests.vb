@@ -434,7 +434,33 @@ Public Class KioskPayTests
                 Assert.Contains("牛肉麵                                   2" & vbCrLf & "咖啡                                     1" & vbCrLf, oNetGot(1))
                 Assert.Contains("<共 3份>", oNetGot(1))
                 Assert.Equal("", oNetGot(2))
+
+                ' Sorted by type (KPSortByType "Y"), the tickets and the pack slip merge like lines
+                ' and still print them.
+                SetGlobals(Sub()
+                               RALVENEX.FitsDB.goFC.SetParamValue("KPSortByType", "Y")
+                               K.Forms.frmTM88 = Nothing
+                           End Sub)
+                DeviceFixture.SetCash("500", "", 5, "50:5 10:5 5:5 1:5")
+                Order(True, "主餐/牛肉麵*2", "飲料/咖啡*1")
+                PayCheck()
+                WaitWelcome()
+                oSerial = Printout("COM3")
+                iCut = oSerial.IndexOf("-------------------- cut --------------------")
+                Assert.Equal({"咖啡 X 1", "---------------------------------------", "  <共計1項>"}, oSerial.Skip(iCut + 5).Take(3))
+                K.WaitFor(Function()
+                              SyncLock oNet.Got
+                                  oNetGot = oNet.Got.ToList
+                              End SyncLock
+                              Return oNetGot.Count = 6
+                          End Function)
+                Assert.Contains("牛肉麵 X 2" & vbCrLf, oNetGot(3))
+                Assert.Contains("牛肉麵                                   2" & vbCrLf & "咖啡                                     1" & vbCrLf, oNetGot(4))
             Finally
+                SetGlobals(Sub()
+                               RALVENEX.FitsDB.goFC.Execute("DELETE FROM xxPARAM WHERE ParamID = 'KPSortByType'")
+                               K.Forms.frmTM88 = Nothing
+                           End Sub)
                 SetGlobals(Sub() RALVENEX.bmDALBEZO.gsGCNTPOS = "")
                 Environment.SetEnvironmentVariable("VSPRINTER_DEVICES", Nothing)
                 For Each sKey As String In sKeys
