@@ -71,6 +71,7 @@ Public Class frmNumKey
 
     Public Function ShowInput(ByRef psInputText As String, Optional ByVal psTitle As String = "", Optional ByVal psDefault As String = "") As Boolean
         _inputType = "Num"
+        lblMsg.Text = ""
         If psTitle = "" Then
             Me.Text = _T("請輸入數字", "")
         Else
@@ -100,6 +101,8 @@ Public Class frmNumKey
         End If
         ' In password mode the dot button enters "00".
         cmdNum00.Text = "00"
+        txtKey.Text = ""
+        lblMsg.Text = ""
         txtKey.PasswordChar = "*"
         If Me.ShowDialog = Windows.Forms.DialogResult.OK Then
             psInputText = txtKey.Text
@@ -120,6 +123,7 @@ Public Class frmNumKey
         txtKey.Text = psDefault
         If psDefault <> "" Then txtKey.SelectAll()
 
+        lblMsg.Text = ""
         ' The button text persists on this instance, so reset it to "." after a possible
         ' InputPassword call.
         cmdNum00.Text = Chr(46)
@@ -141,6 +145,7 @@ Public Class frmNumKey
             Me.Text = psTitle
         End If
         cmdNum00.Text = Chr(46)
+        lblMsg.Text = ""
         txtKey.Text = psDefault
 
         If psDefault <> "" Then txtKey.SelectAll()
