@@ -136,7 +136,7 @@ Public Class DataLayerTests
         Assert.Contains("xxNO", sNo)
     End Sub
 
-    ' frmTM88.17's kitchen-slip SQL uses T-SQL's Left() and len(), which SQLite lacks.
+    ' PrintKPort's kitchen-slip SQL uses T-SQL's Left() and len(), which SQLite lacks.
     <Fact>
     Public Sub KitchenSlipSqlRunsOnSQLite()
         Dim oFC As FitsConnection = OpenBKSQL(NewDBFolder())
