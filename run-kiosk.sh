@@ -10,12 +10,12 @@ out=$root/out
 mkdir -p "$out/DAT" "$out/DB" "$out/bin/C:/APClient" "$out/bin/C:/Image" "$out/bin/C:/CTK"
 for db in BKSQL BK35MENU; do
     if [ ! -f "$out/DB/$db.db" ]; then
-        sqlite3 "$out/DB/$db.db" < "$root/003_RALVENEX/DB/schema.sql"
-        sqlite3 "$out/DB/$db.db" < "$root/003_RALVENEX/DB/sample.sql"
+        sqlite3 "$out/DB/$db.db" < "$root/RALVENEX/DB/schema.sql"
+        sqlite3 "$out/DB/$db.db" < "$root/RALVENEX/DB/sample.sql"
     fi
 done
 cp "$root/stubs/ctk/ctk.py" "$out/bin/C:/CTK/CTK.EXE"
-[ -f "$out/DAT/AP7.ini" ] || cp "$root/003_RALVENEX/DAT/AP7.ini" "$out/DAT/AP7.ini"
+[ -f "$out/DAT/AP7.ini" ] || cp "$root/RALVENEX/DAT/AP7.ini" "$out/DAT/AP7.ini"
 python3 "$root/stubs/devices/devices.py" "$out/bin" < /dev/null &
 devices=$!
 trap 'kill $devices 2>/dev/null' EXIT

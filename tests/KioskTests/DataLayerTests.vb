@@ -18,7 +18,7 @@ Public Class DataLayerTests
         msDir = sDir
         Directory.CreateDirectory(Path.Combine(sDir, "bin"))
         Directory.CreateDirectory(Path.Combine(sDir, "DB"))
-        Dim sSchema As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "003_RALVENEX", "DB", "schema.sql"))
+        Dim sSchema As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "RALVENEX", "DB", "schema.sql"))
         For Each sName As String In {"BKSQL", "BK35MENU"}
             Dim oCnt As ADODB.Connection = Nothing
             Assert.True(ConnectADO("DRIVER=SQLite3 ODBC Driver;Database=" & Path.Combine(sDir, "DB", sName & ".db") & ";", oCnt, 10))

@@ -38,12 +38,12 @@ Public Class KioskFixture
         For Each sDB As String In {"BKSQL", "BK35MENU"}
             Dim sFile As String = Path.Combine(TestDir, "DB", sDB & ".db")
             File.Delete(sFile)
-            Sqlite(sFile, File.ReadAllText(Path.Combine(RootDir, "003_RALVENEX", "DB", "schema.sql")))
-            Sqlite(sFile, File.ReadAllText(Path.Combine(RootDir, "003_RALVENEX", "DB", "sample.sql")))
+            Sqlite(sFile, File.ReadAllText(Path.Combine(RootDir, "RALVENEX", "DB", "schema.sql")))
+            Sqlite(sFile, File.ReadAllText(Path.Combine(RootDir, "RALVENEX", "DB", "sample.sql")))
         Next
         ' An order from before the 90 days the start keeps.
         Sqlite(Path.Combine(TestDir, "DB", "BKSQL.db"), "INSERT INTO ORDERH (CheckNo, OPDate) VALUES ('OLD1', '" & Now.AddDays(-100).ToString("yyyy\/MM\/dd") & "');")
-        File.Copy(Path.Combine(RootDir, "003_RALVENEX", "DAT", "AP7.ini"), Path.Combine(TestDir, "DAT", "AP7.ini"), True)
+        File.Copy(Path.Combine(RootDir, "RALVENEX", "DAT", "AP7.ini"), Path.Combine(TestDir, "DAT", "AP7.ini"), True)
         SaveSetting("SYS", "AP7", "WorkDir", Path.Combine(Directory.GetCurrentDirectory(), "C:/APClient"))
         Try
             DeleteSetting("BK3", "IP")
