@@ -369,7 +369,7 @@ Public Module bmBase
         Return New String("0"c, piLen - LenB(sText)) & sText
     End Function
 
-    Public Function TranlateColor(ByVal psColor As String, ByVal pDefault As Color, ByVal pbOleColor As Boolean) As Color
+    Public Function TranslateColor(ByVal psColor As String, ByVal pDefault As Color, ByVal pbOleColor As Boolean) As Color
         Try
             Dim iColor As Integer = CInt(Val(psColor.TrimEnd("&"c)))
             If pbOleColor Then Return ColorTranslator.FromOle(iColor)

@@ -200,10 +200,10 @@ Public Class S1LV
             ' InitQty keeps the amount for one set, so S1Set.Qty can rescale it.
             loOI.InitQty = llQty
 
-            ' An ImgFile starting with "&" holds a color for TranlateColor, with yellow as
+            ' An ImgFile starting with "&" holds a color for TranslateColor, with yellow as
             ' fallback. Otherwise the ItemCode letter picks the color.
             If LeftFS(lsImgFile, 1) = "&" Then
-                loOI.Color = TranlateColor(lsImgFile, Color.Yellow, True)
+                loOI.Color = TranslateColor(lsImgFile, Color.Yellow, True)
             Else
                 ''程式出菜色處理........
                 Select Case lsItemCode

@@ -257,7 +257,7 @@ L1:
                 ' Only a Remark starting with "&H" recolours the button, with Cyan as the
                 ' fallback. Any other Remark leaves the button's earlier colour in place.
                 If LeftFS(vTypeDesc, 2) = "&H" Then
-                    btn.BackColor = TranlateColor(vTypeDesc, Color.Cyan, True)
+                    btn.BackColor = TranslateColor(vTypeDesc, Color.Cyan, True)
                 End If
                 rs.MoveNext()
             End While
@@ -603,10 +603,10 @@ L1:
                 ' Here the ImgFile column holds an optional "&H" colour for the tile; it is not
                 ' used as a file name.
                 If Mid(vItemName, 1, 2) = "&H" Then
-                    mItemButtonList(piItemNoRow).BackColor = TranlateColor(vItemName, Color.AliceBlue, True)
+                    mItemButtonList(piItemNoRow).BackColor = TranslateColor(vItemName, Color.AliceBlue, True)
                     mItemButtonList(piItemNoRow).FlatStyle = Windows.Forms.FlatStyle.Standard
 
-                    mItemNameList(piItemNoRow).BackColor = TranlateColor(vItemName, Color.AliceBlue, True)
+                    mItemNameList(piItemNoRow).BackColor = TranslateColor(vItemName, Color.AliceBlue, True)
                     mItemNameList(piItemNoRow).FlatStyle = Windows.Forms.FlatStyle.Standard
 
                 End If
