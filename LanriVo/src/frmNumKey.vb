@@ -1,12 +1,12 @@
 Public Class frmNumKey
     Private _inputType As String = "Num"
-    Private Sub fmNumKey_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmNumKey_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         ' KeyPreview is on, so Enter anywhere runs the same validation as the OK button.
         If e.KeyCode = Keys.Enter Then
             cmdOK.PerformClick()
         End If
     End Sub
-    Private Sub fmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmNumKey_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Load runs only before the first display, so a reused instance keeps the position chosen
         ' for its first input type.
         Select Case _inputType
@@ -35,7 +35,7 @@ Public Class frmNumKey
     ''' Shared by every digit button and cmdNum00. When text is selected, such as a preselected
     ''' default, the first press replaces it instead of appending.
     ''' </summary>
-    Private Sub cmdNum0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNum9.Click, cmdNum5.Click, cmdNum4.Click, cmdNum8.Click, cmdNum3.Click, cmdNum2.Click, cmdNum1.Click, cmdNum00.Click, cmdNum0.Click, cmdNum7.Click, cmdNum6.Click
+    Private Sub cmdNum_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNum9.Click, cmdNum5.Click, cmdNum4.Click, cmdNum8.Click, cmdNum3.Click, cmdNum2.Click, cmdNum1.Click, cmdNum00.Click, cmdNum0.Click, cmdNum7.Click, cmdNum6.Click
         Dim objButton = TryCast(sender, Button)
         lblMsg.Text = ""
         If txtKey.SelectionLength > 0 Then
