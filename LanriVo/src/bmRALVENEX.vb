@@ -1770,7 +1770,7 @@ errHandle:
 
         Dim iUnPay As Integer = 0
         Dim iPayAmt As Integer = 0
-        Dim lPtr100 As IntPtr
+        Dim lPortCoin As IntPtr
 
         iCash100 = 0 : iC50 = 0 : iC10 = 0 : iC05 = 0 : iC01 = 0  'Hopper找零出幣數
         iUnPay = 0
@@ -1804,7 +1804,7 @@ errHandle:
         iC50 = CInt(Int(iPayAmt / 50))
         iPayAmt = iPayAmt Mod 50
         ' Connect to COM6 COIN
-        If Not bmBase.PortOpen("COM6", lPtr100, 115200, 0, 500) Then
+        If Not bmBase.PortOpen("COM6", lPortCoin, 115200, 0, 500) Then
             sMsg = bmBase._T("連接退幣機失敗", "") & "COM6"
             bmBase.WriteLog(sMsg)
             ' If COM6 will not open, the notes are already paid. The function returns False
@@ -1813,7 +1813,7 @@ errHandle:
         End If
         iUnPay = 0
         piPay_Coin = 0
-        PayCoin(lPtr100, "50", iC50, iUnPay)
+        PayCoin(lPortCoin, "50", iC50, iUnPay)
 
         If iUnPay > 0 Then
             iPayAmt = iPayAmt + (iUnPay * 50) ' Real Payout
@@ -1828,7 +1828,7 @@ errHandle:
         iC10 = CInt(Int(iPayAmt / 10))   'Hopper找零出幣數
         iPayAmt = iPayAmt Mod 10
         iUnPay = 0
-        PayCoin(lPtr100, "10", iC10, iUnPay)
+        PayCoin(lPortCoin, "10", iC10, iUnPay)
         If iUnPay > 0 Then iPayAmt = iPayAmt + (iUnPay * 10) ' Real Payout
         piPay_Coin = piPay_Coin + (iC10 - iUnPay) * 10
         piC10 = iC10 - iUnPay ' Real Payout
@@ -1840,7 +1840,7 @@ errHandle:
         iC05 = CInt(Int(iPayAmt / 5))   'Hopper找零出幣數
         iPayAmt = iPayAmt Mod 5
         iUnPay = 0
-        PayCoin(lPtr100, "5", iC05, iUnPay)
+        PayCoin(lPortCoin, "5", iC05, iUnPay)
         If iUnPay > 0 Then
             iPayAmt = iPayAmt + (iUnPay * 5)
         End If ' Real Payout
@@ -1862,7 +1862,7 @@ errHandle:
 
 PortErr:
         On Error Resume Next
-        bmBase.PortClose(lPtr100)
+        bmBase.PortClose(lPortCoin)
         CashDP = bRC
 
         Exit Function
