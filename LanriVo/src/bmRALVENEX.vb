@@ -641,7 +641,7 @@ errHandle:
         On Error GoTo errHandle
 
         Dim bRC As Boolean = False
-        Dim lPort As IntPtr
+        Dim lPort_COIN As IntPtr
         Dim lPort_L70 As IntPtr
         Dim dTime As DateTime
         Dim iPayBuf As Integer
@@ -674,7 +674,7 @@ errHandle:
             GoTo PortErr
         End If
         '
-        If Not bmBase.PortOpen("COM6", lPort, 115200, 0, 500) Then
+        If Not bmBase.PortOpen("COM6", lPort_COIN, 115200, 0, 500) Then
             sMsg = bmBase._T("連接退幣機失敗:", "") & "COM6"
             bmBase.WriteLog(sMsg)
             '
@@ -690,7 +690,7 @@ errHandle:
         '
         '
         bmBase.WriteLog("AcceptPay_Enable_COIN.")
-        If Not Enable_COIN(lPort, sMsg) Then
+        If Not Enable_COIN(lPort_COIN, sMsg) Then
             sMsg = bmBase._T("啟用收幣模組失敗:", "") & sMsg
             bmBase.WriteLog(sMsg)
             GoTo PortErr
@@ -747,7 +747,7 @@ errHandle:
 
                 sMsg = ""
                 iPayBuf = 0
-                If Not GetPay_COIN(lPort, iPayBuf, sMsg) Then
+                If Not GetPay_COIN(lPort_COIN, iPayBuf, sMsg) Then
                 Else
                     bmBase.WriteLog("AcceptPay_GetPay_COIN: iPayBuf=" & iPayBuf)
                 End If
@@ -781,7 +781,7 @@ errHandle:
 RepollCoin:
                 Do
                     iPayBuf = 0
-                    If Not GetPay_COIN(lPort, iPayBuf, sMsg) Then
+                    If Not GetPay_COIN(lPort_COIN, iPayBuf, sMsg) Then
                     Else
                         bmBase.WriteLog("AcceptPay_GetPay_COIN_D: iPayBuf=" & iPayBuf)
                     End If
@@ -807,13 +807,13 @@ RepollCoin:
                         ' After the disable, three more polls catch coins already in transit. Any
                         ' late coin goes back to RepollCoin. bEnableCoin is cleared so the exit
                         ' path does not send a second disable.
-                        Disable_COIN(lPort)
+                        Disable_COIN(lPort_COIN)
                         bEnableCoin = False
                         ' 
                         Dim iCount As Integer
                         For iCount = 1 To 3
                             iPayBuf = 0
-                            If Not GetPay_COIN(lPort, iPayBuf, sMsg) Then
+                            If Not GetPay_COIN(lPort_COIN, iPayBuf, sMsg) Then
                             Else
                                 bmBase.WriteLog("AcceptPay_GetPay_COIN_LASt: iPayBuf=" & iPayBuf)
                             End If
@@ -857,14 +857,14 @@ PortErr:
         End If
         ' 
         If bEnableCoin Then
-            Disable_COIN(lPort)
+            Disable_COIN(lPort_COIN)
         End If
         ' 
         If bEnableL70 Then
             Disable_L70(lPort_L70)
         End If
 
-        bmBase.PortClose(lPort)
+        bmBase.PortClose(lPort_COIN)
         bmBase.PortClose(lPort_L70)
 
         AcceptPay = bRC
