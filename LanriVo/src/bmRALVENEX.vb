@@ -644,7 +644,7 @@ errHandle:
         Dim lPort_COIN As IntPtr
         Dim lPort_L70 As IntPtr
         Dim dTime As DateTime
-        Dim iPayBuf As Integer
+        Dim iGotAmt As Integer
         Dim sMsg As String = ""
 
         Dim bShowLabel As Boolean = False
@@ -708,7 +708,7 @@ errHandle:
         bEnableL70 = True
         '
         dTime = Now()
-        iPayBuf = 0
+        iGotAmt = 0
         ' Resets the limit to 90 seconds on every call, replacing any value the caller set.
         giPayTimeOut = 90
         Do
@@ -723,19 +723,19 @@ errHandle:
                 GoTo PortErr
             End If
             '
-            iPayBuf = 0
+            iGotAmt = 0
             sMsg = ""
-            If Not GetPay_L70(lPort_L70, iPayBuf, sMsg) Then
+            If Not GetPay_L70(lPort_L70, iGotAmt, sMsg) Then
                 bmBase.WriteLog("AcceptPay_GetPay_L70:" & sMsg)
             Else
-                bmBase.WriteLog("AcceptPay_GetPay_L70: iPayBuf=" & iPayBuf)
+                bmBase.WriteLog("AcceptPay_GetPay_L70: iPayBuf=" & iGotAmt)
             End If
-            ' A failed note poll adds nothing, because GetPay_L70 leaves iPayBuf at 0 in that
+            ' A failed note poll adds nothing, because GetPay_L70 leaves iGotAmt at 0 in that
             ' case.
-            piPaidAmt = piPaidAmt + iPayBuf
-            If iPayBuf > 0 Then
+            piPaidAmt = piPaidAmt + iGotAmt
+            If iGotAmt > 0 Then
                 If bShowLabel Then
-                    poLabel.Text = "收鈔:" & iPayBuf & vbCrLf & "已收金額:" & piPaidAmt
+                    poLabel.Text = "收鈔:" & iGotAmt & vbCrLf & "已收金額:" & piPaidAmt
                     bmBase.DoEvents()
                 End If
             End If
@@ -746,19 +746,19 @@ errHandle:
             Do
 
                 sMsg = ""
-                iPayBuf = 0
-                If Not GetPay_COIN(lPort_COIN, iPayBuf, sMsg) Then
+                iGotAmt = 0
+                If Not GetPay_COIN(lPort_COIN, iGotAmt, sMsg) Then
                 Else
-                    bmBase.WriteLog("AcceptPay_GetPay_COIN: iPayBuf=" & iPayBuf)
+                    bmBase.WriteLog("AcceptPay_GetPay_COIN: iPayBuf=" & iGotAmt)
                 End If
-                piPaidAmt = piPaidAmt + iPayBuf
-                If iPayBuf > 0 Then
+                piPaidAmt = piPaidAmt + iGotAmt
+                If iGotAmt > 0 Then
                     If bShowLabel Then
-                        poLabel.Text = "收到硬幣:" & iPayBuf & vbCrLf & "已收金額:" & piPaidAmt
+                        poLabel.Text = "收到硬幣:" & iGotAmt & vbCrLf & "已收金額:" & piPaidAmt
                         bmBase.DoEvents()
                     End If
 
-                    Select Case iPayBuf
+                    Select Case iGotAmt
                         Case 50
                             piC50 = piC50 + 1
                         Case 10
@@ -780,19 +780,19 @@ errHandle:
                 bmBase.WriteLog("AcceptPay_PayAmt_OK.")
 RepollCoin:
                 Do
-                    iPayBuf = 0
-                    If Not GetPay_COIN(lPort_COIN, iPayBuf, sMsg) Then
+                    iGotAmt = 0
+                    If Not GetPay_COIN(lPort_COIN, iGotAmt, sMsg) Then
                     Else
-                        bmBase.WriteLog("AcceptPay_GetPay_COIN_D: iPayBuf=" & iPayBuf)
+                        bmBase.WriteLog("AcceptPay_GetPay_COIN_D: iPayBuf=" & iGotAmt)
                     End If
-                    piPaidAmt = piPaidAmt + iPayBuf
-                    If iPayBuf > 0 Then
+                    piPaidAmt = piPaidAmt + iGotAmt
+                    If iGotAmt > 0 Then
                         If bShowLabel Then
-                            poLabel.Text = "收幣:" & iPayBuf & vbCrLf & "已收金額:" & piPaidAmt
+                            poLabel.Text = "收幣:" & iGotAmt & vbCrLf & "已收金額:" & piPaidAmt
                             bmBase.DoEvents()
                         End If
                         '
-                        Select Case iPayBuf
+                        Select Case iGotAmt
                             Case 50
                                 piC50 = piC50 + 1
                             Case 10
@@ -812,19 +812,19 @@ RepollCoin:
                         ' 
                         Dim iCount As Integer
                         For iCount = 1 To 3
-                            iPayBuf = 0
-                            If Not GetPay_COIN(lPort_COIN, iPayBuf, sMsg) Then
+                            iGotAmt = 0
+                            If Not GetPay_COIN(lPort_COIN, iGotAmt, sMsg) Then
                             Else
-                                bmBase.WriteLog("AcceptPay_GetPay_COIN_LASt: iPayBuf=" & iPayBuf)
+                                bmBase.WriteLog("AcceptPay_GetPay_COIN_LASt: iPayBuf=" & iGotAmt)
                             End If
-                            piPaidAmt = piPaidAmt + iPayBuf
-                            If iPayBuf > 0 Then
+                            piPaidAmt = piPaidAmt + iGotAmt
+                            If iGotAmt > 0 Then
                                 If bShowLabel Then
-                                    poLabel.Text = "收幣:" & iPayBuf & vbCrLf & "已收金額:" & piPaidAmt
+                                    poLabel.Text = "收幣:" & iGotAmt & vbCrLf & "已收金額:" & piPaidAmt
                                     bmBase.DoEvents()
                                 End If
                                 '
-                                Select Case iPayBuf
+                                Select Case iGotAmt
                                     Case 50
                                         piC50 = piC50 + 1
                                     Case 10
