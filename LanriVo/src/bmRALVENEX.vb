@@ -125,7 +125,7 @@ Public Module bmRALVENEX
 
         Dim bBuf() As Byte
         ' 
-        Dim iPayBuf, iReadCount As Integer
+        Dim iReadCount, iDataLen As Integer
 
         If Not bmBase.PortOpen("COM6", lPort, 115200, 0, 1000) Then
             sMsg = bmBase._T("連接退幣機失敗", "") & "COM6"
@@ -155,7 +155,7 @@ Public Module bmRALVENEX
                 GoTo ErrExit
         End Select
 
-        iPayBuf = 0
+        iReadCount = 0
         ' Read Buff()
         ReDim bBuf(12)
 
@@ -181,9 +181,9 @@ Public Module bmRALVENEX
 
         '
         ReDim bResp(10)
-        bmBase.PortRead(lPort, bBuf, 6, iPayBuf)
+        bmBase.PortRead(lPort, bBuf, 6, iReadCount)
 
-        If iPayBuf < 6 Then
+        If iReadCount < 6 Then
             bmBase.WriteLog("DumpCoin_ERRMSG:" & bmBase.HexDumpA(bBuf, 10, " "))
             GoTo ErrExit
         ElseIf bBuf(0) = &H5A And bBuf(1) = &H80 Then
@@ -193,10 +193,10 @@ Public Module bmRALVENEX
         End If
 
         bmBase.WriteLog("DumpCoin:" & bmBase.HexDumpA(bBuf, 10, " "))
-        iReadCount = bBuf(2) - 1
-        If iReadCount > 0 Then
-            bmBase.PortRead(lPort, bResp, iReadCount, iPayBuf)
-            bmBase.WriteLog("DumpCoin:(" & iReadCount & ")" & bmBase.HexDumpA(bResp, 10, " "))
+        iDataLen = bBuf(2) - 1
+        If iDataLen > 0 Then
+            bmBase.PortRead(lPort, bResp, iDataLen, iReadCount)
+            bmBase.WriteLog("DumpCoin:(" & iDataLen & ")" & bmBase.HexDumpA(bResp, 10, " "))
         End If
 
         If bBuf(3) = SSP_RESPONSE_COMMAND_NOT_PROCESSED Then
@@ -214,11 +214,11 @@ Public Module bmRALVENEX
             bmBase.WriteLog("DumpCoin_QueryCmd:" & bmBase.HexDumpA(bSendBuffer, 10, " "))
             bmBase.PortPut(lPort, bSendBuffer)
 
-            iPayBuf = 0
+            iReadCount = 0
             Array.Clear(bBuf, 0, bBuf.Length)
             Array.Clear(bResp, 0, bResp.Length)
-            bmBase.PortRead(lPort, bBuf, 6, iPayBuf)
-            If iPayBuf < 6 Then
+            bmBase.PortRead(lPort, bBuf, 6, iReadCount)
+            If iReadCount < 6 Then
                 bmBase.WriteLog("DumpCoin_ERRMSG:不足六碼-" & bmBase.HexDumpA(bBuf, 10, " "))
                 GoTo ErrExit
             ElseIf bBuf(0) = &H5A And bBuf(1) = &H80 Then
@@ -227,10 +227,10 @@ Public Module bmRALVENEX
                 GoTo ErrExit
             End If
             bmBase.WriteLog("DumpCoin_Query:" & bmBase.HexDumpA(bBuf, 10, " "))
-            iReadCount = bBuf(2) - 1
-            If iReadCount > 0 Then
-                bmBase.PortRead(lPort, bResp, iReadCount, iPayBuf)
-                bmBase.WriteLog("DumpCoin_Query:(" & iReadCount & ")" & bmBase.HexDumpA(bResp, 10, " "))
+            iDataLen = bBuf(2) - 1
+            If iDataLen > 0 Then
+                bmBase.PortRead(lPort, bResp, iDataLen, iReadCount)
+                bmBase.WriteLog("DumpCoin_Query:(" & iDataLen & ")" & bmBase.HexDumpA(bResp, 10, " "))
             End If
 
         Loop While bBuf(4) = EXPANSION_POLL_HOPPER_DISPENSING
