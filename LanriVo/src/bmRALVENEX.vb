@@ -1877,13 +1877,13 @@ errHandle:
     Sub PayCoin(piPtr As IntPtr, psPayType As String, piPayCount As Integer, ByRef piUnPay As Integer)
         On Error GoTo errHandle
         Dim bCRC As Byte(), bCmd As Byte()
-        Dim iReadCount, iPayCount As Integer
+        Dim iDataLen, iPayCount As Integer
         Dim dTime As DateTime
         Dim bCreditCode As Byte
         Dim sCreditCode As String
         '
         Dim bBuf() As Byte, bDLBuf() As Byte, bDLSend() As Byte
-        Dim iDataCount As Integer, iPayEvCount As Integer
+        Dim iReadCount As Integer, iPayEvCount As Integer
 
 
         'Setup CRC for COIN EApp Test, Eapp Need append 2 char
@@ -1919,7 +1919,7 @@ errHandle:
                     GoTo ErrExit
             End Select
 
-            iDataCount = 0
+            iReadCount = 0
             ' Read Buff()
             ReDim bDLBuf(12)
             bCreditCode = Convert.ToByte(sCreditCode, 16)
@@ -1941,9 +1941,9 @@ errHandle:
 
             '
             ReDim bBuf(10)
-            bmBase.PortRead(piPtr, bDLBuf, 6, iDataCount)
+            bmBase.PortRead(piPtr, bDLBuf, 6, iReadCount)
 
-            If iDataCount < 6 Then
+            If iReadCount < 6 Then
                 bmBase.WriteLog("PayCoin_ERRMSG:" & bmBase.HexDumpA(bDLBuf, 10, " "))
                 GoTo ErrExit
             ElseIf bDLBuf(0) = &H5A And bDLBuf(1) = &H80 Then
@@ -1956,10 +1956,10 @@ errHandle:
             ' A reply is three header bytes, bDLBuf(2) data bytes and two CRC bytes. Six bytes are
             ' already read, so bDLBuf(2) - 1 remain. For example, a length of 3 means 8 bytes in
             ' all with 2 still pending. Reading them keeps the next reply aligned.
-            iReadCount = bDLBuf(2) - 1
-            If iReadCount > 0 Then
-                bmBase.PortRead(piPtr, bBuf, iReadCount, iDataCount)
-                bmBase.WriteLog("PayCoin:(" & iReadCount & ")" & bmBase.HexDumpA(bBuf, 10, " "))
+            iDataLen = bDLBuf(2) - 1
+            If iDataLen > 0 Then
+                bmBase.PortRead(piPtr, bBuf, iDataLen, iReadCount)
+                bmBase.WriteLog("PayCoin:(" & iDataLen & ")" & bmBase.HexDumpA(bBuf, 10, " "))
             End If
 
             ' F5 means the hopper did not take the payout command, so the batch stops with piUnPay
@@ -1980,11 +1980,11 @@ errHandle:
             Do
                 bmBase.Pause(0.5)
                 bmBase.PortPut(piPtr, bDLSend)
-                iDataCount = 0
+                iReadCount = 0
                 Array.Clear(bDLBuf, 0, bDLBuf.Length)
                 Array.Clear(bBuf, 0, bBuf.Length)
-                bmBase.PortRead(piPtr, bDLBuf, 6, iDataCount)
-                If iDataCount < 6 Then
+                bmBase.PortRead(piPtr, bDLBuf, 6, iReadCount)
+                If iReadCount < 6 Then
                     bmBase.WriteLog("PayCoin_ERRMSG:不足六碼-" & bmBase.HexDumpA(bDLBuf, 10, " "))
                     GoTo ErrExit
                 ElseIf bDLBuf(0) = &H5A And bDLBuf(1) = &H80 Then
@@ -1993,10 +1993,10 @@ errHandle:
                     GoTo ErrExit
                 End If
                 bmBase.WriteLog("PayCoin_Query:" & bmBase.HexDumpA(bDLBuf, 10, " "))
-                iReadCount = bDLBuf(2) - 1
-                If iReadCount > 0 Then
-                    bmBase.PortRead(piPtr, bBuf, iReadCount, iDataCount)
-                    bmBase.WriteLog("PayCoin_Query:(" & iReadCount & ")" & bmBase.HexDumpA(bBuf, 10, " "))
+                iDataLen = bDLBuf(2) - 1
+                If iDataLen > 0 Then
+                    bmBase.PortRead(piPtr, bBuf, iDataLen, iReadCount)
+                    bmBase.WriteLog("PayCoin_Query:(" & iDataLen & ")" & bmBase.HexDumpA(bBuf, 10, " "))
                 End If
             Loop While bDLBuf(4) = EXPANSION_POLL_HOPPER_DISPENSING
             '
