@@ -1882,7 +1882,7 @@ errHandle:
         Dim bCreditCode As Byte
         Dim sCreditCode As String
         '
-        Dim bBuf() As Byte, bDLBuf() As Byte, bDLSend() As Byte
+        Dim bResp() As Byte, bData() As Byte, bDLSend() As Byte
         Dim iReadCount As Integer, iPayEvCount As Integer
 
 
@@ -1921,7 +1921,7 @@ errHandle:
 
             iReadCount = 0
             ' Read Buff()
-            ReDim bDLBuf(12)
+            ReDim bData(12)
             bCreditCode = Convert.ToByte(sCreditCode, 16)
             '
             ' Setup the SSP header using the SSP Address 
@@ -1940,31 +1940,31 @@ errHandle:
             bmBase.WriteLog("PayCoin_CMD73:" & bmBase.HexDumpA(bCmd, 10, " "))
 
             '
-            ReDim bBuf(10)
-            bmBase.PortRead(piPtr, bDLBuf, 6, iReadCount)
+            ReDim bResp(10)
+            bmBase.PortRead(piPtr, bData, 6, iReadCount)
 
             If iReadCount < 6 Then
-                bmBase.WriteLog("PayCoin_ERRMSG:" & bmBase.HexDumpA(bDLBuf, 10, " "))
+                bmBase.WriteLog("PayCoin_ERRMSG:" & bmBase.HexDumpA(bData, 10, " "))
                 GoTo ErrExit
-            ElseIf bDLBuf(0) = &H5A And bDLBuf(1) = &H80 Then
+            ElseIf bData(0) = &H5A And bData(1) = &H80 Then
             Else
-                bmBase.WriteLog("PayCoin_ERRMSG:" & bmBase.HexDumpA(bDLBuf, 10, " "))
+                bmBase.WriteLog("PayCoin_ERRMSG:" & bmBase.HexDumpA(bData, 10, " "))
                 GoTo ErrExit
             End If
 
-            bmBase.WriteLog("PayCoin:" & bmBase.HexDumpA(bDLBuf, 10, " "))
-            ' A reply is three header bytes, bDLBuf(2) data bytes and two CRC bytes. Six bytes are
-            ' already read, so bDLBuf(2) - 1 remain. For example, a length of 3 means 8 bytes in
+            bmBase.WriteLog("PayCoin:" & bmBase.HexDumpA(bData, 10, " "))
+            ' A reply is three header bytes, bData(2) data bytes and two CRC bytes. Six bytes are
+            ' already read, so bData(2) - 1 remain. For example, a length of 3 means 8 bytes in
             ' all with 2 still pending. Reading them keeps the next reply aligned.
-            iDataLen = bDLBuf(2) - 1
+            iDataLen = bData(2) - 1
             If iDataLen > 0 Then
-                bmBase.PortRead(piPtr, bBuf, iDataLen, iReadCount)
-                bmBase.WriteLog("PayCoin:(" & iDataLen & ")" & bmBase.HexDumpA(bBuf, 10, " "))
+                bmBase.PortRead(piPtr, bResp, iDataLen, iReadCount)
+                bmBase.WriteLog("PayCoin:(" & iDataLen & ")" & bmBase.HexDumpA(bResp, 10, " "))
             End If
 
             ' F5 means the hopper did not take the payout command, so the batch stops with piUnPay
             ' unchanged.
-            If bDLBuf(3) = SSP_RESPONSE_COMMAND_NOT_PROCESSED Then
+            If bData(3) = SSP_RESPONSE_COMMAND_NOT_PROCESSED Then
                 bmBase.WriteLog("PayCoin_ERROR(F5):請檢查錢箱狀態燈號是否為綠燈")
                 GoTo ErrExit
 
@@ -1981,28 +1981,28 @@ errHandle:
                 bmBase.Pause(0.5)
                 bmBase.PortPut(piPtr, bDLSend)
                 iReadCount = 0
-                Array.Clear(bDLBuf, 0, bDLBuf.Length)
-                Array.Clear(bBuf, 0, bBuf.Length)
-                bmBase.PortRead(piPtr, bDLBuf, 6, iReadCount)
+                Array.Clear(bData, 0, bData.Length)
+                Array.Clear(bResp, 0, bResp.Length)
+                bmBase.PortRead(piPtr, bData, 6, iReadCount)
                 If iReadCount < 6 Then
-                    bmBase.WriteLog("PayCoin_ERRMSG:不足六碼-" & bmBase.HexDumpA(bDLBuf, 10, " "))
+                    bmBase.WriteLog("PayCoin_ERRMSG:不足六碼-" & bmBase.HexDumpA(bData, 10, " "))
                     GoTo ErrExit
-                ElseIf bDLBuf(0) = &H5A And bDLBuf(1) = &H80 Then
+                ElseIf bData(0) = &H5A And bData(1) = &H80 Then
                 Else
-                    bmBase.WriteLog("PayCoin_ERRMSG:Header不是5A 80 -" & bmBase.HexDumpA(bDLBuf, 10, " "))
+                    bmBase.WriteLog("PayCoin_ERRMSG:Header不是5A 80 -" & bmBase.HexDumpA(bData, 10, " "))
                     GoTo ErrExit
                 End If
-                bmBase.WriteLog("PayCoin_Query:" & bmBase.HexDumpA(bDLBuf, 10, " "))
-                iDataLen = bDLBuf(2) - 1
+                bmBase.WriteLog("PayCoin_Query:" & bmBase.HexDumpA(bData, 10, " "))
+                iDataLen = bData(2) - 1
                 If iDataLen > 0 Then
-                    bmBase.PortRead(piPtr, bBuf, iDataLen, iReadCount)
-                    bmBase.WriteLog("PayCoin_Query:(" & iDataLen & ")" & bmBase.HexDumpA(bBuf, 10, " "))
+                    bmBase.PortRead(piPtr, bResp, iDataLen, iReadCount)
+                    bmBase.WriteLog("PayCoin_Query:(" & iDataLen & ")" & bmBase.HexDumpA(bResp, 10, " "))
                 End If
-            Loop While bDLBuf(4) = EXPANSION_POLL_HOPPER_DISPENSING
+            Loop While bData(4) = EXPANSION_POLL_HOPPER_DISPENSING
             '
             iPayCount = 0
-            If bDLBuf(4) = EXPANSION_POLL_HOPPER_DISPENSED Then
-                Dim tStr As String = BitConverter.ToString(bDLBuf, 5, 1)
+            If bData(4) = EXPANSION_POLL_HOPPER_DISPENSED Then
+                Dim tStr As String = BitConverter.ToString(bData, 5, 1)
                 ' The dispensed event holds the coin count minus one in the low hex digit of byte
                 ' 5. For example, 0x42 gives "42", its last character is "2", so 3 coins left the
                 ' hopper.
