@@ -1874,7 +1874,7 @@ errHandle:
     End Function
 
 
-    Sub PayCoin(piPtr As IntPtr, psPayType As String, piPayCount As Integer, ByRef piUnPay As Integer)
+    Sub PayCoin(piPtr As IntPtr, psCoinType As String, piPayCount As Integer, ByRef piUnPay As Integer)
         On Error GoTo errHandle
         Dim bCRC As Byte(), bCmd As Byte()
         Dim iDataLen, iPayCount As Integer
@@ -1901,7 +1901,7 @@ errHandle:
                 iPayEvCount = piUnPay
             End If
             '
-            Select Case psPayType
+            Select Case psCoinType
                 Case "1"   ' (Pay coin to cashbox)
                     ' The credit code is two hex digits, the channel then the count minus one,
                     ' parsed with Convert.ToByte base 16. Ten 50-coins give "49" (0x49) and three
