@@ -1883,7 +1883,7 @@ errHandle:
         Dim sCreditCode As String
         '
         Dim bResp() As Byte, bData() As Byte, bDLSend() As Byte
-        Dim iReadCount As Integer, iPayEvCount As Integer
+        Dim iReadCount As Integer, iBatchCount As Integer
 
 
         'Setup CRC for COIN EApp Test, Eapp Need append 2 char
@@ -1896,9 +1896,9 @@ errHandle:
             ' Payouts run in batches of at most ten, which keeps the count minus one a single
             ' digit in the code built below. For example, 23 coins go out as 10, 10, then 3.
             If piUnPay > 10 Then
-                iPayEvCount = 10
+                iBatchCount = 10
             Else
-                iPayEvCount = piUnPay
+                iBatchCount = piUnPay
             End If
             '
             Select Case psCoinType
@@ -1908,13 +1908,13 @@ errHandle:
                     ' 5-coins give "22". A count of 0 builds a code such as "4-1", which
                     ' Convert.ToByte rejects, so the call ends through errHandle with piUnPay
                     ' still 0.
-                    sCreditCode = "1" & CStr(iPayEvCount - 1)
+                    sCreditCode = "1" & CStr(iBatchCount - 1)
                 Case "5"
-                    sCreditCode = "2" & CStr(iPayEvCount - 1)
+                    sCreditCode = "2" & CStr(iBatchCount - 1)
                 Case "10"
-                    sCreditCode = "3" & CStr(iPayEvCount - 1)
+                    sCreditCode = "3" & CStr(iBatchCount - 1)
                 Case "50"
-                    sCreditCode = "4" & CStr(iPayEvCount - 1)
+                    sCreditCode = "4" & CStr(iBatchCount - 1)
                 Case Else
                     GoTo ErrExit
             End Select
