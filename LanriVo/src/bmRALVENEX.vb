@@ -2002,11 +2002,11 @@ errHandle:
             '
             iPayCount = 0
             If bData(4) = EXPANSION_POLL_HOPPER_DISPENSED Then
-                Dim tStr As String = BitConverter.ToString(bData, 5, 1)
+                Dim sHex As String = BitConverter.ToString(bData, 5, 1)
                 ' The dispensed event holds the coin count minus one in the low hex digit of byte
                 ' 5. For example, 0x42 gives "42", its last character is "2", so 3 coins left the
                 ' hopper.
-                iPayCount = CInt(Val(bmBase.RightFS(tStr, 1)) + 1)
+                iPayCount = CInt(Val(bmBase.RightFS(sHex, 1)) + 1)
                 piUnPay = piUnPay - iPayCount
                 If piUnPay > 0 Then
                     bmBase.WriteLog("...Repay process...piUnPay:" & piUnPay)
