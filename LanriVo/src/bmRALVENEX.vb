@@ -119,7 +119,7 @@ Public Module bmRALVENEX
         Dim bData() As Byte, bResp() As Byte
         Dim dTime As DateTime
         ' 
-        Dim bCreditCode As Byte
+        Dim bPayoutCode As Byte
         Dim bRC As Boolean = False
         Dim oCRC As CRC16CCITT
 
@@ -143,13 +143,13 @@ Public Module bmRALVENEX
         '
         Select Case psCoinType
             Case "1"   ' (Pay coin to cashbox)
-                bCreditCode = &H1A   ' (the channel in the table to pay from)
+                bPayoutCode = &H1A   ' (the channel in the table to pay from)
             Case "5"
-                bCreditCode = &H2A
+                bPayoutCode = &H2A
             Case "10"
-                bCreditCode = &H3A
+                bPayoutCode = &H3A
             Case "50"
-                bCreditCode = &H4A
+                bPayoutCode = &H4A
 
             Case Else
                 GoTo ErrExit
@@ -167,13 +167,13 @@ Public Module bmRALVENEX
         ' Number of bytes which will follow
         ' Command to move the selected channel to the cashbox
         ' The channel from which to payout
-        bCrcBuffer = {&H80, &H2, &H73, bCreditCode}
+        bCrcBuffer = {&H80, &H2, &H73, bPayoutCode}
         '
         ' Try and calculate a CRC for the message
         bSendBuffer = oCRC.ComputeCheckSumBytes(bCrcBuffer)
 
         ' Now send the poll string re-using the crc buffer
-        bSendBuffer = {&H5A, &H80, &H2, &H73, bCreditCode, bSendBuffer(0), bSendBuffer(1)}
+        bSendBuffer = {&H5A, &H80, &H2, &H73, bPayoutCode, bSendBuffer(0), bSendBuffer(1)}
         bmBase.PortPut(lPort, bSendBuffer)
         dTime = Now()
         bmBase.WriteLog("DumpCoin=>" & psCoinType)
@@ -1879,8 +1879,8 @@ errHandle:
         Dim bCRC As Byte(), bCmd As Byte()
         Dim iDataLen, iPayCount As Integer
         Dim dTime As DateTime
-        Dim bCreditCode As Byte
-        Dim sCreditCode As String
+        Dim bPayoutCode As Byte
+        Dim sPayoutCode As String
         '
         Dim bResp() As Byte, bData() As Byte, bDLSend() As Byte
         Dim iReadCount As Integer, iBatchCount As Integer
@@ -1903,18 +1903,18 @@ errHandle:
             '
             Select Case psCoinType
                 Case "1"   ' (Pay coin to cashbox)
-                    ' The credit code is two hex digits, the channel then the count minus one,
+                    ' The payout code is two hex digits, the channel then the count minus one,
                     ' parsed with Convert.ToByte base 16. Ten 50-coins give "49" (0x49) and three
                     ' 5-coins give "22". A count of 0 builds a code such as "4-1", which
                     ' Convert.ToByte rejects, so the call ends through errHandle with piUnPay
                     ' still 0.
-                    sCreditCode = "1" & CStr(iBatchCount - 1)
+                    sPayoutCode = "1" & CStr(iBatchCount - 1)
                 Case "5"
-                    sCreditCode = "2" & CStr(iBatchCount - 1)
+                    sPayoutCode = "2" & CStr(iBatchCount - 1)
                 Case "10"
-                    sCreditCode = "3" & CStr(iBatchCount - 1)
+                    sPayoutCode = "3" & CStr(iBatchCount - 1)
                 Case "50"
-                    sCreditCode = "4" & CStr(iBatchCount - 1)
+                    sPayoutCode = "4" & CStr(iBatchCount - 1)
                 Case Else
                     GoTo ErrExit
             End Select
@@ -1922,19 +1922,19 @@ errHandle:
             iReadCount = 0
             ' Read Buff()
             ReDim bData(12)
-            bCreditCode = Convert.ToByte(sCreditCode, 16)
+            bPayoutCode = Convert.ToByte(sPayoutCode, 16)
             '
             ' Setup the SSP header using the SSP Address 
             ' Number of bytes which will follow
             ' Command to move the selected channel to the cashbox
             ' The channel from which to payout
-            bCRC = {&H80, &H2, &H73, bCreditCode}
+            bCRC = {&H80, &H2, &H73, bPayoutCode}
             ' The CRC covers address, length, command and data. The 0x5A header byte is sent in
             ' front of them but is not part of the checksum input.
             bDLSend = moCRC.ComputeCheckSumBytes(bCRC)
 
             ' Now send the poll string re-using the crc buffer
-            bCmd = {&H5A, &H80, &H2, &H73, bCreditCode, bDLSend(0), bDLSend(1)}
+            bCmd = {&H5A, &H80, &H2, &H73, bPayoutCode, bDLSend(0), bDLSend(1)}
             bmBase.PortPut(piPtr, bCmd)
             dTime = Now()
             bmBase.WriteLog("PayCoin_CMD73:" & bmBase.HexDumpA(bCmd, 10, " "))
