@@ -1101,7 +1101,7 @@ errHandle:
         Dim dTime As DateTime
         '
         Dim sState As String = "XX", sMsg As String = ""
-        Dim sHex1, sHex2 As String
+        Dim sEventHex, sStatusHex As String
         Dim iDataLen As Integer
         '
         If Not bmBase.PortOpen("COM6", lPort, 115200, 0, 500) Then
@@ -1146,16 +1146,16 @@ errHandle:
             bmBase.WriteLog("CheckCoinERR:(" & iDataLen & ")" & bmBase.HexDumpA(bResp, 10, " "))
         End If
         '
-        sHex2 = Hex(bData(3))
+        sStatusHex = Hex(bData(3))
         If bData(3) = SSP_RESPONSE_OK Then
             sState = ""
         Else
-            sHex1 = Hex(bData(4))
+            sEventHex = Hex(bData(4))
 
-            sState = sHex2 & sHex1
+            sState = sStatusHex & sEventHex
             ' Matched as Hex() strings (upper case, no leading zero). FD, 83, 81 and 82 are the
             ' values of the EXPANSION_POLL_HOPPER constants.
-            Select Case sHex1
+            Select Case sEventHex
                 Case "FD"
                     sState = sState & ":Hopper錯誤"
                 Case "83"
