@@ -1688,7 +1688,7 @@ errHandle:
         On Error GoTo errHandle
 
         Dim lPort As IntPtr
-        Dim bData() As Byte, bCmd As Byte()
+        Dim bData() As Byte, bCmd As Byte(), bResp() As Byte
         Dim iReadCount As Integer
         Dim iDataCount As Integer
         Dim sMsg As String = ""
@@ -1728,12 +1728,12 @@ errHandle:
         '
         bmBase.WriteLog("ResetCoin:" & bmBase.HexDumpA(bData, 10, " "))
 
-        ReDim bCmd(10)
+        ReDim bResp(10)
 
         iDataCount = bData(2) - 1
         If iDataCount > 0 Then
-            bmBase.PortRead(lPort, bCmd, iDataCount, iReadCount)
-            bmBase.WriteLog("ResetCoin:(" & iDataCount & ")" & bmBase.HexDumpA(bCmd, 10, " "))
+            bmBase.PortRead(lPort, bResp, iDataCount, iReadCount)
+            bmBase.WriteLog("ResetCoin:(" & iDataCount & ")" & bmBase.HexDumpA(bResp, 10, " "))
         End If
         sMsg = "重置退幣機OK"
         bmBase.WriteLog(sMsg)
