@@ -2062,7 +2062,7 @@ errHandle:
         bCmd = {&H2, &H30, &H30, &H53, &H30, &H30, &H30, &H30, &H75, &H3}
 
         ' The status frame is STX, "00S0000", checksum, ETX. Its checksum 0x75 is the low byte of
-        ' the sum of the first eight bytes (0x175), the same rule CalcCRC applies.
+        ' the sum of the first eight bytes (0x175), the same rule CalcSum applies.
         bmBase.PortPut(lPort, bCmd)
         '
         iReadCount = 0
@@ -2086,7 +2086,7 @@ errHandle:
 
         ' The &H64 in the frame is replaced by the checksum: the low byte of the sum of the first
         ' eight bytes. For 3 notes, 02+30+30+42+30+30+30+33 = 0x167, giving 0x67.
-        bCmd(8) = CalcCRC(bCRC)
+        bCmd(8) = CalcSum(bCRC)
         bmBase.PortPut(lPort, bCmd)
         '
         If Not bmBase.PortRead(lPort, bData, 1, iReadCount) Then
@@ -2151,7 +2151,7 @@ errHandle:
     ''' <summary>
     ''' Adds all bytes and keeps the low byte of the sum; an empty array gives 0.
     ''' </summary>
-    Function CalcCRC(pArray As Byte()) As Byte
+    Function CalcSum(pArray As Byte()) As Byte
         Dim iValue As Integer = 0
         Dim i As Integer
         For i = 0 To pArray.Count - 1
@@ -2160,7 +2160,7 @@ errHandle:
         Dim bBuff() As Byte = {&H64}
 
         bBuff = BitConverter.GetBytes(iValue Mod 256)
-        CalcCRC = bBuff(0)
+        CalcSum = bBuff(0)
 
         Exit Function
     End Function
