@@ -2157,10 +2157,8 @@ errHandle:
         For i = 0 To pArray.Count - 1
             iValue = iValue + pArray(i)
         Next
-        Dim bBuff() As Byte = {&H64}
 
-        bBuff = BitConverter.GetBytes(iValue Mod 256)
-        CalcSum = bBuff(0)
+        CalcSum = CByte(iValue Mod 256)
 
         Exit Function
     End Function
