@@ -282,7 +282,6 @@ errHandle:
         Array.Clear(bData, 0, bData.Length)
 
         Dim bCmd As Byte()
-        Dim bSendBuf As Byte()
 
         '02. 啟用L70
         ReDim bCmd(0)
@@ -295,9 +294,8 @@ errHandle:
 
         ReDim bCmd(0)
         bCmd(0) = &HC
-        bSendBuf = bCmd
 
-        bmBase.PortPut(piPtr, bSendBuf)
+        bmBase.PortPut(piPtr, bCmd)
         bmBase.DoEvents()
 
         bmBase.Pause(0.1)
