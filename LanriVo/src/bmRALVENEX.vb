@@ -2120,7 +2120,7 @@ errHandle:
             bmBase.WriteLog("退鈔機有錯誤發生:" & bmBase.HexDumpA(bData, 10, " "))
             GoTo PortErr
         Else
-            iPay = CInt(bData(7) - 48)
+            iPay = bData(7) - 48
             piUnPay = piPayCount - iPay
 
             ' A partial dispense returns False, but piUnPay already reflects the notes that did
