@@ -1109,7 +1109,6 @@ errHandle:
             GoTo PortErr
         End If
 
-        ReDim bCRC(2)
         '
         bCRC = {&H80, &H1, &H7}
         bCmd = moCRC.ComputeCheckSumBytes(bCRC)
@@ -1197,7 +1196,6 @@ errHandle:
         End If
 
         '
-        ReDim bCmd(9)
         '
         bCmd = {&H2, &H30, &H30, &H53, &H30, &H30, &H30, &H30, &H75, &H3}
         '
@@ -1342,7 +1340,6 @@ errHandle:
         End If
 
         '
-        ReDim bCmd(9)
 
         bCmd = {&H2, &H30, &H30, &H53, &H30, &H30, &H30, &H30, &H75, &H3}
         '
@@ -1971,7 +1968,6 @@ errHandle:
 
             '
             '
-            ReDim bDLSend(5)
             bDLSend = {&H5A, &H80, &H1, &H7, &H12, &H2}
             ' Polls every half second and continues only while byte 4 is 0x83 (dispensing). Any
             ' other event, including a plain F0 reply, ends the wait.
@@ -2054,7 +2050,6 @@ errHandle:
 
 
         ReDim bData(20)
-        ReDim bCmd(9)
 
         ' Query status
         bCmd = {&H2, &H30, &H30, &H53, &H30, &H30, &H30, &H30, &H75, &H3}
@@ -2076,10 +2071,8 @@ errHandle:
 
         ' Dispense 100
         bCnt = BitConverter.GetBytes(piPayCount + 48)
-        ReDim bCRC(7)
         bCRC = {&H2, &H30, &H30, &H42, &H30, &H30, &H30, bCnt(0)}
 
-        ReDim bCmd(9)
         bCmd = {&H2, &H30, &H30, &H42, &H30, &H30, &H30, bCnt(0), &H64, &H3}
 
         ' The &H64 in the frame is replaced by the checksum: the low byte of the sum of the first
