@@ -498,7 +498,7 @@ errHandle:
         iReadCount = 0
         bmBase.PortRead(piPtr, bData, 10, iReadCount)
 
-        If bData(2) = &H1 And bData(3) = &HF0 Then
+        If bData(2) = &H1 And bData(3) = SSP_RESPONSE_OK Then
             bmBase.WriteLog("Disable_COIN: OK")
         Else
             bmBase.WriteLog("Disable_COIN: Get= " & iReadCount & "Bytes, " & bmBase.HexDumpA(bData, 10, " "))
@@ -562,7 +562,7 @@ errHandle:
         End If
 
         '
-        If bData(2) = &H1 And bData(3) = &HF0 Then
+        If bData(2) = &H1 And bData(3) = SSP_RESPONSE_OK Then
             bmBase.WriteLog("GetPay_COIN:回應正常:01 F0")
             bRC = True
             GoTo ErrExit
@@ -578,7 +578,7 @@ errHandle:
             bmBase.WriteLog("GetPay_COIN:(" & iBufferCount & ")" & bmBase.HexDumpA(bResp, 10, " "))
         End If
 
-        If bData(4) = &HEE Then
+        If bData(4) = SSP_POLL_CREDIT Then
             If bData(5) = &H10 Then
                 piPaidAmt = 1
                 bRC = True
