@@ -34,8 +34,7 @@ Friend Class App
         Get
             Dim FI As FileInfo
             ' Assumes the executable is named after the assembly; a renamed file is not found.
-            Dim FName As String = Path & "\" & EXEName & ".exe"
-            FI = New FileInfo(FName)
+            FI = New FileInfo(Path & "\" & EXEName & ".exe")
             ' A missing file gives a default timestamp, not an error; the 24-hour format sorts as
             ' text.
             Return Format(FI.LastWriteTime, "yyyy-MM-dd HH:mm:ss")
@@ -45,8 +44,7 @@ Friend Class App
     ' Ist das Programm bereits geladen?
     Public Shared ReadOnly Property PrevInstance() As Boolean
         Get
-            Dim Name As String = EXEName
-            Dim Proc = Process.GetProcessesByName(Name)
+            Dim Proc = Process.GetProcessesByName(EXEName)
             ' This process is in the list itself, so only more than one match means another copy.
             If Proc.Length > 1 Then
                 Return True
