@@ -45,19 +45,16 @@ Public Class fmItemNote
         '        '    MenuNote_ItemNo沒有值 select  < [ 把Remark like "%POS%" 資料過濾掉 ]
 
         Dim rs As FitsRS = goFC.Execute("", 0)
-        Dim mn As MENUNOTE
         ' With no notes the dialog is not shown and the ByRef outputs are left unchanged.
         If rs.EOF Then
             Return False
         End If
         Do While Not rs.EOF
-            mn = New MENUNOTE(rs)
-            mItemNoteList.Add(mn)
+            mItemNoteList.Add(New MENUNOTE(rs))
             rs.MoveNext()
         Loop
-        InitFom()
-        Dim rtn As DialogResult = ShowDialog()
-        If rtn = Windows.Forms.DialogResult.OK Then
+        InitForm()
+        If ShowDialog() = Windows.Forms.DialogResult.OK Then
             psItemNote = txtMenuNote.Text
             psAddPrice = CStr(mvAddPrice)
             Return True
@@ -65,7 +62,7 @@ Public Class fmItemNote
         Return False
     End Function
 
-    Private Sub InitFom()
+    Private Sub InitForm()
 
         If Not (msReserve = "") Then
             txtMenuNote.Text = msReserve
@@ -75,9 +72,7 @@ Public Class fmItemNote
             chkReserve.Checked = False
         End If
 
-        Dim s As String = GetSetting("AP7", "WS", "chkShowSeatNo", "")
-
-        If s = "Y" Then
+        If GetSetting("AP7", "WS", "chkShowSeatNo", "") = "Y" Then
             chkShowSeatNo.Checked = True
         Else
             chkShowSeatNo.Checked = False
@@ -146,7 +141,7 @@ Public Class fmItemNote
     End Sub
 
     ''' <summary>
-    ''' The choice is saved with SaveSetting and read back in InitFom, so it carries over between
+    ''' The choice is saved with SaveSetting and read back in InitForm, so it carries over between
     ''' runs.
     ''' </summary>
     Private Sub chkShowSeatNo_CheckedChanged(sender As Object, e As EventArgs) Handles chkShowSeatNo.CheckedChanged
@@ -196,7 +191,7 @@ Public Class fmItemNote
                     End If
                 End If
             Else
-                Dim vAmt, vPrice As Object
+                Dim vAmt, vNoteKey As Object
                 vAmt = Val(cb.Tag)
                 ' With empty text, unticking changes neither the text nor the charge.
                 If txtMenuNote.Text = "" Then
@@ -211,13 +206,13 @@ Public Class fmItemNote
                     sTxt = "." & txtMenuNote.Text
                 End If
 
-                vPrice = "." & cb.Text
+                vNoteKey = "." & cb.Text
                 Dim vPos As Integer
                 ' Both strings get a leading dot so each note is matched as ".text". For example,
                 ' "Spicy.No ice" minus "No ice" becomes ".Spicy" and then "Spicy".
-                vPos = InStr(1, sTxt, vPrice)
+                vPos = InStr(1, sTxt, vNoteKey)
                 If vPos < 1 Then GoTo L0
-                sTxt = Replace(sTxt, vPrice, "")
+                sTxt = Replace(sTxt, vNoteKey, "")
                 mvAddPrice = mvAddPrice - vAmt
                 If Strings.Left(sTxt, 1) = "-" Then
                     txtMenuNote.Text = "-" & Mid(sTxt, 3)
@@ -263,19 +258,19 @@ L1:
 
         On Error GoTo L1
 
-        Dim psNote As String = ""
+        Dim sNote As String = ""
 
         vMsg = _T("附加說明, 一般X3代表3份. S2代表座位第2(不要超過20碼)", "")
 
-        If frmANumKey.ShowInput2(psNote, "", vMsg) = True Then
+        If frmANumKey.ShowInput2(sNote, "", vMsg) = True Then
 
             ' Longer input is rejected whole, and empty input adds nothing.
-            If Len(psNote) > 20 Then
+            If Len(sNote) > 20 Then
                 vMsg = _T("備註說明不能超過20碼", "")
                 frmSure.ShowMsg(vMsg, "", "N", "", "")
             Else
-                If Len(psNote) > 0 Then
-                    txtMenuNote.Text = txtMenuNote.Text & psNote
+                If Len(sNote) > 0 Then
+                    txtMenuNote.Text = txtMenuNote.Text & sNote
                     txtMenuNote.Select(txtMenuNote.TextLength, 0)
                 End If
             End If
