@@ -8,22 +8,20 @@ Public Class fmSetAuto
 
     Public Function ShowForm(ByVal psTypeNo As String, ByVal psItemName As String, ByVal piQty As Integer, ByRef pGrid As C1.Win.C1FlexGrid.Classic.C1FlexGridClassic) As Boolean                     'Set Form
         On Error GoTo L2
-        Dim msNote As String = ""
-        Dim msRemark As String = ""
         ShowForm = False
         lblItemName.Text = psItemName            'SET的名稱
 
         Me.msTypeNo = psTypeNo
         Me.msItemName = psItemName
 
-        ' InitFom must run before DisplayPage, because DisplayPage walks these lists by slot
+        ' InitForm must run before DisplayPage, because DisplayPage walks these lists by slot
         ' index.
-        InitFom()
+        InitForm()
         cmdPrev.Visible = False
         cmdNext.Visible = False
 
         _SetItems = New S1Set(psTypeNo, psItemName)
-        ' This value replaces the "1" that InitFom put in the quantity box.
+        ' This value replaces the "1" that InitForm put in the quantity box.
         _SetItems.Qty = piQty
         txtSetQty.Text = _SetItems.Qty
         ' When the set has no options to choose, the order is written straight to the grid and the
@@ -36,8 +34,7 @@ Public Class fmSetAuto
             cmdPageDown.Visible = _SetItems.CurrentLevel.GotoFirstPage
             cmdPageUP.Visible = False
             Call DisplayPage()
-            Dim Result = Me.ShowDialog
-            Select Case Result
+            Select Case Me.ShowDialog()
                 Case DialogResult.OK
                     _SetItems.OutputOrder(pGrid)              'SET內容輸出到表單 物件.OrderGrid(表單)
                     Return True
@@ -59,9 +56,8 @@ L2:
     Private Sub DisplayPage()
         Dim levObj As S1LV = _SetItems.CurrentLevel
 
-        Dim piPages As Integer = levObj.Pages
         ' A single-page level needs neither page button.
-        If piPages = 1 Then
+        If levObj.Pages = 1 Then
 
             cmdPageDown.Visible = False
             cmdPageUP.Visible = False
@@ -77,8 +73,6 @@ L2:
             Dim setItem As ISetItem = levObj.Items(li)
             ' A Nothing item marks an empty slot on this page, and its controls stay hidden.
             If setItem Is Nothing Then Continue For
-
-            Dim itemNo As Integer = setItem.ItemNo
 
             mButtonList(li).Visible = True
             mQtyTextList(li).Visible = True             ' Qty and Set Qty
@@ -98,7 +92,7 @@ L2:
         Next
     End Sub
 
-    Private Sub InitFom()
+    Private Sub InitForm()
         mButtonList.Clear()
         mButtonList.Add(cmdItem01)
         mButtonList.Add(cmdItem02)
@@ -213,7 +207,7 @@ L2:
         On Error GoTo L1
         Dim butSet01 As Button = CType(sender, Button)
         Dim setItem As ISetItem = CType(butSet01.Tag, ISetItem)
-        Dim msNote As String, rsR As FitsRS, miRows As Integer, msRemark As String
+        Dim sNote As String, rsR As FitsRS, iRows As Integer, sAddPrice As String
         ' The note lookup runs only on the first pick of an item. Later taps on the same item just
         ' add to its count.
         If setItem.Qty = 0 Then
@@ -225,17 +219,17 @@ L2:
             vSQL = vSQL & " Where TypeNo = 1001 "              'Type_No
             vSQL = vSQL & "   And Remark = " & QuotStr(setItem.ItemName, False)
             vSQL = vSQL & " ORDER BY ListNo"                            '計算項目數及第一項的Cursor
-            rsR = goFC.Execute(vSQL, miRows)                                 '以Type_No分類，列出選項
+            rsR = goFC.Execute(vSQL, iRows)                                 '以Type_No分類，列出選項
             If rsR.EOF Then
                 vSQL = "SELECT ItemNote, '' as Remark "
                 vSQL = vSQL & " From MENUNOTE"
                 vSQL = vSQL & " Where TypeNo = " & ValFS(Me.msTypeNo)         'Type_No
                 vSQL = vSQL & " ORDER BY ListNo"                            '計算項目數及第一項的Cursor
-                rsR = goFC.Execute(vSQL, miRows)
+                rsR = goFC.Execute(vSQL, iRows)
             End If
             If Not rsR.EOF Then
-                If fmItemNote.ShowForm("1001", msNote, msRemark, setItem.ItemName) Then
-                    setItem.ItemNote = msNote
+                If fmItemNote.ShowForm("1001", sNote, sAddPrice, setItem.ItemName) Then
+                    setItem.ItemNote = sNote
                 End If
             End If
         End If
@@ -252,7 +246,7 @@ L2:
                 End If
             Case CompareResult.small
                 setItem.Qty += 1
-                ' This index also selects the right quantity box, because InitFom fills both lists
+                ' This index also selects the right quantity box, because InitForm fills both lists
                 ' in the same slot order.
                 Dim index As Integer = mButtonList.IndexOf(butSet01)
                 mQtyTextList(index).Text = setItem.Qty
@@ -312,16 +306,16 @@ L1:
     End Sub
 
     Private Sub cmdQty_Click(sender As System.Object, e As System.EventArgs) Handles cmdQty.Click
-        Dim psQTYNum As String = ""
-        If frmNumKey.ShowInput(psQTYNum, _T("請輸入主餐數量", ""), "") Then
+        Dim sQtyNum As String = ""
+        If frmNumKey.ShowInput(sQtyNum, _T("請輸入主餐數量", ""), "") Then
             ' Val reads only the leading number, so "3x" gives 3 and "abc" gives 0. A zero result
             ' is rejected.
-            If CInt(Val(psQTYNum)) = 0 Then
+            If CInt(Val(sQtyNum)) = 0 Then
                 frmSure.ShowMsg(_T("主餐數量不可為零", ""), _T("請輸入主餐數量", ""), "N", "", "")
                 Exit Sub
             End If
             ' CInt rounds, so "2.7" becomes 3.
-            _SetItems.Qty = CInt(Val(psQTYNum))
+            _SetItems.Qty = CInt(Val(sQtyNum))
             txtSetQty.Text = _SetItems.Qty
             DisplayPage()
         End If
