@@ -12,8 +12,8 @@ Namespace My
             Dim sLine As String
             Dim sMsg As String
             Dim lWidth As Integer
-            Dim lHight As Integer
-            Dim oGCntPos As Object
+            Dim lHeight As Integer
+            Dim sIDMenuTitle As Object
             Dim sGetIni As String
             sGetIni = ""
 
@@ -50,7 +50,7 @@ Namespace My
             sGetIni = getIni("PARAM", "GCNTPOS")
             gsGCNTPOS = UCase(Trim(sGetIni))
 
-            oGCntPos = GetSetting("SYS", "ID", "IDMENUTITLE", "")
+            sIDMenuTitle = GetSetting("SYS", "ID", "IDMENUTITLE", "")
 
             Dim sPsID As String
             Dim sPsOutput As String
@@ -99,7 +99,7 @@ Namespace My
                 gsServerID = ""
             End If
 
-            Call WriteLog("IDMENUTITLE=" & oGCntPos)
+            Call WriteLog("IDMENUTITLE=" & sIDMenuTitle)
             ' Connection strings are logged with their password values masked.
             Call WriteLog("IDMENU=" & HidePassword(gIDMENUCNTSTR))
             Call WriteLog("GCNT=" & HidePassword(gCntStr))
@@ -227,10 +227,10 @@ Namespace My
 
 
             lWidth = Screen.PrimaryScreen.Bounds.Width
-            lHight = Screen.PrimaryScreen.Bounds.Height
+            lHeight = Screen.PrimaryScreen.Bounds.Height
             ' Landscape splits the screen side by side. For example, 1920x1080 gives the list
             ' 960x566 at 0,0 and fmDALBEZO02 960x1080 at left 960.
-            If lWidth > lHight Then
+            If lWidth > lHeight Then
                 'rec
                 fmList.Width = lWidth / 2
                 fmList.Height = giDispTop
@@ -239,7 +239,7 @@ Namespace My
 
                 'dalbezo
                 fmDALBEZO02.Width = lWidth / 2
-                fmDALBEZO02.Height = lHight
+                fmDALBEZO02.Height = lHeight
                 fmDALBEZO02.Top = 0
                 fmDALBEZO02.Left = lWidth / 2
 
@@ -251,7 +251,7 @@ Namespace My
                 fmList.Top = 0
 
                 'dalbezo
-                fmDALBEZO02.Height = lHight - giDispTop
+                fmDALBEZO02.Height = lHeight - giDispTop
                 fmDALBEZO02.Width = lWidth
                 fmDALBEZO02.Top = giDispTop
                 fmDALBEZO02.Left = 0
