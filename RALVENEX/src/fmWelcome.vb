@@ -82,17 +82,17 @@ ErrorHandler:
     ''' the ByRef arguments. If not found, a row is inserted with the passed numbers, so they must
     ''' convert with CInt.
     ''' </summary>
-    Private Sub CheckTbl(ByVal psTblName As String, ByRef psArecNo As String, ByRef psTblNo As String)
+    Private Sub CheckTbl(ByVal psTblName As String, ByRef psAreaNo As String, ByRef psTblNo As String)
         On Error GoTo ErrorHandler
         goFC.SQL = " select * from tblinfo where tblname  = " & QuotStr(psTblName, False)
         Dim loTbl As TBLINFO
         Dim loRS As FitsRS = goFC.Execute("", 0)
         If Not loRS.EOF Then
-            psArecNo = loRS("AreaNO") & ""
+            psAreaNo = loRS("AreaNO") & ""
             psTblNo = loRS("TblNo") & ""
         Else
             loTbl = New TBLINFO()
-            loTbl.AreaNo = CInt(psArecNo)
+            loTbl.AreaNo = CInt(psAreaNo)
             loTbl.TblNo = CInt(psTblNo)
             loTbl.TblName = psTblName
             loTbl.TblType = psTblName
@@ -260,8 +260,7 @@ ErrorHandler:
                 frmMsg.ShowMsg(ls_Msg, "", False)
                 GoTo Exit0
             End If
-            Dim lrObj As Object = CheckNextNoDup(ls_NextInvNo, ls_LastInvDate)
-            If lrObj = True Then
+            If CheckNextNoDup(ls_NextInvNo, ls_LastInvDate) Then
                 ls_Msg = "下一張發票號碼重覆!! 無法開立發票!!"
                 WriteLog("initInvSetting:" & ls_Msg & "號碼:" & ls_NextInvNo & ", 開立日期:" & ls_LastInvDate)
                 ls_Msg = ls_Msg & vbNewLine & "號碼:" & ls_NextInvNo & ", 開立日期:" & ls_LastInvDate
@@ -284,16 +283,16 @@ ErrorHandler:
                 ls_Msg = _T("月初檢查發票字軌是否有修改.", "")
                 WriteLog(ls_Msg)
                 Dim ldOPDate As Date = DateAdd(DateInterval.Day, -1, CVDate(gOPDate))
-                Dim ls_NextNo As String = LeftFS(ls_NextInvNo, 2)
-                Dim ls_LastInvNo As String = ""
+                Dim ls_NextPrefix As String = LeftFS(ls_NextInvNo, 2)
+                Dim ls_LastPrefix As String = ""
                 vSQL = "Select max(invno) as MaxNo "
                 vSQL &= " from invoice"
                 vSQL &= " Where OPDate > " & goFC.QuotDate(ldOPDate)
                 Dim loRS As FitsRS = goFC.Execute(vSQL, 0)
                 If Not loRS.EOF Then
-                    ls_LastInvNo = LeftFS(loRS("MaxNo") & "", 2)
+                    ls_LastPrefix = LeftFS(loRS("MaxNo") & "", 2)
                 End If
-                If ls_NextNo = ls_LastInvNo Then
+                If ls_NextPrefix = ls_LastPrefix Then
                     ls_Msg = _T("發票字軌檢查..", "") & vbNewLine
                     ls_Msg &= _T("請用[系統維護/發票印表設定]作業", "") & vbNewLine
                     ls_Msg &= _T("確定本月份新的發票號碼已設定!", "")
@@ -332,7 +331,7 @@ ErrorHandler:
     ''' </summary>
     Private Sub cmdSysTest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSysTest.Click
         On Error GoTo ErrorHandler
-        Dim gsIPPrinter As String
+        Dim ls_IPPrinter As String
 
         Dim ls_Msg As String = ""
         Dim ls_DBName As String = ""
@@ -364,9 +363,9 @@ ErrorHandler:
             End If
         End If
         ' The kitchen network printer is checked only when CheckPrinterIP is set in the ini.
-        gsIPPrinter = getIni("CheckPrinterIP")
-        If gsIPPrinter <> "" Then
-            If CheckNetPrinter(gsIPPrinter, ls_Msg) = False Then
+        ls_IPPrinter = getIni("CheckPrinterIP")
+        If ls_IPPrinter <> "" Then
+            If CheckNetPrinter(ls_IPPrinter, ls_Msg) = False Then
                 ''出單機無法連線
                 WriteLog("CheckPrinterIP:" & ls_Msg)
                 ls_Msg = _T("無法連線廚房出單, 請通知櫃台!!", "")
