@@ -48,8 +48,8 @@ L1: ErrorProc("ShowPick")
     Private Sub AddButtonToPanel(ByRef pPanel As Panel, ByVal piRows As Integer, piCols As Integer, ByRef pList As List(Of Button))
         On Error GoTo L1
         Dim oBtn As Button
-        Dim iColSplit As Integer
-        Dim iRowSplit As Integer
+        Dim iGap As Integer
+        Dim iGapTotal As Integer
         Dim iCellHeight As Integer
         Dim iCellWidth As Integer
         Dim sFont As String
@@ -59,14 +59,14 @@ L1: ErrorProc("ShowPick")
         ' This also removes the designer's cmdItemNote from the panel. Its BackColor is still read
         ' below as the button colour.
         pPanel.Controls.Clear()
-        iColSplit = 3
-        iRowSplit = 3
+        iGap = 3
+        iGapTotal = 3
         ' Example with a 425 x 659 panel: (425 - 6*3) / 5 gives a height of 81, and (659 - 7*3) /
         ' 6 gives a width of 106.
-        iRowSplit = (piRows + 1) * iColSplit
-        iCellHeight = Int((pPanel.Height - iRowSplit) / piRows)
-        iRowSplit = (piCols + 1) * iColSplit
-        iCellWidth = Int((pPanel.Width - iRowSplit) / piCols)
+        iGapTotal = (piRows + 1) * iGap
+        iCellHeight = Int((pPanel.Height - iGapTotal) / piRows)
+        iGapTotal = (piCols + 1) * iGap
+        iCellWidth = Int((pPanel.Width - iGapTotal) / piCols)
 
         sFont = "Arial"
         For i As Integer = 0 To piRows - 1
@@ -74,8 +74,8 @@ L1: ErrorProc("ShowPick")
                 oBtn = New Button
                 oBtn.Width = iCellWidth
                 oBtn.Height = iCellHeight
-                oBtn.Left = iColSplit + j * (iColSplit + iCellWidth)
-                oBtn.Top = iColSplit + i * (iColSplit + iCellHeight)
+                oBtn.Left = iGap + j * (iGap + iCellWidth)
+                oBtn.Top = iGap + i * (iGap + iCellHeight)
                 oFont = oBtn.Font
                 oBtn.FlatStyle = FlatStyle.Standard
                 oBtn.FlatAppearance.BorderSize = 0
@@ -113,9 +113,7 @@ L1:     ErrorProc("InitForm:")
         Resume L0
     End Sub
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
-        Dim sMsg As String
-        sMsg = Format(Now(), "HH:mm:ss")
-        lblMode.Text = sMsg
+        lblMode.Text = Format(Now(), "HH:mm:ss")
 
 
     End Sub
