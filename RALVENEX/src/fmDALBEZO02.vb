@@ -64,7 +64,7 @@ L1:
     Dim mItemNameList As New List(Of Button)
     Dim mTypeButtonList As New List(Of Button)
 
-    Private Sub fmMain_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub fmDALBEZO02_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' Needs at least one category button. AddButtonToPanel adds none when it gets zero rows or
         ' fails, and this handler has no error trap.
         mTypeButtonList(0).PerformClick()
@@ -126,24 +126,22 @@ L1:
     Public Sub initMenuDisp()
         On Error GoTo L1
         Dim piCol As Integer
-        Dim piRow, piCountType As Integer
+        Dim piRow, piTypeRows As Integer
         Dim vSQL As String = ""
         Dim vDispItemByNo As String = ""
         Dim rs As FitsRS
-        ' Despite its name, piCountType holds the row count from SetTypeRow, not the number of
-        ' types.
-        piCountType = SetTypeRow()
+        piTypeRows = SetTypeRow()
         msMenuFontName = FitsDB.goFC.Param("MenuFontName", "")
 
 
         ' Rows are 55 px each below 4 rows, 50 px at 4 rows and 45 px at 5 rows. Example: 3 rows
         ' gives 165 px.
-        If piCountType < 4 Then
-            pnlMenuType.Height = piCountType * 55
-        ElseIf piCountType < 5 Then
-            pnlMenuType.Height = piCountType * 50
+        If piTypeRows < 4 Then
+            pnlMenuType.Height = piTypeRows * 55
+        ElseIf piTypeRows < 5 Then
+            pnlMenuType.Height = piTypeRows * 50
         Else
-            pnlMenuType.Height = piCountType * 45
+            pnlMenuType.Height = piTypeRows * 45
         End If
 
         ' The panel heights must be set before AddButtonToPanel, which divides the current panel
@@ -183,7 +181,7 @@ L1:
 
         End If
 
-        AddButtonToPanel(pnlMenuType, piCountType, 6, mTypeButtonList)
+        AddButtonToPanel(pnlMenuType, piTypeRows, 6, mTypeButtonList)
         ' The arguments are passed as rows first, then columns.
         AddButtonToPanel(pnlMenuItem, piRow, piCol, mItemButtonList)
         DispMENUTYPE("")
@@ -200,14 +198,13 @@ L1:
     Private Sub DispMENUTYPE(psTypeNo As String)
         On Error GoTo L1
         Dim piCol As Integer
-        Dim piRow, piCountType As Integer
+        Dim piTypeBtnCount, piCountType As Integer
         Dim i, j As Integer
         Dim vDispItemByNo As String = ""
         Dim vTypeNo, vTypeName, vTypeDesc As Object
         Dim btn, btn2 As Button
         Dim rs As FitsRS
-        ' piRow is the total number of category buttons, not a row count.
-        piRow = mTypeButtonList.Count
+        piTypeBtnCount = mTypeButtonList.Count
         vSQL = "SELECT Count(TypeName) as CountType FROM MENUTYPE"
         vSQL &= " WHERE TypeNo < 900 "
         vSQL &= " and not ( remark like '%POS%'  ) "
@@ -244,8 +241,8 @@ L1:
                 ' holds the TypeNo of the first type not shown, and clicking it calls this method
                 ' again starting from that TypeNo. ORDER BY TypeNo keeps that restart point
                 ' correct.
-                If i = piRow - 1 Then
-                    If piCountType > piRow Then
+                If i = piTypeBtnCount - 1 Then
+                    If piCountType > piTypeBtnCount Then
                         btn.Tag = rs("TypeNo")
                         btn.Text = "下一頁"
                         Exit While
@@ -302,7 +299,7 @@ L1:
         On Error GoTo L1
         Dim j, i As Integer
         Dim btn As Button
-        Dim piAdd As Integer
+        Dim piGap As Integer
         Dim piWidth, piHeight As Integer
         Dim font As Drawing.Font
         Dim pic As PictureBox
@@ -313,13 +310,13 @@ L1:
             GoTo L0
         End If
         pPanel.Controls.Clear()
-        piAdd = 3
+        piGap = 3
 
         i = 0
-        i = (piRows + 1) * piAdd
+        i = (piRows + 1) * piGap
         piHeight = Int((pPanel.Height - i) / piRows)
 
-        i = (piCols + 1) * piAdd
+        i = (piCols + 1) * piGap
         piWidth = Int((pPanel.Width - i) / piCols)
 
         Dim sfontName As String
@@ -334,8 +331,8 @@ L1:
                 btn = New Button
                 btn.Width = piWidth
                 btn.Height = piHeight
-                btn.Left = piAdd + j * (piAdd + piWidth)
-                btn.Top = piAdd + i * (piAdd + piHeight)
+                btn.Left = piGap + j * (piGap + piWidth)
+                btn.Top = piGap + i * (piGap + piHeight)
                 font = btn.Font
                 btn.FlatStyle = FlatStyle.Flat
                 btn.FlatAppearance.BorderSize = 0
@@ -430,8 +427,6 @@ L1:
         Dim btn As Button
         btn = TryCast(sender, Button)
         miTypeNo = Val(btn.Tag)
-        Dim vTypeName As String
-        vTypeName = btn.Text
         msTypeName = btn.Text
         ' The Tag holds the TypeNo. On a "下一頁" button it is the type the next page starts from.
         If btn.Text = _T("下一頁", "") Or btn.Text = _T("下頁", "") Then
@@ -462,7 +457,7 @@ L1:
     ''' </summary>
     Private Sub DispMenuItem(psTypeNo As String, psColor As String, piPage As Integer)
         On Error GoTo L1
-        Dim piItemNoFrom, piItemNo, piCount As Integer
+        Dim piItemNoFrom, piSlot, piCount As Integer
         Dim qty As String
         Dim vRec, vItemName, vTypeDesc, vPrice1 As Object
         Dim btn As Button
@@ -480,54 +475,54 @@ L1:
         vSQL &= "   AND ItemNo < 900  "
         vSQL &= " ORDER BY ItemNo"
         rs = goFC.Execute(vSQL, 0)
-        piItemNo = -1
+        piSlot = -1
         ' Skips exactly (piPage-1) * piCount rows. Example: with 30 tiles, page 2 starts at the
         ' 31st item.
         If piPage > 1 Then
             While Not rs.EOF
-                piItemNo = piItemNo + 1
-                If piItemNo >= (piPage - 1) * piCount Then
+                piSlot = piSlot + 1
+                If piSlot >= (piPage - 1) * piCount Then
                     Exit While
                 End If
                 rs.MoveNext()
             End While
         End If
 
-        piItemNo = 0
+        piSlot = 0
         Dim vImgFile As String = ""
         While Not rs.EOF
-            mItemButtonList(piItemNo).Tag = rs("ItemName")
-            mItemNameList(piItemNo).Tag = rs("ItemName")
+            mItemButtonList(piSlot).Tag = rs("ItemName")
+            mItemNameList(piSlot).Tag = rs("ItemName")
             vItemCode = rs("ItemCode")
             If file <> "" Then
                 vImgFile = AddBackslash(file, "\") & vItemCode & ".jpg"
             End If
             vItemName = rs("ItemName") & vbCrLf & "NT$" & rs("Price1")
-            mItemButtonList(piItemNo).Text = vItemName
-            mItemNameList(piItemNo).Text = vItemName
+            mItemButtonList(piSlot).Text = vItemName
+            mItemNameList(piSlot).Text = vItemName
             If vImgFile <> "" AndAlso FileExists(vImgFile) Then
-                mItemImageList(piItemNo).Load(vImgFile)
-                mItemButtonList(piItemNo).Visible = False
-                mItemImageList(piItemNo).Visible = True
-                mItemNameList(piItemNo).Visible = True
+                mItemImageList(piSlot).Load(vImgFile)
+                mItemButtonList(piSlot).Visible = False
+                mItemImageList(piSlot).Visible = True
+                mItemNameList(piSlot).Visible = True
             Else
-                mItemButtonList(piItemNo).Visible = True
-                mItemImageList(piItemNo).Visible = False
-                mItemNameList(piItemNo).Visible = False
+                mItemButtonList(piSlot).Visible = True
+                mItemImageList(piSlot).Visible = False
+                mItemNameList(piSlot).Visible = False
             End If
-            piItemNo = piItemNo + 1
+            piSlot = piSlot + 1
             ' The loop stops on the last shown row without MoveNext. So when the page is full, rs
             ' is not at EOF and the next-page button stays visible.
-            If piItemNo >= piCount Then
+            If piSlot >= piCount Then
                 Exit While
             End If
             rs.MoveNext()
         End While
-        While piItemNo < piCount
-            mItemButtonList(piItemNo).Visible = False
-            mItemImageList(piItemNo).Visible = False
-            mItemNameList(piItemNo).Visible = False
-            piItemNo = piItemNo + 1
+        While piSlot < piCount
+            mItemButtonList(piSlot).Visible = False
+            mItemImageList(piSlot).Visible = False
+            mItemNameList(piSlot).Visible = False
+            piSlot = piSlot + 1
         End While
         If rs.EOF Then
             cmdNextPage.Visible = False
@@ -658,7 +653,7 @@ L1:
         Dim btn As Button
         Dim file As String
         Dim vItemCode As String
-        Dim piItemNo As Integer
+        Dim piSlot As Integer
         Dim rs2, rs As FitsRS
 
         Const giTOP As Integer = 5
@@ -676,17 +671,17 @@ L1:
         vSQL &= "  Order By Sum(Qty) Desc"
         rs = goFC.Execute(vSQL, 0)
 
-        piItemNo = 0
+        piSlot = 0
         Dim vImgFile As String = ""
         Dim vItemNamePrice As String
         Dim vTypeNo As String
         Dim vItemName2 As String
         While Not rs.EOF
             vTypeNo = rs("TypeNo")
-            mItemImageList(piItemNo).Tag = vTypeNo
+            mItemImageList(piSlot).Tag = vTypeNo
             vItemName = rs("ItemName")
-            mItemButtonList(piItemNo).Tag = vItemName
-            mItemNameList(piItemNo).Tag = rs("ItemName")
+            mItemButtonList(piSlot).Tag = vItemName
+            mItemNameList(piSlot).Tag = rs("ItemName")
             vItemCode = rs("ItemCode")
             If file <> "" Then
                 vImgFile = AddBackslash(file, "\") & vItemCode & ".jpg"
@@ -703,29 +698,29 @@ L1:
             End If
 
 
-            mItemButtonList(piItemNo).Text = vItemNamePrice
-            mItemNameList(piItemNo).Text = vItemNamePrice
+            mItemButtonList(piSlot).Text = vItemNamePrice
+            mItemNameList(piSlot).Text = vItemNamePrice
             If vImgFile <> "" AndAlso FileExists(vImgFile) Then
-                mItemImageList(piItemNo).Load(vImgFile)
-                mItemButtonList(piItemNo).Visible = False
-                mItemImageList(piItemNo).Visible = True
-                mItemNameList(piItemNo).Visible = True
+                mItemImageList(piSlot).Load(vImgFile)
+                mItemButtonList(piSlot).Visible = False
+                mItemImageList(piSlot).Visible = True
+                mItemNameList(piSlot).Visible = True
             Else
-                mItemButtonList(piItemNo).Visible = True
-                mItemImageList(piItemNo).Visible = False
-                mItemNameList(piItemNo).Visible = False
+                mItemButtonList(piSlot).Visible = True
+                mItemImageList(piSlot).Visible = False
+                mItemNameList(piSlot).Visible = False
             End If
-            piItemNo = piItemNo + 1
-            If piItemNo >= piCount Then
+            piSlot = piSlot + 1
+            If piSlot >= piCount Then
                 Exit While
             End If
             rs.MoveNext()
         End While
-        While piItemNo < piCount
-            mItemButtonList(piItemNo).Visible = False
-            mItemImageList(piItemNo).Visible = False
-            mItemNameList(piItemNo).Visible = False
-            piItemNo = piItemNo + 1
+        While piSlot < piCount
+            mItemButtonList(piSlot).Visible = False
+            mItemImageList(piSlot).Visible = False
+            mItemNameList(piSlot).Visible = False
+            piSlot = piSlot + 1
         End While
         cmdNextPage.Visible = False
 L0:
@@ -875,7 +870,7 @@ L1:
 
         Dim piPAY_BILL, piPAY_COIN As Integer
         Dim piACCEPT_PAY, piACCEPT_COIN As Integer
-        Dim piIN_ANOUNT, piOutAmount, piIN_ACTUAL As Integer
+        Dim piIN_ANOUNT, piOutAmount, piRefundAmt As Integer
         Dim IN_Unit, OUT_Unit As bmRALVENEX.COIN_BOX
         Dim piRemainPAY As Integer
         piACCEPT_PAY = 0
@@ -938,14 +933,14 @@ L1:
                     fmList.ShowMsg(vMsg)
                     fmDalbezoMsg.ShowMsg(vMsg, 0)
                     DoEvents()
-                    piIN_ACTUAL = 0
+                    piRefundAmt = 0
                     If piRemainPAY > 0 Then
                         vMsg = "找零退幣中..."
                         vMsg &= vbCrLf & "請收取您的找零"
                         fmList.ShowMsg(vMsg)
                         fmDalbezoMsg.ShowMsg(vMsg, 0)
                         DoEvents()
-                        CashDP(piRemainPAY, piIN_ACTUAL, piPAY_BILL, piPAY_COIN, OUT_Unit.C50, OUT_Unit.C10, OUT_Unit.C05, OUT_Unit.C01)
+                        CashDP(piRemainPAY, piRefundAmt, piPAY_BILL, piPAY_COIN, OUT_Unit.C50, OUT_Unit.C10, OUT_Unit.C05, OUT_Unit.C01)
                     End If
                     fmList.ACCEPT_BILL = piACCEPT_PAY - piACCEPT_COIN
                     fmList.ACCEPT_COIN = piACCEPT_COIN
@@ -966,14 +961,14 @@ L1:
             fmList.ShowMsg(vPayMsg)
             fmDalbezoMsg.ShowMsg(vMsg, 0)
             DoEvents()
-            ' piIN_ACTUAL is the change CashDP could not pay out. It is refunded by slip, and the
+            ' piRefundAmt is the change CashDP could not pay out. It is refunded by slip, and the
             ' order is still saved below.
-            If piIN_ACTUAL > 0 Then
+            If piRefundAmt > 0 Then
                 vMsg = "尊敬的客戶, 十分抱歉, "
                 vMsg &= vbCrLf & "因為找零錢幣機有問題, "
-                vMsg &= vbCrLf & "尚有金額:" & piIN_ACTUAL
+                vMsg &= vbCrLf & "尚有金額:" & piRefundAmt
                 vMsg &= vbCrLf & "需要退款給您!"
-                frmTM88.DALBEZO_RefundNote(piIN_ACTUAL, vMsg, gsDALBEZO_PRN_PORT)
+                frmTM88.DALBEZO_RefundNote(piRefundAmt, vMsg, gsDALBEZO_PRN_PORT)
                 vMsg &= vbCrLf & "已印出退款憑單, 請速持單至櫃台處理"
                 frmMsg.ShowMsg(vMsg, "", False)
                 ResetCoin()
@@ -1257,16 +1252,16 @@ L1:
             GoTo L0
         End If
 
-        Dim vTK As String = ""
-        If frmANumKey.ShowInput2(vTK, "請掃瞄輸入LinePay付款條碼", "") = False Then
+        Dim vPayCode As String = ""
+        If frmANumKey.ShowInput2(vPayCode, "請掃瞄輸入LinePay付款條碼", "") = False Then
             GoTo L0
         End If
         ' Example: a total of 120 sends a request of "餐飲費,120," followed by the scanned code.
         udtCTK.TKAPID = "LPAY"
         udtCTK.TxnType = "PAYMENT"
-        udtCTK.CTK_Request = "餐飲費," & piTotAmt & "," & vTK
+        udtCTK.CTK_Request = "餐飲費," & piTotAmt & "," & vPayCode
         udtCTK.TxnAmt = piTotAmt
-        udtCTK.TKNo = vTK
+        udtCTK.TKNo = vPayCode
         If Not ProcCTK(udtCTK, False) Then
             ' After a failed payment the order is kept, so the customer can retry or pay cash.
             vMsg = "LINEPAY付款失敗:" & udtCTK.ErrorMsg & vbCrLf & "請重試或以現金付款!"
@@ -1294,7 +1289,7 @@ L1:
             fmList.OUT_10 = 0
             fmList.OUT_50 = 0
             fmList.PAY_TYPE = "2"
-            vMsg = "LINEPAY CODE:" & vTK
+            vMsg = "LINEPAY CODE:" & vPayCode
 
             If Not fmList.SaveOrderCheck(vMsg) Then
                 vMsg = "尊敬的客戶, 十分抱歉, "
