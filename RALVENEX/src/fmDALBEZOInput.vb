@@ -109,7 +109,7 @@ L1:
         Resume Next
 
     End Sub
-    Private Sub fmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub fmDALBEZOInput_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
     End Sub
 
@@ -201,25 +201,25 @@ L1:
         ' If none match, it falls back to the notes of the item's type, leaving out remarks that
         ' contain POS.
         If msCtrlFlag = "AN" Then '一般剩食選口味
-            Dim oLS As FitsRS
+            Dim oRS As FitsRS
             vSQL = "Select * from menunote"
             vSQL = vSQL & " where TypeNo > 1000 and remark = " & QuotStr(msItemName, False)
             vSQL = vSQL & " order by typeno, listno"
-            oLS = goFC.Execute(vSQL, 0)
-            If oLS.EOF Then  ''如查不到, 就以所屬menucode類別查尋
+            oRS = goFC.Execute(vSQL, 0)
+            If oRS.EOF Then  ''如查不到, 就以所屬menucode類別查尋
                 '準備SQL
                 vSQL = "Select * from menunote"
                 vSQL = vSQL & " where TypeNo = " & miTypeNo
                 vSQL = vSQL & " and not ( remark like " & "'%POS%'  " & ") "
                 vSQL = vSQL & " order by listno"
-                oLS = goFC.Execute(vSQL, 0)
+                oRS = goFC.Execute(vSQL, 0)
             End If
 
             '讀取資料集, 設到清單
             Dim aryItemNote As List(Of String) = New List(Of String)
-            Do Until oLS.EOF
-                aryItemNote.Add(oLS("ItemNote") & "")
-                oLS.MoveNext()
+            Do Until oRS.EOF
+                aryItemNote.Add(oRS("ItemNote") & "")
+                oRS.MoveNext()
             Loop
 
             ' With no notes found, no picker is shown and the note box is cleared, because sItem
