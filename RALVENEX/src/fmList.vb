@@ -161,10 +161,10 @@ L1:
             .Cols = 24
             .Rows = 1
             .FontSize = 13
-            .Item(0, 1) = _T("品名", "")
-            .Item(0, 2) = _T("價別", "")
-            .Item(0, 3) = _T("數", "")
-            .Item(0, 4) = _T("金額", "")
+            .Item(0, FGTMP_ItemName) = _T("品名", "")
+            .Item(0, FGTMP_PriceCap) = _T("價別", "")
+            .Item(0, FGTMP_Qty) = _T("數", "")
+            .Item(0, FGTMP_Amt) = _T("金額", "")
             .Item(0, FGTMP_ItemNote) = _T("口味", "")
 
             .ColHidden(FGTMP_TypeNo) = True
@@ -187,11 +187,11 @@ L1:
             .ColHidden(FGTMP_ServType) = True
             .ColHidden(FGTMP_RNo) = True
 
-            .ColWidth(0) = xListNo
-            .ColWidth(1) = xItemName
-            .ColWidth(2) = xPrice1
-            .ColWidth(3) = xQty
-            .ColWidth(4) = xAmt
+            .ColWidth(FGTMP_ListNo) = xListNo
+            .ColWidth(FGTMP_ItemName) = xItemName
+            .ColWidth(FGTMP_PriceCap) = xPrice1
+            .ColWidth(FGTMP_Qty) = xQty
+            .ColWidth(FGTMP_Amt) = xAmt
             .ColWidth(FGTMP_ItemNote) = xItemNote
             .ExtendLastCol = True
         End With
@@ -214,9 +214,7 @@ L1:
         Resume Next
     End Sub
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
-        Dim sNOW As String
-        sNOW = Format(Now, "HH:mm:ss")
-        lblMode.Text = sNOW
+        lblMode.Text = Format(Now, "HH:mm:ss")
     End Sub
     Sub New()
 
@@ -453,9 +451,7 @@ L1:
     Public Function getFGTmpRow() As Integer
         On Error GoTo L1
         Dim pvStatus As Integer = 0
-        Dim nCurRow As Integer
-        nCurRow = fgTmp.Row
-        pvStatus = nCurRow
+        pvStatus = fgTmp.Row
 L0:
         On Error Resume Next
         Return pvStatus
@@ -470,7 +466,7 @@ L1:
     Public Sub SetItemNote(ByVal psItemNote As String)
         On Error GoTo L1
         Dim iCurRow As Integer
-        Dim vNote, vNew As String
+        Dim vNote As String
         Dim vCh As String
         iCurRow = fgTmp.Row
         If iCurRow >= 1 Then
@@ -482,8 +478,7 @@ L1:
             Else
                 If psItemNote = "" Then
                 Else
-                    vNew = vNote & "." & psItemNote
-                    fgTmp(iCurRow, FGTMP_ItemNote) = vNew
+                    fgTmp(iCurRow, FGTMP_ItemNote) = vNote & "." & psItemNote
                 End If
             End If
         End If
@@ -669,7 +664,7 @@ L1:
         ' The cash-module counters are stored in existing bill columns. Notes paid in go to the
         ' order header, change paid out goes to the check. Anything that reads these columns must
         ' use the same mapping.
-        aoCheck.PrePayAmt = CDec(ACCEPT_BILL)
+        aoCheck.PrePayAmt = ACCEPT_BILL
         aoCheck.DOAmt = ACCEPT_COIN
         aoCheck.RoomAmt = PAY_BILL
         aoCheck.MiscAmt = PAY_COIN
@@ -698,7 +693,7 @@ L1:
             GoTo L1
         End If
         Dim avBK_INV As BKInvoice
-        Dim vTmp1 As String
+        Dim vNextInvNo As String
         If gbPrintInv Then
             avBK_INV = New BKInvoice
             avBK_INV.CheckNo = aoCheck.CheckNo
@@ -718,10 +713,10 @@ L1:
                 Select Case gvInvE
                     Case ""
                     Case "Y"
-                        vTmp1 = GetSetting("BK3", "IP", "NextInvNo", "")
+                        vNextInvNo = GetSetting("BK3", "IP", "NextInvNo", "")
                         ' An empty NextInvNo setting starts ChangeNextInvNo and InvPost.exe and
                         ' tells the customer to wait before continuing.
-                        If vTmp1 = "" Then
+                        If vNextInvNo = "" Then
                             ChangeNextInvNo()
                             StartProg("InvPost.exe", "", 0)
                             pvMsg = "發票號碼用完了, 系統取號中, 請等待20秒後再進行作業"
@@ -740,9 +735,8 @@ L1:
         pvMsg = ""
         Dim KP_PRINTER As String
 
-        Dim vKPPrinter As String
+        Dim vNetMsg As String
         Dim vCheckPrinterIP As String
-        Dim pvTmp1 As String
         Dim vMsg As String
         Dim vPrinter As String
         vPrinter = ""
@@ -751,12 +745,12 @@ L1:
                 vPrinter = GetSetting("AP7", "KP", "BillPrinter", "")
         End Select
 
-        vKPPrinter = ""
-        pvTmp1 = getIni("CheckPrinterIP")
+        vNetMsg = ""
+        vCheckPrinterIP = getIni("CheckPrinterIP")
         ' A kitchen printer that cannot be reached only adds a message. The save still goes ahead.
-        If pvTmp1 <> "" Then
-            If CheckNetPrinter(pvTmp1, vKPPrinter) = False Then
-                WriteLog("CheckPrinterIP: " & vKPPrinter)
+        If vCheckPrinterIP <> "" Then
+            If CheckNetPrinter(vCheckPrinterIP, vNetMsg) = False Then
+                WriteLog("CheckPrinterIP: " & vNetMsg)
                 If pvMsg = "" Then
                     pvMsg = _T("無法連線廚房出單, 請通知櫃台!!", "")
                 Else
@@ -800,7 +794,7 @@ L2:
         Dim aoOrderI As New ORDERI
         Dim pvErrorSave As Boolean
         Dim pvSeqNO_new As Integer
-        Dim iNewOrder As Boolean
+        Dim bNewOrder As Boolean
         pvStatus = False
         pvSeqNO_new = piSeqNo
         ' Customer S11 draws its table sequence from a separate "9100" counter. Everyone else
@@ -837,16 +831,16 @@ L2:
         Else
             aoOrderH.OPDate = psOrderDate
         End If
-        iNewOrder = False
+        bNewOrder = False
         aoOrderH.OrderPID = msTblName & "-" & CStr(pvSeqNO_new)
         aoOrderH.TblSeq = pvSeqNO_new
-        iNewOrder = True
+        bNewOrder = True
         ' pvErrorSave stays True until CommitTrans. Any jump to L0 before the commit rolls back
         ' the header and the items written so far.
         FitsDB.goFC.BeginTrans()
 
         pvErrorSave = True
-        If iNewOrder = True Then
+        If bNewOrder = True Then
             If Not aoOrderH.AddNew(FitsDB.goFC) Then
                 GoTo L0
             End If
@@ -1379,18 +1373,18 @@ L1:
     Private Sub CalcTotal()
         On Error GoTo L1
         Dim i As Integer
-        Dim preTotal, mPrice As Decimal
+        Dim preTotal, vPrice As Decimal
         Dim preSubTotal, preVipDis As Decimal
         preSubTotal = 0
         preVipDis = 0
         preTotal = 0
-        mPrice = 0
+        vPrice = 0
         For i = 1 To fgTmp.Rows - 1
             ' The subtotal sums Amt over every row, negative-price rows included. Tag keeps the
             ' number used for saving and discounts. Text is only the formatted display.
             preTotal = preTotal + ValFS(fgTmp(i, FGTMP_Amt))
-            mPrice = fgTmp(i, FGTMP_Price)
-            If mPrice < 0 Then
+            vPrice = fgTmp(i, FGTMP_Price)
+            If vPrice < 0 Then
                 preVipDis = preVipDis + ValFS(fgTmp(i, FGTMP_Amt))
             Else
                 preSubTotal = preSubTotal + ValFS(fgTmp(i, FGTMP_Amt))
