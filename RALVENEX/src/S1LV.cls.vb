@@ -108,7 +108,7 @@ Public Class S1LV
         Dim lsRemark As String = ""
         Dim lsPrice1 As String = ""
         Dim lsPrice2 As String = ""
-        Dim llQty As Integer = 0
+        Dim liQty As Integer = 0
 
         Dim liBaseItemNo As Integer = -1
         Dim lsImgFile As String = ""
@@ -143,62 +143,62 @@ Public Class S1LV
                                  lsCtrlFlag, Me)
 
 
-            llQty = 0
+            liQty = 0
             Select Case lsRowRemark
                 Case _S1Item.ItemName, "V"
                     ' MM sets start with no quantities. Q1–Q9 and "10"–"50" give that number, and
                     ' QA–QF give 10 to 15. Unlisted types give 1 unless the name ends in "-" or
                     ' the type starts with G. All of these are AutoQty.
                     If _S1Item.ItemType = "MM" Then
-                        llQty = 0
+                        liQty = 0
                     Else
                         Select Case lsItemType
                             Case "-", "", "S3", "Q0", "A1"
-                                llQty = 0
+                                liQty = 0
                             Case "Q1", "Q2", "Q3", "Q4", "Q5", "Q6", "Q7", "Q8", "Q9"
-                                llQty = Val(Right(lsItemType, 1))
+                                liQty = Val(Right(lsItemType, 1))
                                 loOI.AutoQty = True
                             Case "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", _
                                  "21", "22", "23", "24", "25", "26", "27", "28", "29"
                                 loOI.AutoQty = True
-                                llQty = Val(lsItemType)
+                                liQty = Val(lsItemType)
                             Case "30", "31", "32", "33", "34", "35", "36", "37", "38", "39", "40", "41", "42", "43", "44", "45", "46", "47", "48", "49", "50"
                                 loOI.AutoQty = True
-                                llQty = Val(lsItemType)
+                                liQty = Val(lsItemType)
                             Case "QA"
                                 loOI.AutoQty = True
-                                llQty = 10
+                                liQty = 10
                             Case "QB"
                                 loOI.AutoQty = True
-                                llQty = 11
+                                liQty = 11
                             Case "QC"
                                 loOI.AutoQty = True
-                                llQty = 12
+                                liQty = 12
                             Case "QD"
                                 loOI.AutoQty = True
-                                llQty = 13
+                                liQty = 13
                             Case "QE"
                                 loOI.AutoQty = True
-                                llQty = 14
+                                liQty = 14
                             Case "QF"
                                 loOI.AutoQty = True
-                                llQty = 15
+                                liQty = 15
                             Case Else
                                 If RightFS(lsItemName, 1) <> "-" And LeftFS(lsItemType, 1) <> "G" Then
-                                    llQty = 1
+                                    liQty = 1
                                     loOI.AutoQty = True
                                 End If
                         End Select
                     End If
                 Case "F"
-                    llQty = 1                       '"蛋餅的蛋 數量會自動帶1
+                    liQty = 1                       '"蛋餅的蛋 數量會自動帶1
                 Case "X"
-                    llQty = 0
+                    liQty = 0
             End Select
 
-            loOI.Qty = llQty
+            loOI.Qty = liQty
             ' InitQty keeps the amount for one set, so S1Set.Qty can rescale it.
-            loOI.InitQty = llQty
+            loOI.InitQty = liQty
 
             ' An ImgFile starting with "&" holds a color for TranlateColor, with yellow as
             ' fallback. Otherwise the ItemCode letter picks the color.
