@@ -196,7 +196,7 @@ Public Class OrderItem
         ' each copy.
         For i = 1 To liRestQty
             pGrid.AddItem(lsItem)
-            pGrid(pGrid.Rows - 1, 0) = pGrid.Rows - 1 - liSetStart
+            pGrid(pGrid.Rows - 1, fmList.FGTMP_ListNo) = pGrid.Rows - 1 - liSetStart
         Next
     End Sub
 

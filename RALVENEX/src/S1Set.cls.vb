@@ -76,7 +76,7 @@ Public Class S1Set
         goFC.SQL = "SELECT CtrlFlag ,count(*) as RecCnt " & _
                     " From MENUITEM " & _
                     " WHERE ( TypeNo = " & Val(psTypeNo) & _
-                    "       OR TypeNo >= " & Val(AUTOSET_TYPE) & " ) " & _
+                    "       OR TypeNo >= " & AUTOSET_TYPE & " ) " & _
                     "    AND ItemType <> 'S1' " & _
                     "    AND ItemType <> 'SN' " & _
                     "    And ( CtrlFlag like 'LV%' or CtrlFlag = '' )" & _
@@ -217,16 +217,16 @@ Public Class S1Set
         Dim ldUP As Decimal
         Dim ldTotal As Decimal
 
-        ' With OrderS2 the set row is removed. Otherwise column 5 holds the unit price: Qty goes
-        ' to column 3 and price × Qty to column 4.
+        ' With OrderS2 the set row is removed. Otherwise column FGTMP_Price holds the unit
+        ' price: Qty goes to column FGTMP_Qty and price × Qty to column FGTMP_Amt.
         If Me.OrderS2 Then
             pGrid.RemoveItem(pGrid.Rows - 1) '''ctrlflag and QTY
         Else
-            ldUP = ValFS(pGrid(pGrid.Rows - 1, 5)) ''順便去掉加價的錢....qty 先給0
+            ldUP = ValFS(pGrid(pGrid.Rows - 1, fmList.FGTMP_Price)) ''順便去掉加價的錢....qty 先給0
             ldTotal = ldUP * Me.Qty
 
-            pGrid(pGrid.Rows - 1, 3) = Me.Qty
-            pGrid(pGrid.Rows - 1, 4) = ldTotal
+            pGrid(pGrid.Rows - 1, fmList.FGTMP_Qty) = Me.Qty
+            pGrid(pGrid.Rows - 1, fmList.FGTMP_Amt) = ldTotal
         End If
 
         Dim ldMItemAddAmt As Decimal = 0
@@ -270,10 +270,10 @@ Public Class S1Set
 
         If ldMItemAddAmt <> 0 Then
             ' Adds the surcharge to the main row's unit price and recomputes its total from column
-            ' 3. For example, 100 + 20 with quantity 2 gives 240.
-            ldTotal = ValFS(pGrid(liTopRow, 5)) + ldMItemAddAmt
-            pGrid(liTopRow, 5) = ldTotal
-            pGrid(liTopRow, 4) = ldTotal * ValFS(pGrid(liTopRow, 3))        '帶入主品項的加價錢...
+            ' FGTMP_Qty. For example, 100 + 20 with quantity 2 gives 240.
+            ldUP = ValFS(pGrid(liTopRow, fmList.FGTMP_Price)) + ldMItemAddAmt
+            pGrid(liTopRow, fmList.FGTMP_Price) = ldUP
+            pGrid(liTopRow, fmList.FGTMP_Amt) = ldUP * ValFS(pGrid(liTopRow, fmList.FGTMP_Qty))        '帶入主品項的加價錢...
         End If
 
     End Sub
