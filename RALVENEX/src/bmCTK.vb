@@ -201,13 +201,13 @@ ErrorHandler:
         On Error GoTo ErrorHandler
         Dim lsText As String = "", lbFlag As Boolean = False
         Dim loObj As StreamReader
-        Dim lc As String = "C:\CTK\OUT.txt"
-        If bmBase.FileExists(lc) = False Then
+        Dim lcFileOut As String = "C:\CTK\OUT.txt"
+        If bmBase.FileExists(lcFileOut) = False Then
             Exit Function
         End If
 
         Dim lsNewFile As String = "C:\CTK\OUT_2.txt"
-        FileCopy(lc, lsNewFile)
+        FileCopy(lcFileOut, lsNewFile)
 
         lsText = ""
         loObj = New StreamReader(lsNewFile, System.Text.Encoding.Default)
