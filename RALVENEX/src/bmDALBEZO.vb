@@ -68,12 +68,11 @@ Module bmDALBEZO
     ''' </summary>
     Public Sub DALBEZO_ClearTxnData(ByVal piDays As Integer)
         On Error GoTo ErrorHandler
-        Dim iDays As Integer = piDays
         Dim lsDelDate
 
         Dim lsMsg As String, lsSql As String
         ' The cutoff comes from Date.Today, so the time of day never moves it.
-        lsDelDate = DateAdd("d", iDays * -1, Date.Today)
+        lsDelDate = DateAdd("d", piDays * -1, Date.Today)
         lsDelDate = bmBase.FormatFS(lsDelDate, bmBase.gCalendar)
 
         lsSql = "Delete FROM ORDERH"
