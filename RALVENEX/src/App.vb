@@ -30,21 +30,16 @@ Friend Class App
 
             ' Assumes the program file is named after the assembly; FileInfo reads no file yet, so
             ' a missing file gives a default time rather than an error.
-            Dim strPath = Path & "\" & EXEName & ".exe"
-            Dim fInfo = New IO.FileInfo(strPath)
+            Dim fInfo = New IO.FileInfo(Path & "\" & EXEName & ".exe")
             Return Format(fInfo.LastWriteTime, "yyyy-MM-dd HH:mm:ss")
         End Get
     End Property
 
     Public Shared ReadOnly Property PrevInstance() As Boolean
         Get
-            Dim procName As String
-
-            procName = EXEName
-
             ' The list includes this process, so only a count above one means another copy is
             ' running.
-            If 1 < Process.GetProcessesByName(procName).Length Then
+            If 1 < Process.GetProcessesByName(EXEName).Length Then
 
                 Return True
             Else
