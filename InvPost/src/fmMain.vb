@@ -242,10 +242,10 @@ ErrorSave:
         End If
         Dim lsJSON As String
         Dim lsCRLF As String = vbCrLf
-        Dim dv As Integer
+        Dim liTotal As Integer
         Dim lsCarrierID1 As String
         Dim lsCarrierID2 As String
-        Dim liTax As Integer
+        Dim liFreeAmt As Integer
         Dim lsProduct As String
         Dim lsSaleAmount As String
         Dim lsTaxAmount As String
@@ -305,14 +305,14 @@ ErrorSave:
         lsFreeAmount = Trim(lsSplit(13)) '免稅額
 
         lsTaxType = "1" '應稅 '課稅別
-        liTax = ValFS(lsFreeAmount) '免稅額
-        dv = ValFS(lsTotalAmount)
+        liFreeAmt = ValFS(lsFreeAmount) '免稅額
+        liTotal = ValFS(lsTotalAmount)
         ' Replace starting at 1 changes every "-", so yyyy-MM-dd becomes yyyy/MM/dd.
         lsInvoiceDate = Replace(lsInvoiceDate, "-", "/", 1)
         ' Tax type is 1 when there is no tax-free amount, 3 when the tax-free amount equals the
         ' total (300 of 300), and 9 when it is partial (100 of 300).
-        If liTax > 0 Then
-            If liTax = dv Then
+        If liFreeAmt > 0 Then
+            If liFreeAmt = liTotal Then
                 lsTaxType = "3"
             Else
                 lsTaxType = "9"
