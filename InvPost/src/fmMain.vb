@@ -252,7 +252,7 @@ ErrorSave:
         Dim lsTotalAmount As String = ""
         Dim lsRandomNO As String
         Dim lsreggo As String
-        Dim lsPaywat As String
+        Dim lsPayWay As String
         Dim lsXXX As String = ""
         Dim lsInvoiceDate As String
         Dim lsBuyerAddress As String
@@ -299,7 +299,7 @@ ErrorSave:
         lsSaleAmount = Trim(lsSplit(7)) '銷售額
         lsTaxAmount = Trim(lsSplit(8)) '稅額
         lsTotalAmount = Trim(lsSplit(9)) '總計金額
-        lsPaywat = Trim(lsSplit(10)) '付款方式
+        lsPayWay = Trim(lsSplit(10)) '付款方式
         lsCarrierType = Trim(lsSplit(11)) '載具類別
         lsReggoNO = Trim(lsSplit(12)) '品名
         lsFreeAmount = Trim(lsSplit(13)) '免稅額
@@ -335,8 +335,8 @@ ErrorSave:
         If lsNPOBAN <> "" Then
             lsDonateMark = "1"
         End If
-        If lsPaywat = "" Then
-            lsPaywat = "1" '現金
+        If lsPayWay = "" Then
+            lsPayWay = "1" '現金
         End If
         If lsRandomNO = "" Then
             lsRandomNO = "1234"
@@ -458,7 +458,7 @@ ErrorSave:
         lsXML.Append(vbCrLf)
         '< TotalAmount > 100,000,000 </ TotalAmount >
 
-        lsXML.Append(writeLineXML("PayWay", lsPaywat))
+        lsXML.Append(writeLineXML("PayWay", lsPayWay))
         lsXML.Append(vbCrLf)
         '< PayWay > 1 </ PayWay >
 
@@ -616,7 +616,7 @@ ErrorSave:
         Dim lsTaxAmount As String
         Dim lsRandomNO As String
         Dim lsreggo As String
-        Dim lsPaywat As String
+        Dim lsPayWay As String
         Dim lsRem As String
         Dim lsFreeAmount As String
 
@@ -727,7 +727,7 @@ ErrorSave:
         Dim lsTaxAmount As String
         Dim lsRandomNO As String
         Dim lsreggo As String
-        Dim lsPaywat As String
+        Dim lsPayWay As String
         Dim lsTime As String
         Dim lsRem As String
         Dim lsNPOBAN As String
