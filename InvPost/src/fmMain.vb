@@ -267,7 +267,7 @@ ErrorSave:
         Dim lsIOT As String
 
         Dim lsCarrierType As String
-        Dim lsReggoNO As String
+        Dim lsItemName As String
         Dim lsProNO As String
         Dim lsDType As String = ""
         Dim lsProNOTemp As String = ""
@@ -301,7 +301,7 @@ ErrorSave:
         lsTotalAmount = Trim(lsSplit(9)) '總計金額
         lsPayWay = Trim(lsSplit(10)) '付款方式
         lsCarrierType = Trim(lsSplit(11)) '載具類別
-        lsReggoNO = Trim(lsSplit(12)) '品名
+        lsItemName = Trim(lsSplit(12)) '品名
         lsFreeAmount = Trim(lsSplit(13)) '免稅額
 
         lsTaxType = "1" '應稅 '課稅別
@@ -467,8 +467,8 @@ ErrorSave:
         lsXML.Append(vbCrLf)
         '<!-- 明細內容 -->
         '<!-- 明細可複製替換 -->
-        If lsReggoNO = "" Then
-            lsReggoNO = "餐飲費"
+        If lsItemName = "" Then
+            lsItemName = "餐飲費"
         End If
         Dim lsMarkType As String
 
@@ -481,7 +481,7 @@ ErrorSave:
             lsXML.Append(writeLineXML("ProductionCode", "0000"))
             lsXML.Append(vbCrLf)
             '< ProductionCode > 0000 </ ProductionCode >
-            lsXML.Append(writeLineXML("Description", lsReggoNO))
+            lsXML.Append(writeLineXML("Description", lsItemName))
             lsXML.Append(vbCrLf)
             '< Description > 出租套房 1 月租金 </ Description >
             lsXML.Append(writeLineXML("Quantity", "1"))
@@ -507,7 +507,7 @@ ErrorSave:
                 lsProduct = lsArr(i)
                 If lsProduct.Trim = "" Then Continue For
                 lsParts = Split(lsProduct, ":")
-                lsReggoNO = lsParts(0)
+                lsItemName = lsParts(0)
                 Dim lsQuantity As String = lsParts(1) '數量
                 Dim lsPrice As String = lsParts(2) '單價
                 lsMarkType = ""
@@ -524,7 +524,7 @@ ErrorSave:
                 lsXML.Append(writeLineXML("ProductionCode", "0000"))
                 lsXML.Append(vbCrLf)
                 '< ProductionCode > 0000 </ ProductionCode >
-                lsXML.Append(writeLineXML("Description", lsReggoNO))
+                lsXML.Append(writeLineXML("Description", lsItemName))
                 lsXML.Append(vbCrLf)
                 '< Description > 出租套房 1 月租金 </ Description >
                 lsXML.Append(writeLineXML("Quantity", lsQuantity))
@@ -623,7 +623,7 @@ ErrorSave:
         Dim lsIOT As String
 
         Dim lsCarrierType As String
-        Dim lsReggoNO As String
+        Dim lsItemName As String
         Dim lsProNO As String
         Dim lsDType As String
         Dim lsProNOTemp As String
@@ -737,7 +737,7 @@ ErrorSave:
         Dim lsIOT As String
 
         Dim lsCarrierType As String
-        Dim lsReggoNO As String
+        Dim lsItemName As String
         Dim lsProNO As String
         Dim lsDType As String
 
