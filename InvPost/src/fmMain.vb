@@ -516,8 +516,8 @@ ErrorSave:
                 End If
 
                 '計算金額
-                Dim lsIPrice As Decimal = ValFS(lsQuantity) * Val(lsPrice)
-                Dim lsAmount As String = lsIPrice
+                Dim ldAmount As Decimal = ValFS(lsQuantity) * Val(lsPrice)
+                Dim lsAmount As String = ldAmount
                 '輸出明細
                 lsXML.Append("<ProductItem>")
                 lsXML.Append(vbCrLf)
