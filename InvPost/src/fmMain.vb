@@ -30,7 +30,7 @@ Public Class fmMain
         Dim lsAddFile As String
         Dim lsArgs As String
         Dim lsStream As IO.Stream
-        Dim lsTemp As String
+        Dim lsBaseName As String
         Dim lsFiles As IEnumerable(Of String)                '清單      
 
 
@@ -222,8 +222,8 @@ ErrorSave:
         Dim lsMsg As String = ""
         SendInvoice = False
 
-        Dim lsTemp As String = GetFileNameNoExt(GetFileName(psFile))
-        Dim lsParts() As String = Split(lsTemp, "_")
+        Dim lsBaseName As String = GetFileNameNoExt(GetFileName(psFile))
+        Dim lsParts() As String = Split(lsBaseName, "_")
         Dim lsOfficeid As String = "" '發票存入的oid
         Dim lsInvoiceno As String = ""
         If lsParts.Length >= 2 Then
@@ -231,7 +231,7 @@ ErrorSave:
             lsInvoiceno = lsParts(1)
         Else
             lsOfficeid = _officeid
-            lsInvoiceno = lsTemp
+            lsInvoiceno = lsBaseName
         End If
         Dim lsData As String = GetFileText(psFile)
         ' GetFileText returns "" for a missing or unreadable file too; all three cases return
@@ -589,8 +589,8 @@ ErrorSave:
     ''' </summary>
     Private Function SendReturnInv(psFile As String) As Boolean
 
-        Dim lsTemp As String = GetFileNameNoExt(GetFileName(psFile))
-        Dim lsParts() As String = Split(lsTemp, "_")
+        Dim lsBaseName As String = GetFileNameNoExt(GetFileName(psFile))
+        Dim lsParts() As String = Split(lsBaseName, "_")
         Dim lsOfficeid As String = "" '發票存入的oid
         Dim lsInvoiceno As String = ""
         If lsParts.Length >= 2 Then
@@ -598,7 +598,7 @@ ErrorSave:
             lsInvoiceno = lsParts(1)
         Else
             lsOfficeid = _officeid
-            lsInvoiceno = lsTemp
+            lsInvoiceno = lsBaseName
         End If
         Dim lsData As String = GetFileText(psFile)
         Dim lsJSON As String
@@ -755,11 +755,11 @@ ErrorSave:
         Dim lsPrice As String ' 單價 TEXT (至多18位)
         Dim lsXML As New Text.StringBuilder
 
-        Dim lsTemp As String
+        Dim lsBaseName As String
         SendDelInv = False
 
-        lsTemp = GetFileNameNoExt(GetFileName(psFile))
-        Dim lsParts() As String = Split(lsTemp, "_")
+        lsBaseName = GetFileNameNoExt(GetFileName(psFile))
+        Dim lsParts() As String = Split(lsBaseName, "_")
         Dim lsOfficeid As String = "" '發票存入的oid
         Dim lsInvoiceno As String = ""
         If lsParts.Length >= 2 Then
@@ -767,7 +767,7 @@ ErrorSave:
             lsInvoiceno = lsParts(1)
         Else
             lsOfficeid = _officeid
-            lsInvoiceno = lsTemp
+            lsInvoiceno = lsBaseName
         End If
         lsData = GetFileText(psFile)
         If lsData = "" Then
