@@ -27,7 +27,7 @@ Public Class fmMain
         Dim lbDel As Boolean = False '是否有廢單檔
         Dim lsMsg As String = ""
         Dim lsBuf As String, lsPath As String
-        Dim lsAddFile As String
+        Dim lsAddDir As String
         Dim lsArgs As String
         Dim lsStream As IO.Stream
         Dim lsBaseName As String
@@ -144,8 +144,8 @@ Public Class fmMain
             WriteLog(lsMsg)
             End
         End If
-        lsAddFile = AddBackslash(_invDir, "\") & "ADD"
-        lsFiles = IO.Directory.EnumerateFiles(lsAddFile, "*.txt")
+        lsAddDir = AddBackslash(_invDir, "\") & "ADD"
+        lsFiles = IO.Directory.EnumerateFiles(lsAddDir, "*.txt")
         '發票上傳
         For Each lsFile As String In lsFiles
             ' The file is deleted only when SendInvoice returns True; otherwise it stays in ADD
