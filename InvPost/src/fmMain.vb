@@ -718,7 +718,6 @@ ErrorSave:
         Dim lsData As String
         Dim lsMsg As String
         Dim lsDate As String
-        Dim lsBuyerID As String
         Dim lsCarrierID1 As String
         Dim lsCarrierID2 As String
         Dim liTax As Integer
@@ -730,7 +729,7 @@ ErrorSave:
         Dim lsPayWay As String
         Dim lsTime As String
         Dim lsRem As String
-        Dim lsNPOBAN As String
+        Dim lsBuyerID As String
         Dim lsOrderID As String
         Dim lsFreeAmount As String
 
@@ -783,12 +782,12 @@ ErrorSave:
         End If
         Dim lsInvDate As String
         Dim lsVoidDate As String
-        Dim lsTime2 As String
+        Dim lsVoidTime As String
 
         lsInvDate = Trim(lsParts(0)) '發票日期
         lsVoidDate = Trim(lsParts(1)) '作廢日期
-        lsTime2 = Trim(lsParts(2)) 'time
-        lsNPOBAN = Trim(lsParts(3)) ' Buyer_Id 
+        lsVoidTime = Trim(lsParts(2)) 'time
+        lsBuyerID = Trim(lsParts(3)) ' Buyer_Id 
         lsInvDate = Replace(lsInvDate, "-", "/", 1)
         lsVoidDate = Replace(lsVoidDate, "-", "/", 1)
 
@@ -817,7 +816,7 @@ ErrorSave:
         lsXML.Append(writeLineXML("InvoiceDate", lsInvDate))
         lsXML.Append(vbCrLf)
 
-        lsXML.Append(writeLineXML("BuyerId", lsNPOBAN))
+        lsXML.Append(writeLineXML("BuyerId", lsBuyerID))
         lsXML.Append(vbCrLf)
 
         ' 作廢日期, format:YYYY/MM/DD
@@ -827,7 +826,7 @@ ErrorSave:
         '< CancelDate > 2013/07/01 </ CancelDate >
 
         ' time hh:mm:ss
-        lsXML.Append(writeLineXML("CancelTime", lsTime2))
+        lsXML.Append(writeLineXML("CancelTime", lsVoidTime))
         lsXML.Append(vbCrLf)
         '< CancelTime > 11:59:59 </ CancelTime >
 
