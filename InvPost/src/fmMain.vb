@@ -914,23 +914,21 @@ ErrorSave:
     Private Function GetTag(psXMLData As String, psTag As String) As String
         On Error GoTo ErrorSave
         GetTag = ""
-        Dim lsT1 As String
+        Dim lsStart As String
         Dim lsT2 As String
 
         ' This expects the form <Tag>value</Tag> and takes the first match of the name anywhere in
-        ' the text. For "<QRCode>AB</QRCode>": liT1 = 2, liT2 = 12, start = 2 + 6 + 1 = 9, length
+        ' the text. For "<QRCode>AB</QRCode>": liOpenPos = 2, liClosePos = 12, start = 2 + 6 + 1 = 9, length
         ' = 12 - 9 - 1 = 2, giving "AB". A missing tag, or a closing tag found before the opening
         ' one, returns "".
-        Dim liT1 As Integer = InStr(1, psXMLData, psTag)
-        Dim liT2 As Integer = InStr(1, psXMLData, "/" & psTag)
-        Dim lsResult As String
-        If liT1 < 1 OrElse liT1 > liT2 Then
+        Dim liOpenPos As Integer = InStr(1, psXMLData, psTag)
+        Dim liClosePos As Integer = InStr(1, psXMLData, "/" & psTag)
+        If liOpenPos < 1 OrElse liOpenPos > liClosePos Then
             GoTo now
         End If
 
-        lsT1 = liT1 + Len(psTag) + 1
-        lsResult = Mid(psXMLData, lsT1, liT2 - lsT1 - 1)
-        GetTag = lsResult
+        lsStart = liOpenPos + Len(psTag) + 1
+        GetTag = Mid(psXMLData, lsStart, liClosePos - lsStart - 1)
 
 now:
         On Error Resume Next
