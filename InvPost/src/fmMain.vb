@@ -1014,18 +1014,18 @@ ErrorSave:
         ' "AB00000001,AB00000050,<applyNo>,109,<term>". Fewer than three parts raises an error
         ' handled by ErrorSave.
         lsArray = Split(lsApply, ";")
-        Dim lsPrex As String
-        Dim lsNo1 As String
-        Dim lsNo2 As String
+        Dim lsPrefix As String
+        Dim lsFirstNo As String
+        Dim lsLastNo As String
         Dim lsInvFile As String
         Dim lsAgrStr As String
-        Dim lsStr As String
-        lsPrex = lsArray(0)
-        lsNo1 = lsPrex & lsArray(1)
-        lsNo2 = lsPrex & lsArray(2)
-        lsStr = lsNo1 & "," & lsNo2 & "," & lsApplyNO & "," & psYear & "," & psTerm
-        SaveSetting("BK3", "IP", "NextBatch", lsStr)
-        WriteText(lsStr, psFile, Nothing)
+        Dim lsBatch As String
+        lsPrefix = lsArray(0)
+        lsFirstNo = lsPrefix & lsArray(1)
+        lsLastNo = lsPrefix & lsArray(2)
+        lsBatch = lsFirstNo & "," & lsLastNo & "," & lsApplyNO & "," & psYear & "," & psTerm
+        SaveSetting("BK3", "IP", "NextBatch", lsBatch)
+        WriteText(lsBatch, psFile, Nothing)
         GetInvNo = True
 
 now:
