@@ -1040,11 +1040,11 @@ ErrorSave:
     ''' <summary>
     ''' Codes are matched case-insensitively. A True result makes the caller delete the source file,
     ''' so codes meaning the work is already done or can no longer be done (S2, C3, C4, C5, V3, V5)
-    ''' return True and the file is not resent. With pbVoidElse True, an unlisted reply counts as
+    ''' return True and the file is not resent. With pbElseIsOK True, an unlisted reply counts as
     ''' success; the store query and number requests rely on this because their normal reply is
     ''' data, not a code.
     ''' </summary>
-    Private Function CheckReturnCode(psMsg As String, Optional psInvNo As String = "", Optional pbVoidElse As Boolean = False) As Boolean
+    Private Function CheckReturnCode(psMsg As String, Optional psInvNo As String = "", Optional pbElseIsOK As Boolean = False) As Boolean
         Dim lsError As String = ""
         Select Case psMsg.ToLower
             ' End terminates the process here, so no caller ever receives this result.
@@ -1158,7 +1158,7 @@ ErrorSave:
                 WriteLog(lsError, _errFile)
                 Return True
             Case Else
-                If pbVoidElse = False Then
+                If pbElseIsOK = False Then
                     lsError = "資料格式錯誤,發票號碼/上傳參數:" & psInvNo & " 代碼" & psMsg
 
                     WriteLog(lsError, gLOGFile)
