@@ -25,12 +25,10 @@ Class App
   '程式更新日期
   Public Shared ReadOnly Property UpdateDate() As String
     Get
-      Dim ExeFile As String
       Dim f As FileInfo
       ' Assumes the executable in the startup folder is named after the assembly; if the file has
       ' been renamed, no real update time is returned.
-      ExeFile = Path & "\" & EXEName & ".exe"
-      f = New FileInfo(ExeFile)
+      f = New FileInfo(Path & "\" & EXEName & ".exe")
       UpdateDate = Format(f.LastWriteTime, "yyyy-MM-dd HH:mm:ss")
     End Get
   End Property
@@ -38,10 +36,8 @@ Class App
   Public Shared ReadOnly Property PrevInstance() As Boolean
     Get
       Dim myProcesses() As Process
-      Dim AppName As String
 
-      AppName = EXEName
-      myProcesses = Diagnostics.Process.GetProcessesByName(AppName)
+      myProcesses = Diagnostics.Process.GetProcessesByName(EXEName)
       ' The list includes this process itself, so a count above one means another process with the
       ' same name is running.
       If myProcesses.Length > 1 Then
