@@ -27,10 +27,10 @@ Public Class fmMain
         Dim lbDel As Boolean = False '是否有廢單檔
         Dim lsMsg As String = ""
         Dim lsBuf As String, lsPath As String
-        Dim lsAddFile As String
+        Dim lsAddDir As String
         Dim lsArgs As String
         Dim lsStream As IO.Stream
-        Dim lsTemp As String
+        Dim lsBaseName As String
         Dim lsFiles As IEnumerable(Of String)                '清單      
 
 
@@ -144,8 +144,8 @@ Public Class fmMain
             WriteLog(lsMsg)
             End
         End If
-        lsAddFile = AddBackslash(_invDir, "\") & "ADD"
-        lsFiles = IO.Directory.EnumerateFiles(lsAddFile, "*.txt")
+        lsAddDir = AddBackslash(_invDir, "\") & "ADD"
+        lsFiles = IO.Directory.EnumerateFiles(lsAddDir, "*.txt")
         '發票上傳
         For Each lsFile As String In lsFiles
             ' The file is deleted only when SendInvoice returns True; otherwise it stays in ADD
@@ -222,8 +222,8 @@ ErrorSave:
         Dim lsMsg As String = ""
         SendInvoice = False
 
-        Dim lsTemp As String = GetFileNameNoExt(GetFileName(psFile))
-        Dim lsParts() As String = Split(lsTemp, "_")
+        Dim lsBaseName As String = GetFileNameNoExt(GetFileName(psFile))
+        Dim lsParts() As String = Split(lsBaseName, "_")
         Dim lsOfficeid As String = "" '發票存入的oid
         Dim lsInvoiceno As String = ""
         If lsParts.Length >= 2 Then
@@ -231,7 +231,7 @@ ErrorSave:
             lsInvoiceno = lsParts(1)
         Else
             lsOfficeid = _officeid
-            lsInvoiceno = lsTemp
+            lsInvoiceno = lsBaseName
         End If
         Dim lsData As String = GetFileText(psFile)
         ' GetFileText returns "" for a missing or unreadable file too; all three cases return
@@ -242,17 +242,17 @@ ErrorSave:
         End If
         Dim lsJSON As String
         Dim lsCRLF As String = vbCrLf
-        Dim dv As Integer
+        Dim liTotal As Integer
         Dim lsCarrierID1 As String
         Dim lsCarrierID2 As String
-        Dim liTax As Integer
+        Dim liFreeAmt As Integer
         Dim lsProduct As String
         Dim lsSaleAmount As String
         Dim lsTaxAmount As String
         Dim lsTotalAmount As String = ""
         Dim lsRandomNO As String
         Dim lsreggo As String
-        Dim lsPaywat As String
+        Dim lsPayWay As String
         Dim lsXXX As String = ""
         Dim lsInvoiceDate As String
         Dim lsBuyerAddress As String
@@ -267,7 +267,7 @@ ErrorSave:
         Dim lsIOT As String
 
         Dim lsCarrierType As String
-        Dim lsReggoNO As String
+        Dim lsItemName As String
         Dim lsProNO As String
         Dim lsDType As String = ""
         Dim lsProNOTemp As String = ""
@@ -299,20 +299,20 @@ ErrorSave:
         lsSaleAmount = Trim(lsSplit(7)) '銷售額
         lsTaxAmount = Trim(lsSplit(8)) '稅額
         lsTotalAmount = Trim(lsSplit(9)) '總計金額
-        lsPaywat = Trim(lsSplit(10)) '付款方式
+        lsPayWay = Trim(lsSplit(10)) '付款方式
         lsCarrierType = Trim(lsSplit(11)) '載具類別
-        lsReggoNO = Trim(lsSplit(12)) '品名
+        lsItemName = Trim(lsSplit(12)) '品名
         lsFreeAmount = Trim(lsSplit(13)) '免稅額
 
         lsTaxType = "1" '應稅 '課稅別
-        liTax = ValFS(lsFreeAmount) '免稅額
-        dv = ValFS(lsTotalAmount)
+        liFreeAmt = ValFS(lsFreeAmount) '免稅額
+        liTotal = ValFS(lsTotalAmount)
         ' Replace starting at 1 changes every "-", so yyyy-MM-dd becomes yyyy/MM/dd.
         lsInvoiceDate = Replace(lsInvoiceDate, "-", "/", 1)
         ' Tax type is 1 when there is no tax-free amount, 3 when the tax-free amount equals the
         ' total (300 of 300), and 9 when it is partial (100 of 300).
-        If liTax > 0 Then
-            If liTax = dv Then
+        If liFreeAmt > 0 Then
+            If liFreeAmt = liTotal Then
                 lsTaxType = "3"
             Else
                 lsTaxType = "9"
@@ -335,8 +335,8 @@ ErrorSave:
         If lsNPOBAN <> "" Then
             lsDonateMark = "1"
         End If
-        If lsPaywat = "" Then
-            lsPaywat = "1" '現金
+        If lsPayWay = "" Then
+            lsPayWay = "1" '現金
         End If
         If lsRandomNO = "" Then
             lsRandomNO = "1234"
@@ -458,7 +458,7 @@ ErrorSave:
         lsXML.Append(vbCrLf)
         '< TotalAmount > 100,000,000 </ TotalAmount >
 
-        lsXML.Append(writeLineXML("PayWay", lsPaywat))
+        lsXML.Append(writeLineXML("PayWay", lsPayWay))
         lsXML.Append(vbCrLf)
         '< PayWay > 1 </ PayWay >
 
@@ -467,8 +467,8 @@ ErrorSave:
         lsXML.Append(vbCrLf)
         '<!-- 明細內容 -->
         '<!-- 明細可複製替換 -->
-        If lsReggoNO = "" Then
-            lsReggoNO = "餐飲費"
+        If lsItemName = "" Then
+            lsItemName = "餐飲費"
         End If
         Dim lsMarkType As String
 
@@ -481,7 +481,7 @@ ErrorSave:
             lsXML.Append(writeLineXML("ProductionCode", "0000"))
             lsXML.Append(vbCrLf)
             '< ProductionCode > 0000 </ ProductionCode >
-            lsXML.Append(writeLineXML("Description", lsReggoNO))
+            lsXML.Append(writeLineXML("Description", lsItemName))
             lsXML.Append(vbCrLf)
             '< Description > 出租套房 1 月租金 </ Description >
             lsXML.Append(writeLineXML("Quantity", "1"))
@@ -507,7 +507,7 @@ ErrorSave:
                 lsProduct = lsArr(i)
                 If lsProduct.Trim = "" Then Continue For
                 lsParts = Split(lsProduct, ":")
-                lsReggoNO = lsParts(0)
+                lsItemName = lsParts(0)
                 Dim lsQuantity As String = lsParts(1) '數量
                 Dim lsPrice As String = lsParts(2) '單價
                 lsMarkType = ""
@@ -516,15 +516,15 @@ ErrorSave:
                 End If
 
                 '計算金額
-                Dim lsIPrice As Decimal = ValFS(lsQuantity) * Val(lsPrice)
-                Dim lsAmount As String = lsIPrice
+                Dim ldAmount As Decimal = ValFS(lsQuantity) * Val(lsPrice)
+                Dim lsAmount As String = ldAmount
                 '輸出明細
                 lsXML.Append("<ProductItem>")
                 lsXML.Append(vbCrLf)
                 lsXML.Append(writeLineXML("ProductionCode", "0000"))
                 lsXML.Append(vbCrLf)
                 '< ProductionCode > 0000 </ ProductionCode >
-                lsXML.Append(writeLineXML("Description", lsReggoNO))
+                lsXML.Append(writeLineXML("Description", lsItemName))
                 lsXML.Append(vbCrLf)
                 '< Description > 出租套房 1 月租金 </ Description >
                 lsXML.Append(writeLineXML("Quantity", lsQuantity))
@@ -589,8 +589,8 @@ ErrorSave:
     ''' </summary>
     Private Function SendReturnInv(psFile As String) As Boolean
 
-        Dim lsTemp As String = GetFileNameNoExt(GetFileName(psFile))
-        Dim lsParts() As String = Split(lsTemp, "_")
+        Dim lsBaseName As String = GetFileNameNoExt(GetFileName(psFile))
+        Dim lsParts() As String = Split(lsBaseName, "_")
         Dim lsOfficeid As String = "" '發票存入的oid
         Dim lsInvoiceno As String = ""
         If lsParts.Length >= 2 Then
@@ -598,7 +598,7 @@ ErrorSave:
             lsInvoiceno = lsParts(1)
         Else
             lsOfficeid = _officeid
-            lsInvoiceno = lsTemp
+            lsInvoiceno = lsBaseName
         End If
         Dim lsData As String = GetFileText(psFile)
         Dim lsJSON As String
@@ -616,14 +616,14 @@ ErrorSave:
         Dim lsTaxAmount As String
         Dim lsRandomNO As String
         Dim lsreggo As String
-        Dim lsPaywat As String
+        Dim lsPayWay As String
         Dim lsRem As String
         Dim lsFreeAmount As String
 
         Dim lsIOT As String
 
         Dim lsCarrierType As String
-        Dim lsReggoNO As String
+        Dim lsItemName As String
         Dim lsProNO As String
         Dim lsDType As String
         Dim lsProNOTemp As String
@@ -718,7 +718,6 @@ ErrorSave:
         Dim lsData As String
         Dim lsMsg As String
         Dim lsDate As String
-        Dim lsBuyerID As String
         Dim lsCarrierID1 As String
         Dim lsCarrierID2 As String
         Dim liTax As Integer
@@ -727,17 +726,17 @@ ErrorSave:
         Dim lsTaxAmount As String
         Dim lsRandomNO As String
         Dim lsreggo As String
-        Dim lsPaywat As String
+        Dim lsPayWay As String
         Dim lsTime As String
         Dim lsRem As String
-        Dim lsNPOBAN As String
+        Dim lsBuyerID As String
         Dim lsOrderID As String
         Dim lsFreeAmount As String
 
         Dim lsIOT As String
 
         Dim lsCarrierType As String
-        Dim lsReggoNO As String
+        Dim lsItemName As String
         Dim lsProNO As String
         Dim lsDType As String
 
@@ -755,11 +754,11 @@ ErrorSave:
         Dim lsPrice As String ' 單價 TEXT (至多18位)
         Dim lsXML As New Text.StringBuilder
 
-        Dim lsTemp As String
+        Dim lsBaseName As String
         SendDelInv = False
 
-        lsTemp = GetFileNameNoExt(GetFileName(psFile))
-        Dim lsParts() As String = Split(lsTemp, "_")
+        lsBaseName = GetFileNameNoExt(GetFileName(psFile))
+        Dim lsParts() As String = Split(lsBaseName, "_")
         Dim lsOfficeid As String = "" '發票存入的oid
         Dim lsInvoiceno As String = ""
         If lsParts.Length >= 2 Then
@@ -767,7 +766,7 @@ ErrorSave:
             lsInvoiceno = lsParts(1)
         Else
             lsOfficeid = _officeid
-            lsInvoiceno = lsTemp
+            lsInvoiceno = lsBaseName
         End If
         lsData = GetFileText(psFile)
         If lsData = "" Then
@@ -783,12 +782,12 @@ ErrorSave:
         End If
         Dim lsInvDate As String
         Dim lsVoidDate As String
-        Dim lsTime2 As String
+        Dim lsVoidTime As String
 
         lsInvDate = Trim(lsParts(0)) '發票日期
         lsVoidDate = Trim(lsParts(1)) '作廢日期
-        lsTime2 = Trim(lsParts(2)) 'time
-        lsNPOBAN = Trim(lsParts(3)) ' Buyer_Id 
+        lsVoidTime = Trim(lsParts(2)) 'time
+        lsBuyerID = Trim(lsParts(3)) ' Buyer_Id 
         lsInvDate = Replace(lsInvDate, "-", "/", 1)
         lsVoidDate = Replace(lsVoidDate, "-", "/", 1)
 
@@ -817,7 +816,7 @@ ErrorSave:
         lsXML.Append(writeLineXML("InvoiceDate", lsInvDate))
         lsXML.Append(vbCrLf)
 
-        lsXML.Append(writeLineXML("BuyerId", lsNPOBAN))
+        lsXML.Append(writeLineXML("BuyerId", lsBuyerID))
         lsXML.Append(vbCrLf)
 
         ' 作廢日期, format:YYYY/MM/DD
@@ -827,7 +826,7 @@ ErrorSave:
         '< CancelDate > 2013/07/01 </ CancelDate >
 
         ' time hh:mm:ss
-        lsXML.Append(writeLineXML("CancelTime", lsTime2))
+        lsXML.Append(writeLineXML("CancelTime", lsVoidTime))
         lsXML.Append(vbCrLf)
         '< CancelTime > 11:59:59 </ CancelTime >
 
@@ -915,23 +914,21 @@ ErrorSave:
     Private Function GetTag(psXMLData As String, psTag As String) As String
         On Error GoTo ErrorSave
         GetTag = ""
-        Dim lsT1 As String
+        Dim lsStart As String
         Dim lsT2 As String
 
         ' This expects the form <Tag>value</Tag> and takes the first match of the name anywhere in
-        ' the text. For "<QRCode>AB</QRCode>": liT1 = 2, liT2 = 12, start = 2 + 6 + 1 = 9, length
+        ' the text. For "<QRCode>AB</QRCode>": liOpenPos = 2, liClosePos = 12, start = 2 + 6 + 1 = 9, length
         ' = 12 - 9 - 1 = 2, giving "AB". A missing tag, or a closing tag found before the opening
         ' one, returns "".
-        Dim liT1 As Integer = InStr(1, psXMLData, psTag)
-        Dim liT2 As Integer = InStr(1, psXMLData, "/" & psTag)
-        Dim lsResult As String
-        If liT1 < 1 OrElse liT1 > liT2 Then
+        Dim liOpenPos As Integer = InStr(1, psXMLData, psTag)
+        Dim liClosePos As Integer = InStr(1, psXMLData, "/" & psTag)
+        If liOpenPos < 1 OrElse liOpenPos > liClosePos Then
             GoTo now
         End If
 
-        lsT1 = liT1 + Len(psTag) + 1
-        lsResult = Mid(psXMLData, lsT1, liT2 - lsT1 - 1)
-        GetTag = lsResult
+        lsStart = liOpenPos + Len(psTag) + 1
+        GetTag = Mid(psXMLData, lsStart, liClosePos - lsStart - 1)
 
 now:
         On Error Resume Next
@@ -1017,18 +1014,18 @@ ErrorSave:
         ' "AB00000001,AB00000050,<applyNo>,109,<term>". Fewer than three parts raises an error
         ' handled by ErrorSave.
         lsArray = Split(lsApply, ";")
-        Dim lsPrex As String
-        Dim lsNo1 As String
-        Dim lsNo2 As String
+        Dim lsPrefix As String
+        Dim lsFirstNo As String
+        Dim lsLastNo As String
         Dim lsInvFile As String
         Dim lsAgrStr As String
-        Dim lsStr As String
-        lsPrex = lsArray(0)
-        lsNo1 = lsPrex & lsArray(1)
-        lsNo2 = lsPrex & lsArray(2)
-        lsStr = lsNo1 & "," & lsNo2 & "," & lsApplyNO & "," & psYear & "," & psTerm
-        SaveSetting("BK3", "IP", "NextBatch", lsStr)
-        WriteText(lsStr, psFile, Nothing)
+        Dim lsBatch As String
+        lsPrefix = lsArray(0)
+        lsFirstNo = lsPrefix & lsArray(1)
+        lsLastNo = lsPrefix & lsArray(2)
+        lsBatch = lsFirstNo & "," & lsLastNo & "," & lsApplyNO & "," & psYear & "," & psTerm
+        SaveSetting("BK3", "IP", "NextBatch", lsBatch)
+        WriteText(lsBatch, psFile, Nothing)
         GetInvNo = True
 
 now:
@@ -1043,11 +1040,11 @@ ErrorSave:
     ''' <summary>
     ''' Codes are matched case-insensitively. A True result makes the caller delete the source file,
     ''' so codes meaning the work is already done or can no longer be done (S2, C3, C4, C5, V3, V5)
-    ''' return True and the file is not resent. With pbVoidElse True, an unlisted reply counts as
+    ''' return True and the file is not resent. With pbElseIsOK True, an unlisted reply counts as
     ''' success; the store query and number requests rely on this because their normal reply is
     ''' data, not a code.
     ''' </summary>
-    Private Function CheckReturnCode(psMsg As String, Optional psInvNo As String = "", Optional pbVoidElse As Boolean = False) As Boolean
+    Private Function CheckReturnCode(psMsg As String, Optional psInvNo As String = "", Optional pbElseIsOK As Boolean = False) As Boolean
         Dim lsError As String = ""
         Select Case psMsg.ToLower
             ' End terminates the process here, so no caller ever receives this result.
@@ -1161,7 +1158,7 @@ ErrorSave:
                 WriteLog(lsError, _errFile)
                 Return True
             Case Else
-                If pbVoidElse = False Then
+                If pbElseIsOK = False Then
                     lsError = "資料格式錯誤,發票號碼/上傳參數:" & psInvNo & " 代碼" & psMsg
 
                     WriteLog(lsError, gLOGFile)
