@@ -21,7 +21,7 @@ Public Class frmL90
         Me.Hide()
     End Sub
 
-    Private Sub frmTM88II_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmL90_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         On Error GoTo Form_Load_Err
         initForm()
         Exit Sub
@@ -32,15 +32,15 @@ Form_Load_Err:
         '//傳入視窗輸出
         On Error GoTo PROC_ERR
         Dim xi As Integer, iCount As Integer
-        Dim LabelTitle, ItemCommand
-        Dim mvCheckNo, mvOrderBy, mvPriceCap
+        Dim LabelTitle, ItemNote
+        Dim vItemText, vLine, vCapSuffix
         ' Stays False unless every label is drawn. Errors go to ErrorProc and return False.
         WINP35 = False
         ' A price cap is joined to the item name with a dash. For example, "Tea" and "L" give
         ' "Tea-L", and an empty cap gives just "Tea".
-        mvPriceCap = "" : If pvPriceCap = "" Then mvPriceCap = "" Else mvPriceCap = "-" & pvPriceCap
-        mvCheckNo = pvItemName & mvPriceCap
-        vsp.TextAlign = CType(6, VSPrinter8Lib.TextAlignSettings)
+        vCapSuffix = "" : If pvPriceCap = "" Then vCapSuffix = "" Else vCapSuffix = "-" & pvPriceCap
+        vItemText = pvItemName & vCapSuffix
+        vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
         iCount = CInt(pvCount)
         For xi = 1 To iCount
             ' Only the first label of the whole job skips NewPage. pvPrintCount carries on the
@@ -50,41 +50,41 @@ Form_Load_Err:
             ' This is the running label number over the job total. For example, xi=2,
             ' pvPrintCount=3 and pvTotalCount=8 gives "5/8".
             LabelTitle = CStr(xi + pvPrintCount) & "/" & pvTotalCount
-            mvOrderBy = pvTblName & " " & Format(Now, "HHmm") & "-"
+            vLine = pvTblName & " " & Format(Now, "HHmm") & "-"
             ' An empty check number leaves the header ending in "-" with no count shown.
             If pvCheckNo = "" Then
-                mvOrderBy = mvOrderBy + pvCheckNo
+                vLine = vLine + pvCheckNo
             Else
-                mvOrderBy = mvOrderBy + pvCheckNo & " " & _T("數", "") & "." & LabelTitle
+                vLine = vLine + pvCheckNo & " " & _T("數", "") & "." & LabelTitle
             End If
             vsp.FontSize = 7
-            vsp.CtlText = mvOrderBy & vbCrLf
+            vsp.CtlText = vLine & vbCrLf
             vsp.DrawLine(vsp.CurrentX, vsp.CurrentY, vsp.CurrentX + 1600, vsp.CurrentY)
             vsp.CurrentY = vsp.CurrentY + 50
             ' The take-out marker is removed from the note, and then one leading "/" left behind
             ' is dropped.
-            ItemCommand = Replace(pvItemNote, _T("外帶", ""), "")
-            If LeftFS(CStr(ItemCommand), 1) = "/" Then ItemCommand = Mid(CStr(ItemCommand), 2)
-            If ItemCommand = "" Then mvOrderBy = mvCheckNo Else mvOrderBy = mvCheckNo & " [" & ItemCommand & "]"
-            mvOrderBy = mvOrderBy & " $" & pvPrice
+            ItemNote = Replace(pvItemNote, _T("外帶", ""), "")
+            If LeftFS(CStr(ItemNote), 1) = "/" Then ItemNote = Mid(CStr(ItemNote), 2)
+            If ItemNote = "" Then vLine = vItemText Else vLine = vItemText & " [" & ItemNote & "]"
+            vLine = vLine & " $" & pvPrice
             ' Text longer than 22 characters drops to size 10 so it fits the label. Shorter text
             ' uses the configured size, which is 12 by default.
-            If Len(mvOrderBy) > 22 Then vsp.FontSize = 10 Else vsp.FontSize = mvKPLabelFontSize
-            vsp.Paragraph = mvOrderBy
+            If Len(vLine) > 22 Then vsp.FontSize = 10 Else vsp.FontSize = mvKPLabelFontSize
+            vsp.Paragraph = vLine
             ' The footer goes at a fixed 1100 twips whatever the height of the text above it.
             vsp.CurrentY = 1100
-            vsp.CurrentX = 0 : vsp.FontSize = 10 : vsp.TextAlign = CType(6, VSPrinter8Lib.TextAlignSettings)
+            vsp.CurrentX = 0 : vsp.FontSize = 10 : vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
             ' Footer priority is seat and sequence when PrintLabelAddSeq is "Y", then the table
             ' name alone, then SlipRemark1.
             If mvPrintLabelAddSeq = "Y" Then
-                mvOrderBy = "[" & pvTblName & "] " & pvCheckNo
-                vsp.CtlText = CStr(mvOrderBy)
+                vLine = "[" & pvTblName & "] " & pvCheckNo
+                vsp.CtlText = CStr(vLine)
             ElseIf mvSlipRemark1 = "" Then
-                mvOrderBy = "[" & pvTblName & "]"
-                vsp.CtlText = CStr(mvOrderBy)
+                vLine = "[" & pvTblName & "]"
+                vsp.CtlText = CStr(vLine)
             Else
-                mvOrderBy = mvSlipRemark1
-                vsp.CtlText = CStr(mvOrderBy)
+                vLine = mvSlipRemark1
+                vsp.CtlText = CStr(vLine)
             End If
         Next
         WINP35 = True
@@ -97,55 +97,55 @@ PROC_ERR:
         '//傳入視窗輸出
         On Error GoTo PROC_ERR
         Dim xi As Integer
-        Dim LabelTitle, ItemCommand, mvCheckNo, mvOrderBy, mvPriceCap
+        Dim LabelTitle, ItemNote, vItemText, vLine, vCapSuffix
         WINP40 = False
-        mvPriceCap = "" : If pvPriceCap = "" Then mvPriceCap = "" Else mvPriceCap = "-" & pvPriceCap
-        mvCheckNo = pvItemName & mvPriceCap
+        vCapSuffix = "" : If pvPriceCap = "" Then vCapSuffix = "" Else vCapSuffix = "-" & pvPriceCap
+        vItemText = pvItemName & vCapSuffix
         vsp.FontName = _T("新細明體", "")
         For xi = 1 To CInt(pvCount)
-            vsp.TextAlign = CType(6, VSPrinter8Lib.TextAlignSettings)
+            vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
             If (xi + pvPrintCount) > 1 Then vsp.NewPage()
             vsp.CurrentY = 50 : vsp.CurrentX = 0 : vsp.FontBold = False
             DoEvents()
             LabelTitle = CStr(xi + pvPrintCount) & "/" & pvTotalCount
-            mvOrderBy = pvTblName & " " & Format(Now, " HH:mm") & "-"
+            vLine = pvTblName & " " & Format(Now, " HH:mm") & "-"
             If pvCheckNo = "" Then
-                mvOrderBy = mvOrderBy + pvCheckNo
+                vLine = vLine + pvCheckNo
             Else
-                mvOrderBy = mvOrderBy + pvCheckNo + " " & _T("數", "") & LabelTitle
+                vLine = vLine + pvCheckNo + " " & _T("數", "") & LabelTitle
             End If
             vsp.FontSize = 7
-            vsp.CtlText = mvOrderBy & vbCrLf
+            vsp.CtlText = vLine & vbCrLf
             vsp.DrawLine(vsp.CurrentX, vsp.CurrentY, vsp.CurrentX + 2050, vsp.CurrentY)
             vsp.CurrentY = vsp.CurrentY + 50
 
-            ItemCommand = Replace(pvItemNote, _T("外帶", ""), "")
-            If LeftFS(CStr(ItemCommand), 1) = "/" Then ItemCommand = Mid(CStr(ItemCommand), 2)
-            mvOrderBy = mvCheckNo
+            ItemNote = Replace(pvItemNote, _T("外帶", ""), "")
+            If LeftFS(CStr(ItemNote), 1) = "/" Then ItemNote = Mid(CStr(ItemNote), 2)
+            vLine = vItemText
             vsp.CurrentX = 50
             vsp.FontSize = mvKPLabelFontSize
-            vsp.CtlText = mvOrderBy & vbCrLf
-            vsp.TextAlign = CType(6, VSPrinter8Lib.TextAlignSettings)
+            vsp.CtlText = vLine & vbCrLf
+            vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
             Dim myTop
             myTop = vsp.CurrentY
             vsp.CurrentY = 567
             vsp.FontSize = 10
-            vsp.TableBorder = CType(0, VSPrinter8Lib.TableBorderSettings)
-            mvOrderBy = ItemCommand & "|" & "$" & pvPrice & ";"
+            vsp.TableBorder = VSPrinter8Lib.TableBorderSettings.tbNone
+            vLine = ItemNote & "|" & "$" & pvPrice & ";"
             ' The columns are a left-aligned note of 1500 twips and a right-aligned price of 550.
             ' Together they make 2050, the length of the rule above.
-            vsp.AddTable("<1500|>550;", "", CStr(mvOrderBy), "", "", False)
+            vsp.AddTable("<1500|>550;", "", CStr(vLine), "", "", False)
             vsp.CurrentY = 1100
-            vsp.CurrentX = 0 : vsp.FontSize = 11 : vsp.TextAlign = CType(6, VSPrinter8Lib.TextAlignSettings)
+            vsp.CurrentX = 0 : vsp.FontSize = 11 : vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
             If mvPrintLabelAddSeq = "Y" Then
-                mvOrderBy = "[" & pvTblName & "] " & pvCheckNo
-                vsp.CtlText = CStr(mvOrderBy)
+                vLine = "[" & pvTblName & "] " & pvCheckNo
+                vsp.CtlText = CStr(vLine)
             ElseIf mvSlipRemark1 = "" Then
-                mvOrderBy = "[" & pvTblName & "]"
-                vsp.CtlText = CStr(mvOrderBy)
+                vLine = "[" & pvTblName & "]"
+                vsp.CtlText = CStr(vLine)
             Else
-                mvOrderBy = mvSlipRemark1
-                vsp.CtlText = CStr(mvOrderBy)
+                vLine = mvSlipRemark1
+                vsp.CtlText = CStr(vLine)
             End If
         Next
         WINP40 = True
@@ -172,7 +172,7 @@ PROC_ERR:
     Sub initForm()
         On Error GoTo PROC_ERR
         Dim mPrintLabelFontSize As String, XLT
-        initCaption(CType(Me, Control))
+        initCaption(Me)
         mPrintLabelFontSize = "" : mvYLT = 100 : mvWidth = 3680 : mvHeight = 8000
         XLT = GetSetting("AP7", "TM", "TMXLT", "")
         If XLT = "" Then XLT = 90
@@ -181,7 +181,7 @@ PROC_ERR:
         If mvXLT < 0 Or mvXLT > 300 Then mvXLT = 90
         With vsp
             .PhysicalPage = False
-            .Orientation = 0
+            .Orientation = VSPrinter8Lib.OrientationSettings.orPortrait
             .TableBorder = CType(10, VSPrinter8Lib.TableBorderSettings)
             .MarginLeft = mvXLT
             .FontName = "Arial"
