@@ -25,9 +25,9 @@ Partial Public Class frmTM88
 
         PrintKPortRed = False
 
-        Dim vRNo, mPriceCap, vItemType, vTime, vRemarkX, vTblName As Object
-        Dim vListNo, vItemName, vItemColor, vRemark, vQty, vQtyX As Object
-        Dim vOrderPID, vPrice, vItemCode, vRNoList, vTypeNo, vPriceSp, vDelMark, vUserID As Object
+        Dim vRNo, vAmt, vNextItemType, vTime, vRemarkX, vTblName As Object
+        Dim vListNo, vItemName, vItemType, vRemark, vQty, vQtyX As Object
+        Dim vOrderPID, vPrice, vItemCode, vTblLabel, vTypeNo, vPriceCap, vDelMark, vUserID As Object
         Dim sCmdX, vLine, MarkX, vTitleExKPName As Object
         Dim vTitle As String
         Dim vRSX As FitsRS
@@ -40,20 +40,20 @@ Partial Public Class frmTM88
         vTblName = pRST("TblName") & ""
         vListNo = pRST("ListNo")
         vItemName = pRST("ItemName")
-        vItemColor = pRST("ItemType")
+        vItemType = pRST("ItemType")
         vQty = ValFS(pRST("Qty") & "")
-        vPriceSp = pRST("PriceCap")
+        vPriceCap = pRST("PriceCap")
         vRemark = pRST("Remark")
-        mPriceCap = ValFS(pRST("Amt") & "")
+        vAmt = ValFS(pRST("Amt") & "")
         vTypeNo = pRST("TypeNo")
         vDelMark = pRST("DelMark") & ""
         vPrice = ValFS(pRST("Price") & "")
 
         REM 若是時價菜, 則單價為[例], [小] 時, 設為空值
         If RightFS(vItemName, 1) = ")" Then
-            Select Case vPriceSp
+            Select Case vPriceCap
                 Case _T("例", ""), _T("小", "")
-                    vPriceSp = ""
+                    vPriceCap = ""
             End Select
         End If
         REM += 10/14/2010
@@ -84,7 +84,7 @@ Partial Public Class frmTM88
                     _T(" 菜條號: ", "") & pvPrintSNo
             .StartDoc()
 
-            .TextAlign = CType(0, VSPrinter8Lib.TextAlignSettings)
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taLeftTop
             .FontBold = False
             .FontName = "8 cpi (RED)"
             .FontSize = 9
@@ -95,20 +95,20 @@ Partial Public Class frmTM88
             Select Case gvHideTimeMark
                 Case "Y", "P"
                     REM 顯示 TblName
-                    vRNoList = vTblName
+                    vTblLabel = vTblName
                 Case Else
                     If msPrintNoSeqNo = "Y" Then
-                        vRNoList = vTblName
+                        vTblLabel = vTblName
                     Else
-                        vRNoList = vOrderPID
+                        vTblLabel = vOrderPID
                     End If
             End Select
             ' For example, department Hot, slip 12, split 2 and table T5 give "Hot-12-2  T5".
             If pvSplitCount > 0 Then
                 vTitle = pvKPName & "-" & pvPrintSNo & "-" & pvSplitCount & _
-                        "  " & vRNoList
+                        "  " & vTblLabel
             Else
-                vTitle = pvKPName & "-" & pvPrintSNo & "  " & vRNoList
+                vTitle = pvKPName & "-" & pvPrintSNo & "  " & vTblLabel
             End If
 
             .Text = vTitle   '###Nov/2012
@@ -118,10 +118,10 @@ Partial Public Class frmTM88
 
             .FontBold = False
             REM 調整行2顯示位置 May/25/2006
-            .TextAlign = CType(6, VSPrinter8Lib.TextAlignSettings)
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
             .CurrentX = 0
 
-            REM KP列印顯示點單間  Jan/30/2012 Req#1838
+            REM KP列印顯示點單間  Jan/30/2012
             .CurrentY = .CurrentY + 420
             .FontSize = 9
 
@@ -145,24 +145,24 @@ Partial Public Class frmTM88
             End If
             .FontBold = True
             .FontSize = 18
-            .TextAlign = CType(6, VSPrinter8Lib.TextAlignSettings)
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
             '  表格:
             sCmdX = "<2800|^850;"
-            .TableBorder = CType(3, VSPrinter8Lib.TableBorderSettings)
+            .TableBorder = VSPrinter8Lib.TableBorderSettings.tbTopBottom
             .SpaceBefore = 30
             .LineSpacing = 110
 
             REM 列印說明
-            If vPriceSp <> "" Then
-                vItemName = vItemName & "-" & vPriceSp
-                If vPriceSp = _T("時價", "") Then
+            If vPriceCap <> "" Then
+                vItemName = vItemName & "-" & vPriceCap
+                If vPriceCap = _T("時價", "") Then
                     ' For example, a market-price dish prints as "Fish-時價(480)" with its unit
                     ' price.
                     vItemName = vItemName & "(" & vPrice & ")"
                 End If
             End If
             REM 招待的會多印(招待)
-            If mPriceCap = 0 And UCase(vDelMark) = "F" Then
+            If vAmt = 0 And UCase(vDelMark) = "F" Then
                 vItemName = vItemName & _T("[招待]", "")
             End If
             ' A negative quantity prints as a return and a zero quantity as a rush line. Only a
@@ -185,7 +185,7 @@ Partial Public Class frmTM88
                             vQty & ";"
                         .AddTable(sCmdX, "", MarkX)
                         REM 其他項目要列出來
-                        Select Case vItemColor
+                        Select Case vItemType
                             ' An add-on row printed on its own slip does not pull in further
                             ' add-ons.
                             Case "A1", "T1", "AN", "TN"
@@ -203,8 +203,8 @@ Partial Public Class frmTM88
                                         REM 未印出的換行數
                                         Exit Do
                                     End If
-                                    vItemType = pRST("ItemType") & ""
-                                    Select Case vItemType
+                                    vNextItemType = pRST("ItemType") & ""
+                                    Select Case vNextItemType
                                         Case "A1", "T1", "AN", "TN"
                                             vRNo = ValFS(pRST("RNo") & "")
                                             vQtyX = ValFS(pRST("Qty") & "")
