@@ -12,8 +12,8 @@ Partial Public Class frmTM88
         Dim rs As FitsRS
         Dim aStr As String
         Dim sNo, sTbl, sOID, sOTime, aQty, bQty
-        Dim aItem, aType, aCap, aCapTail, GType, aGType
-        Dim aKPName, aKPPrice, aSngKPrintCode, aRemark, oQty, aQty1
+        Dim aItem, aType, aCap, aCapTail, GType, aDelMark
+        Dim aTypeNo, aKPPrice, aRefKPType, aRemark, aAmt, aQty1
         Dim aFmt
         PrintKPortShortSize = False
         sNo = pRST!RNo
@@ -26,14 +26,14 @@ Partial Public Class frmTM88
         aQty = ValFS("" & pRST!Qty)
         aCap = pRST!PriceCap
         aRemark = pRST!Remark
-        oQty = ValFS("" & pRST!Amt)
-        aKPName = pRST!TypeNo
-        aGType = "" & pRST!DelMark
+        aAmt = ValFS("" & pRST!Amt)
+        aTypeNo = pRST!TypeNo
+        aDelMark = "" & pRST!DelMark
         aKPPrice = ValFS("" & pRST!Price)
-        aSngKPrintCode = "" & pRST!RefKPType
+        aRefKPType = "" & pRST!RefKPType
         ' TK slips are printed by their own routine and return True before any document is started
         ' here.
-        If aSngKPrintCode = "TK" And gvCustApp = "TK" Then
+        If aRefKPType = "TK" And gvCustApp = "TK" Then
             PrintKPortTKSlip(pRST, pvPrintSNo, pvSplitCount, pvCustTotal, pvKPName)
             PrintKPortShortSize = True
             Exit Function
@@ -51,8 +51,8 @@ Partial Public Class frmTM88
         Dim aOUser
         Dim aTbl
         aOUser = "" & pRST!OrderUserID
-        Dim aKPrt, aItem20
-        aKPrt = ""
+        Dim aMenuRemark, aItemCode
+        aMenuRemark = ""
         If mvKPPrintMenuRemark = "Y" Then
             Select Case aType
                 Case "S2", "SX", "S3"
@@ -61,15 +61,15 @@ Partial Public Class frmTM88
                     vSQL = vSQL & "  Order By TypeNo "
                     rs = goFC.Execute(vSQL)
                     If Not rs.EOF Then
-                        aKPrt = "" & rs!Remark
+                        aMenuRemark = "" & rs!Remark
                     End If
                 Case Else
                     vSQL = "Select * FROM MENUITEM"
-                    vSQL = vSQL & " WHERE TypeNo = " & aKPName
+                    vSQL = vSQL & " WHERE TypeNo = " & aTypeNo
                     vSQL = vSQL & "   AND ItemName = " & QuotStr(aItem, False)
                     rs = goFC.Execute(vSQL)
                     If Not rs.EOF Then
-                        aKPrt = "" & rs!Remark
+                        aMenuRemark = "" & rs!Remark
                     End If
             End Select
 
@@ -77,15 +77,15 @@ Partial Public Class frmTM88
 
         If gvKPPrintItemCode = "Y" Then
             vSQL = "Select * FROM MENUITEM"
-            vSQL = vSQL & " WHERE TypeNo = " & aKPName
+            vSQL = vSQL & " WHERE TypeNo = " & aTypeNo
             vSQL = vSQL & "   AND ItemName = " & QuotStr(aItem, False)
             rs = goFC.Execute(vSQL)
-            aItem20 = ""
+            aItemCode = ""
             If Not rs.EOF Then
-                aItem20 = "" & rs!ItemCode
+                aItemCode = "" & rs!ItemCode
                 ' The item code replaces the name only when it is non-empty.
-                If aItem20 <> "" Then
-                    aItem = aItem20
+                If aItemCode <> "" Then
+                    aItem = aItemCode
                 End If
             End If
         End If
@@ -100,7 +100,7 @@ Partial Public Class frmTM88
         vsp.LineSpacing = 110
 
         If Me.mvChkPrintKPItemRED = "Y" Then
-            vsp.TextAlign = 0
+            vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taLeftTop
             vsp.FontBold = 0
             vsp.FontName = "8 cpi (RED)"
             vsp.FontSize = 7
@@ -110,7 +110,7 @@ Partial Public Class frmTM88
             vsp.CurrentX = 0
         Else
             vsp.FontName = "Arial"
-            vsp.TextAlign = 0
+            vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taLeftTop
             vsp.FontBold = 0
             vsp.FontSize = 16
             vsp.CurrentX = 0
@@ -136,11 +136,10 @@ Partial Public Class frmTM88
             aStr = pvKPName & "-" & pvPrintSNo & " " & mvTblPreFix & " " & aTbl     '2014-06-11 V7.2.1 add ;
         End If
 
-        aStr = aStr
         vsp.Text = aStr
 
         vsp.FontBold = 0
-        vsp.TextAlign = 6
+        vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
         vsp.CurrentX = 0
         vsp.CurrentY = vsp.CurrentY + 420
 
@@ -208,11 +207,11 @@ Partial Public Class frmTM88
 
         vsp.FontBold = 1
         vsp.FontSize = mvKPItemFontSize
-        vsp.TextAlign = 6
+        vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
         ' Two columns: item left-aligned and quantity centred. The tail layout moves 50 twips to
         ' the quantity column, so both layouts total 3650.
         aFmt = "<2800|^850;"
-        vsp.TableBorder = 3
+        vsp.TableBorder = VSPrinter8Lib.TableBorderSettings.tbTopBottom
 
         vsp.SpaceBefore = 30
         vsp.LineSpacing = 110
@@ -232,9 +231,9 @@ Partial Public Class frmTM88
         If aCap = _T("時價", "") Or gvKPPrintPrice = "Y" Then
             aItem = aItem & "(" & aKPPrice & ")"
         End If
-        aItem = aItem & aKPrt & ""
+        aItem = aItem & aMenuRemark & ""
         ' Complimentary means zero amount and DelMark "F", in either case.
-        If oQty = 0 And UCase(aGType) = "F" Then
+        If aAmt = 0 And UCase(aDelMark) = "F" Then
             aItem = aItem & _T("[招待]", "")
         End If
         ' A negative quantity prints a refund row, zero prints a rush row, and a positive quantity
