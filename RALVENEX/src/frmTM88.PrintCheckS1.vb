@@ -20,7 +20,7 @@ Partial Public Class frmTM88
         Dim vsPrintCheck58mm As String
         Dim vsPrintCheckESC As String
         Dim sCheckDate As Object
-        Dim iExpCash As Decimal
+        Dim iCashAmt As Decimal
         Dim sCardNo As String
         Dim iDiscount As Integer
         Dim iDeductTotal As Decimal
@@ -56,13 +56,13 @@ Partial Public Class frmTM88
         Dim sInvNo As String
         Dim iOrderAmtX As Decimal
         Dim sCardNo1 As String
-        Dim iWidth As Integer
-        Dim sPhoto As String
+        Dim iLogoHeight As Integer
+        Dim sShowCheckNo As String
         Dim sItemCap As String
         Dim iPayCshTotal As Object
         Dim iDeductAmt As Object
         Dim iRefPrice As Decimal
-        Dim sXCust As String
+        Dim sIndent As String
         Dim sCheckAmt As Decimal
         Dim sCustNo As Object
         Dim iService As Integer
@@ -79,9 +79,9 @@ Partial Public Class frmTM88
         Dim sCardName As String
         Dim iCashCoupon As Decimal
         Dim iAmp As Object
-        Dim vTotal As Object
+        Dim vEnterTime As Object
         Dim vHasBatchKey As Object
-        Dim sXCustNo As String
+        Dim sTel As String
         Dim sCustName1 As String
         Dim sXRemark As String
         Dim sAddr1 As String
@@ -90,7 +90,7 @@ Partial Public Class frmTM88
         Dim sRE As String
         Dim sCheckPrintHRemark As String
         Dim sCheckFreeRemark As String
-        Dim sTable As Object
+        Dim sChangeMsg As Object
         Dim sMainPayType As String
         Dim sSecPayType As String
         Dim sThirdPayType As String
@@ -170,7 +170,7 @@ Partial Public Class frmTM88
                     EscP_Close(lMainPrint)
                 End If
 
-                iExpCash = Val(rsCheck.Item("CashAmt") & "")
+                iCashAmt = Val(rsCheck.Item("CashAmt") & "")
                 iPayAmt1 = Val(rsCheck.Item("PayAmt1") & "")
                 iPayAmt2 = Val(rsCheck.Item("PayAmt2") & "")
                 iPayAmt3 = Val(rsCheck.Item("PayAmt3") & "")
@@ -188,7 +188,7 @@ Partial Public Class frmTM88
                 Else
                     If GetCodeDscp("PayType", sPayType, sPayTypeDscp) = False Then
                         mvPayTypeDscp = "(" & _T("複式") & ")"
-                    ElseIf iExpCash > 0 Then
+                    ElseIf iCashAmt > 0 Then
                         mvPayTypeDscp = "(" & sPayTypeDscp & "+" & _T("現金") & ")"
                     Else
                         mvPayTypeDscp = "(" & sPayTypeDscp & ")"
@@ -311,63 +311,63 @@ GetChkTBL:
                     .TableSep = "#;"
                 End With
 
-                sXCust = ""
-                iWidth = 0
+                sIndent = ""
+                iLogoHeight = 0
                 ' Logo "Y" draws a 950 by 950 square in the top left corner and indents the title
-                ' with spaces to clear it. "L" draws a 3500 by 850 banner, and iWidth moves the
+                ' with spaces to clear it. "L" draws a 3500 by 850 banner, and iLogoHeight moves the
                 ' title down by the banner height instead.
                 If mvPrintCheckLogo = "Y" Then
                     With vsp
                         .X1 = 100 : .Y1 = 100 : .X2 = .X1 + 950 : .Y2 = .Y1 + 950
                         .Picture = picLogo.Image
-                        sXCust = "     "
+                        sIndent = "     "
                     End With
                 ElseIf mvPrintCheckLogo = "L" Then
                     With vsp
                         .X1 = 100 : .Y1 = 100 : .X2 = .X1 + 3500 : .Y2 = .Y1 + 850
                         .Picture = picLogo.Image
-                        sXCust = ""
-                        iWidth = 850
+                        sIndent = ""
+                        iLogoHeight = 850
                     End With
                 End If
 
                 With vsp
                     .FontName = "Tahoma" : .LineSpacing = 110
-                    .SpaceBefore = 50 : .TextAlign = 6
-                    .CurrentY = mvYLT + 100 + iWidth : .CurrentX = mvXLT + 200
+                    .SpaceBefore = 50 : .TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
+                    .CurrentY = mvYLT + 100 + iLogoHeight : .CurrentX = mvXLT + 200
 
                     If mvPrintCheckNoTblName = "Y" Then
                         If mvPrintCheckCustName = "Y" Then
                             .FontSize = 17 : .FontBold = True
-                            .CtlText = sXCust & gCustName & vbNewLine
+                            .CtlText = sIndent & gCustName & vbNewLine
                         End If
                     Else
                         If mvPrintCheckCustName = "Y" Then
                             .FontSize = 17 : .FontBold = True
                             If msPrintNoSeqNo = "Y" Then
-                                .CtlText = sXCust & gCustName & ":" & sOXPID & vbNewLine
+                                .CtlText = sIndent & gCustName & ":" & sOXPID & vbNewLine
                             ElseIf gvHideTimeMark = "Y" Then
                                 ' Keeps the table part and replaces the rest with "-C" and the
                                 ' last two characters of mvOrderPID: "A12-1405" prints "A12-C05".
                                 ' mvOrderPID needs at least two characters here; a shorter value
                                 ' raises an error that ends printing through ErrorHandl.
-                                .CtlText = sXCust & gCustName & ":" & sOXPID _
+                                .CtlText = sIndent & gCustName & ":" & sOXPID _
                                             & "-C" & Mid(mvOrderPID, Len(mvOrderPID) - 1, 2) _
                                             & vbNewLine
                             Else
-                                .CtlText = sXCust & gCustName & ":" & mvOrderPID & vbNewLine
+                                .CtlText = sIndent & gCustName & ":" & mvOrderPID & vbNewLine
                             End If
                         Else
                             .FontSize = 17 : .FontBold = True
                             If msPrintNoSeqNo = "Y" Then
-                                .CtlText = sXCust & _T("桌名") & ":" & sOXPID _
+                                .CtlText = sIndent & _T("桌名") & ":" & sOXPID _
                                             & vbNewLine
                             ElseIf gvHideTimeMark = "Y" Then
-                                .CtlText = sXCust & _T("桌次") & ":" & sOXPID _
+                                .CtlText = sIndent & _T("桌次") & ":" & sOXPID _
                                             & "-C" & Mid(mvOrderPID, Len(mvOrderPID) - 1, 2) _
                                             & vbNewLine
                             Else
-                                .CtlText = sXCust & _T("桌次") & ":" & mvOrderPID & vbNewLine
+                                .CtlText = sIndent & _T("桌次") & ":" & mvOrderPID & vbNewLine
                             End If
                         End If
                     End If
@@ -375,8 +375,8 @@ GetChkTBL:
                     .CurrentY = .CurrentY + 200
                     ' With the square logo, the header moves further down and is indented three
                     ' more spaces so it stays beside the logo.
-                    If sXCust <> "" Then
-                        .CurrentY = .CurrentY + 300 : sXCust = sXCust & "   "
+                    If sIndent <> "" Then
+                        .CurrentY = .CurrentY + 300 : sIndent = sIndent & "   "
                     End If
                     .FontSize = miPrintCheckFontSize - 1
                     sPrintCheckInvHead0 = ""
@@ -398,7 +398,7 @@ GetChkTBL:
                         End If
                         ' When invoice heads are on, InvHead0 is always printed, even when empty,
                         ' which leaves a blank line. InvHead1 to InvHead3 print only when set.
-                        sInvHead = sXCust & sPrintCheckInvHead0
+                        sInvHead = sIndent & sPrintCheckInvHead0
                         .CtlText = sInvHead & vbNewLine
                         If sPrintCheckInvHead1 <> "" Then
                             sInvHead = sPrintCheckInvHead1
@@ -414,16 +414,16 @@ GetChkTBL:
                         End If
                     End If
 
-                    sPhoto = pvCheckNo
+                    sShowCheckNo = pvCheckNo
                     ' Rewrites the shown check number. When character 7 is "-", character 8
                     ' becomes "C": "123456-907" gives "123456-C07". Otherwise the first eight
                     ' characters are followed by "-C" and the last two: "1234567890" gives
                     ' "12345678-C90".
                     If mvPrintCheckNoTime = "Y" Or gvHideTimeMark = "P" Then
                         If Mid(pvCheckNo, 7, 1) = "-" Then
-                            sPhoto = Mid(pvCheckNo, 1, 7) & "C" & Mid(pvCheckNo, 9)
+                            sShowCheckNo = Mid(pvCheckNo, 1, 7) & "C" & Mid(pvCheckNo, 9)
                         Else
-                            sPhoto = Mid(pvCheckNo, 1, 8) & "-C" & Mid(pvCheckNo, Len(pvCheckNo) - 1, 2)
+                            sShowCheckNo = Mid(pvCheckNo, 1, 8) & "-C" & Mid(pvCheckNo, Len(pvCheckNo) - 1, 2)
                         End If
                     End If
 
@@ -431,9 +431,9 @@ GetChkTBL:
                     ' from now while unsettled, then the last character of the check number.
                     If mvPrintCheckNoCheckNo = "Y" Then
                         If mvBillTime = "" Then
-                            sPhoto = Format(Now(), "HHmm") & Mid(pvCheckNo, Len(pvCheckNo), 1)
+                            sShowCheckNo = Format(Now(), "HHmm") & Mid(pvCheckNo, Len(pvCheckNo), 1)
                         Else
-                            sPhoto = Format(CDate(mvBillTime), "HHmm") & Mid(pvCheckNo, Len(pvCheckNo), 1)
+                            sShowCheckNo = Format(CDate(mvBillTime), "HHmm") & Mid(pvCheckNo, Len(pvCheckNo), 1)
                         End If
                     End If
 
@@ -442,7 +442,7 @@ GetChkTBL:
                     ' line break, so the staff name follows on the same line.
                     If mvBillTime = "" Then           '現收
                         If msPrintCheckNoNo <> "Y" Then
-                            .CtlText = _T("單號") & ":" & sPhoto & vbNewLine
+                            .CtlText = _T("單號") & ":" & sShowCheckNo & vbNewLine
                         End If
                         If mvPrintCheckNoTime <> "Y" Then
                             .CtlText = _T("印單時間") & ":" & Format(Now(), "HH:mm") & "   "
@@ -450,7 +450,7 @@ GetChkTBL:
                         .CtlText = _T("人員") & ":" & FixLenLeft(mvUserID, 6) & vbNewLine
                     Else            '結帳
                         If msPrintCheckNoNo <> "Y" Then
-                            .CtlText = _T("單號") & ":" & sPhoto & " " & mvPayTypeDscp & "" & sRepString & vbNewLine
+                            .CtlText = _T("單號") & ":" & sShowCheckNo & " " & mvPayTypeDscp & "" & sRepString & vbNewLine
                         End If
                         If mvPrintCheckNoTime <> "Y" Then
                             .CtlText = _T("印單") & ":" & Format(Now(), "HH:mm") & "   "
@@ -538,7 +538,7 @@ GetChkTBL:
                     ' and amount is right-aligned.
                     sTBFormat = "<2150#^650#>880"
                     .DrawLine(mvXLT, .CurrentY, mvXLT + mvWidth, .CurrentY)
-                    .TableBorder = 0
+                    .TableBorder = VSPrinter8Lib.TableBorderSettings.tbNone
                     sXTemp = "      " & _T("品名") & "#" & _T("數量") & "#" & _T("金額") & ";"
                     .AddTable(sTBFormat, "", sXTemp)
                     .FontBold = False
@@ -553,7 +553,7 @@ GetChkTBL:
                 iItemIncome2 = 0
 
                 vsp.FontSize = miPrintCheckFontSize
-                vsp.TableBorder = 0
+                vsp.TableBorder = VSPrinter8Lib.TableBorderSettings.tbNone
                 sTBFormat = "2120#^650#>910"
                 iPayCshTotal = 0
                 iItemIncome = 0
@@ -953,8 +953,8 @@ NextItem:
                 vsp.CurrentY = vsp.CurrentY + 100
                 vsp.FontSize = 14
                 vsp.FontBold = True
-                vsp.TableBorder = 0
-                vsp.TextAlign = 6
+                vsp.TableBorder = VSPrinter8Lib.TableBorderSettings.tbNone
+                vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
                 sTBFormat = ">1800#>1700;"
 
                 ' The "NI" total is shown on its own and removed from iOrderAmtX. OrderAmt 1000
@@ -999,9 +999,9 @@ NextItem:
                     ' example, OrderAmt 1000, "NI" 200, discount 50 and service 100 with no
                     ' deductions give 800 + 200 - 50 + 100 = 1250.
                     sXTemp = "  " & _T("合計") & ":#" & Format(iOrderAmtX + iItemIncome2 - iDiscount - iListTab - iPayCshTotal + iService, gAmtFmt) & _T("元") & ";"
-                    vsp.TableBorder = 2
+                    vsp.TableBorder = VSPrinter8Lib.TableBorderSettings.tbTop
                     vsp.AddTable(sTBFormat, "", sXTemp, "", "", True)
-                    vsp.TableBorder = 0
+                    vsp.TableBorder = VSPrinter8Lib.TableBorderSettings.tbNone
                 End If
 
                 If iListTab <> 0 Then
@@ -1028,12 +1028,12 @@ NextItem:
                         '不列印找零資訊
                     End If
                 End If
-                vsp.TableBorder = 2
+                vsp.TableBorder = VSPrinter8Lib.TableBorderSettings.tbTop
                 ' The check amount is printed from OCHECK as stored, not from the figures above.
                 ' It is drawn inside a border that is switched off again afterwards.
                 sXTemp = _T("結帳額") & ":#" & Format(sCheckAmt, gAmtFmt) & _T("元") & ";"
                 vsp.AddTable(sTBFormat, "", sXTemp, "", "", True)
-                vsp.TableBorder = 0
+                vsp.TableBorder = VSPrinter8Lib.TableBorderSettings.tbNone
                 If mvPrintCheckNTAmt = "Y" Then
                     ' Taxable is the check amount minus the "NT" line total. 1100 with 100 of "NT"
                     ' prints 100 and 1000.
@@ -1054,8 +1054,8 @@ NextItem:
                 If sPayType = "X" Then
                     getMainPayType(sMainPayType, sSecPayType, sThirdPayType, sFourPayType)
                     sXTemp = "("
-                    If iExpCash <> 0 Then
-                        sXTemp = sXTemp & _T("現金") & ":" & Format(iExpCash, "#,##0") & " "
+                    If iCashAmt <> 0 Then
+                        sXTemp = sXTemp & _T("現金") & ":" & Format(iCashAmt, "#,##0") & " "
                     End If
                     If iPayAmt1 > 0 Then sXTemp = sXTemp & sMainPayType & ":" & Format(iPayAmt1, "#,##0") & " "
                     If iPayAmt2 > 0 Then sXTemp = sXTemp & sSecPayType & ":" & Format(iPayAmt2, "#,##0") & " "
@@ -1065,11 +1065,11 @@ NextItem:
                     vsp.FontSize = 11
                     vsp.CurrentX = mvXLT + 50 : vsp.CurrentY = vsp.CurrentY + 50
                     vsp.Paragraph = sXTemp
-                ElseIf sPayType <> "" And iExpCash <> 0 Then
+                ElseIf sPayType <> "" And iCashAmt <> 0 Then
                     getMainPayType(sMainPayType, sSecPayType, sThirdPayType, sFourPayType)
                     sXTemp = "("
-                    If iExpCash <> 0 Then
-                        sXTemp = sXTemp & _T("現金") & ":" & Format(iExpCash, "#,##0") & " "
+                    If iCashAmt <> 0 Then
+                        sXTemp = sXTemp & _T("現金") & ":" & Format(iCashAmt, "#,##0") & " "
                     End If
                     If iPayAmt1 > 0 Then sXTemp = sXTemp & sMainPayType & ":" & Format(iPayAmt1, "#,##0") & " "
                     If iPayAmt2 > 0 Then sXTemp = sXTemp & sSecPayType & ":" & Format(iPayAmt2, "#,##0") & " "
@@ -1086,16 +1086,16 @@ NextItem:
                 If msPrintCheckChange = "Y" And mvBillTime <> "" Then
                     '  列印找零資訊
                     If pvChangeMsg = "" Then
-                        sTable = ""
+                        sChangeMsg = ""
                     Else
-                        sTable = pvChangeMsg
+                        sChangeMsg = pvChangeMsg
                     End If
-                    If sTable <> "" Then
-                        vsp.Paragraph = sTable
+                    If sChangeMsg <> "" Then
+                        vsp.Paragraph = sChangeMsg
                     End If
                 End If
                 vsp.FontBold = True
-                vsp.TextAlign = 6
+                vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
                 vsp.FontSize = 10
                 vsp.CurrentY = vsp.CurrentY + 250
                 vsp.FontSize = 10
@@ -1121,7 +1121,7 @@ NextItem:
 
                 vsp.FontSize = 10
 
-                vTotal = ""
+                vEnterTime = ""
                 '  到店時間
                 If mvPrintCheckEnterTime = "Y" Then
                     ' The entry time comes from the earliest ORDERH row by FileDate.
@@ -1131,7 +1131,7 @@ NextItem:
                     vSQL = vSQL & " order by FileDate "
                     rsData = goFC.Execute(vSQL)
                     If Not rsData.EOF Then
-                        vTotal = "<" & _T("入座時間") & ":" & FormatFS(rsData.Item("FileDate"), "HH:mm") & ">"
+                        vEnterTime = "<" & _T("入座時間") & ":" & FormatFS(rsData.Item("FileDate"), "HH:mm") & ">"
                     End If
                 End If
 
@@ -1140,7 +1140,7 @@ NextItem:
                 vsp.FontSize = 10
                 ' This line is printed even when both the entry time and mvSlipRemark are empty,
                 ' which leaves a blank line.
-                vsp.Paragraph = vTotal & " " & mvSlipRemark
+                vsp.Paragraph = vEnterTime & " " & mvSlipRemark
 
                 If gsBatchKey <> "" Then
                     vHasBatchKey = 1
@@ -1153,14 +1153,14 @@ NextItem:
                     ' still print, with empty values, when the Cust row is missing. rsCheck can be
                     ' reused because the OCHECK row is no longer read.
                     If sPrintCheckCustAddr = "Y" Then
-                        sXCustNo = "" : sAddr1 = "" : sAddr2 = ""
+                        sTel = "" : sAddr1 = "" : sAddr2 = ""
                         sCustName1 = "" : sRE = "" : sRE1 = ""
                         vSQL = "Select CUSTNO, CUSTNAME, Tel1 , BillAddr1 , BillAddr2, Remark, Remark1 From Cust "
                         vSQL = vSQL & " Where CustNo = " & QuotStr(mvVIPNo)
                         rsCheck = goFC.Execute(vSQL)
                         If Not rsCheck.EOF Then
                             sCustName1 = rsCheck.Item("CustName") & ""
-                            sXCustNo = rsCheck.Item("Tel1") & ""
+                            sTel = rsCheck.Item("Tel1") & ""
                             sAddr1 = rsCheck.Item("BillAddr1") & ""
                             sAddr2 = rsCheck.Item("BillAddr2") & ""
                             sRE1 = rsCheck.Item("Remark1") & ""
@@ -1168,7 +1168,7 @@ NextItem:
                         End If
                         vsp.Paragraph = "."
                         vsp.Paragraph = _T("客戶") & ":" & sCustName1
-                        vsp.Paragraph = _T("電話") & ":" & sXCustNo
+                        vsp.Paragraph = _T("電話") & ":" & sTel
                         vsp.Paragraph = _T("地址") & ":" & sAddr1 & "" & sAddr2
                         vsp.Paragraph = _T("備註") & ":" & sRE & "" & sRE1
                     End If
@@ -1195,7 +1195,7 @@ NextItem:
                 ' TableBorder is restored to 4 once the document is closed.
                 vsp.EndDoc()
                 bDocOpen = False
-                vsp.TableBorder = 4
+                vsp.TableBorder = VSPrinter8Lib.TableBorderSettings.tbBox
                 ' In preview the form itself is shown modally, so the function returns only after
                 ' it is closed.
                 If vsp.Preview Then
