@@ -20,7 +20,7 @@ Partial Public Class frmTM88
 
             .SpaceBefore = 50
             .LineSpacing = 110
-            .TextAlign = 6
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
             .CurrentX = 500
             .CurrentY = 300
             .FontSize = 14
