@@ -1,7 +1,7 @@
 Partial Public Class frmTM88
     Inherits System.Windows.Forms.Form
 
-    Const PASSTHROUGH As Integer = 19
+    Const TOTAL_LINE_WIDTH As Integer = 19
     ''' <summary>
     ''' Returns True only when every step through the paper cut has been sent; any earlier exit
     ''' leaves it False.
@@ -295,7 +295,7 @@ Partial Public Class frmTM88
             ' Int drops the fraction toward negative infinity: 123.6 becomes 123, and -2.5 becomes
             ' -3.
             vTotalAmount = Int(vTotalAmount)
-            vPrintData = FixLenRight(_T("小計:", "") & Format(vTotalAmount, gAmtFmt) & _T("元", ""), PASSTHROUGH)
+            vPrintData = FixLenRight(_T("小計:", "") & Format(vTotalAmount, gAmtFmt) & _T("元", ""), TOTAL_LINE_WIDTH)
             EP_Put(pvKPortPrinter, vKPHandle, vPrintData & vbCrLf)
 
             vPrintData = Chr(27) & "!" & Chr(0)

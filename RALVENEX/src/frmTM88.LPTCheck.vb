@@ -686,7 +686,7 @@ NextRecHid:
                 cmdLine = Chr(27) & "!0" : Call PortPut(nPort, cmdLine)
                 cmdLine = Chr(28) & "!" & Chr(12) : Call PortPut(nPort, cmdLine)
                 cmdLine = _T("總金額", "") & ": " & Format(vCheckAmt, gAmtFmt) & _T("元", "")
-                cmdLine = FixLenRight(cmdLine, PASSTHROUGH)
+                cmdLine = FixLenRight(cmdLine, TOTAL_LINE_WIDTH)
                 Call PortPut(nPort, cmdLine & vbCrLf)
                 cmdLine = Chr(27) & Chr(33) & Chr(0)      '0~Common Line
                 Call PortPut(nPort, cmdLine)

@@ -419,7 +419,7 @@ SKIP_FOR_NEXT:
                 sBuf = Chr(28) & "!" & Chr(12)
                 bmBase.EP_Put(pvPrinter, lPrinter, sBuf)
                 dCheckAmt = Int(dCheckAmt)
-                sBuf = FixLenRight(_T("小計") & ":" & Format(dCheckAmt, gAmtFmt) & _T("元"), PASSTHROUGH)
+                sBuf = FixLenRight(_T("小計") & ":" & Format(dCheckAmt, gAmtFmt) & _T("元"), TOTAL_LINE_WIDTH)
                 bmBase.EP_Put(pvPrinter, lPrinter, sBuf & vbCrLf)
                 sBuf = Chr(27) & "!" & Chr(0)
                 bmBase.EP_Put(pvPrinter, lPrinter, sBuf)

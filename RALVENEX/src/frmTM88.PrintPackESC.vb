@@ -345,8 +345,8 @@ Partial Public Class frmTM88
             lsBuff = Chr(28) & Chr(33) & Chr(12)
             EP_Put(psPackPrinter, lnEscPort, lsBuff)
 
-            ' The subtotal is right-aligned in a field PASSTHROUGH characters wide.
-            lsBuff = FixLenRight(_T("小計:", "") & FormatFS(lvTotalPrice, gAmtFmt) & _T("元", ""), PASSTHROUGH)
+            ' The subtotal is right-aligned in a field TOTAL_LINE_WIDTH characters wide.
+            lsBuff = FixLenRight(_T("小計:", "") & FormatFS(lvTotalPrice, gAmtFmt) & _T("元", ""), TOTAL_LINE_WIDTH)
             EP_Put(psPackPrinter, lnEscPort, lsBuff & vbCrLf)
 
             lsBuff = Chr(27) & Chr(33) & Chr(0)
