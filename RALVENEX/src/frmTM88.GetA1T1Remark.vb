@@ -54,12 +54,12 @@ Partial Public Class frmTM88
             Dim vItemRemark As Object
             Dim vRowData As Object
 
-            Dim vItemName33 As Object = ""
-            Dim vQty33 As Object = 0
-            Dim vAmt33 As Object = 0
-            Dim vRowData33 As Object
+            Dim vMainItemName As Object = ""
+            Dim vMainQty As Object = 0
+            Dim vMainAmt As Object = 0
+            Dim vMainRowData As Object
 
-            Dim vTTTT As Object = """"
+            Dim vMainRemark As Object = """"
 
             While Not RDO.EOF
                 vRNo = Val(RDO("RNo") & "")
@@ -73,17 +73,17 @@ Partial Public Class frmTM88
                 vQty = Val(RDO("Qty") & "")
                 vAmt = Val(RDO("Amt") & "")
                 ' The first row read starts the first group.
-                If vItemName33 = "" Then
-                    vItemName33 = vItemName
+                If vMainItemName = "" Then
+                    vMainItemName = vItemName
 
-                    vRowData33 = ""
+                    vMainRowData = ""
 
                     vRemark = ""
                     vPriceTotal = 0
 
-                    vQty33 = vQty
-                    vAmt33 = vAmt
-                    vTTTT = vItemRemark
+                    vMainQty = vQty
+                    vMainAmt = vAmt
+                    vMainRemark = vItemRemark
 
                 End If
 
@@ -108,36 +108,36 @@ Partial Public Class frmTM88
                     Case Else
                         ' An item with no add-ons adds no row.
                         If Trim(vRemark) <> "" Then
-                            vRowData = vItemName33 & vbTab
-                            vRowData = vRowData & vQty33 & vbTab
-                            vRowData = vRowData & vAmt33 & vbTab
-                            vRowData = vRowData & vTTTT + "" + vRemark & vbTab
+                            vRowData = vMainItemName & vbTab
+                            vRowData = vRowData & vMainQty & vbTab
+                            vRowData = vRowData & vMainAmt & vbTab
+                            vRowData = vRowData & vMainRemark + "" + vRemark & vbTab
                             ' This is the main amount plus the add-on amounts, for example 50 + 10
                             ' + 5 = 65.
-                            vRowData = vRowData & (vAmt33) + vPriceTotal
+                            vRowData = vRowData & (vMainAmt) + vPriceTotal
                             fgTmp.AddItem(vRowData)
                         End If
-                        vItemName33 = vItemName
+                        vMainItemName = vItemName
 
-                        vRowData33 = ""
+                        vMainRowData = ""
 
                         vRemark = ""
                         vPriceTotal = 0
 
-                        vQty33 = vQty
-                        vAmt33 = vAmt
-                        vTTTT = vItemRemark
+                        vMainQty = vQty
+                        vMainAmt = vAmt
+                        vMainRemark = vItemRemark
 
                 End Select
                 RDO.MoveNext()
             End While
             ' Flushes the last group, which no following item closed.
             If Trim(vRemark) <> "" Then
-                vRowData = vItemName33 & vbTab
-                vRowData = vRowData & vQty33 & vbTab
-                vRowData = vRowData & vAmt33 & vbTab
-                vRowData = vRowData & vTTTT + "" + vRemark & vbTab
-                vRowData = vRowData & (vAmt33) + vPriceTotal
+                vRowData = vMainItemName & vbTab
+                vRowData = vRowData & vMainQty & vbTab
+                vRowData = vRowData & vMainAmt & vbTab
+                vRowData = vRowData & vMainRemark + "" + vRemark & vbTab
+                vRowData = vRowData & (vMainAmt) + vPriceTotal
                 fgTmp.AddItem(vRowData)
             End If
         End If
