@@ -23,7 +23,7 @@ Partial Public Class frmTM88
         Dim oRS2 As FitsRS
         Dim sErrMsg As String
         Dim sItemName As String
-        Dim sOPort As String
+        Dim sRemark As String
         Dim sMsg As String
         Dim oOrderh As ORDERH
         Dim dAmt As Decimal
@@ -40,7 +40,7 @@ Partial Public Class frmTM88
         Dim vQUserId As Object
         Dim sPriceCap As String
         Dim sKPortPrinter As String
-        Dim sSQL As String
+        Dim sTitle As String
         Dim sKPESC As String
         Dim sQCONST As Object
         Dim vQQty As Decimal
@@ -267,9 +267,9 @@ Partial Public Class frmTM88
         vQServName = oRS("OrderUserID") & ""
 
         If Not pbKPTypeB Then
-            sSQL = _T("[菜口單]")
+            sTitle = _T("[菜口單]")
         Else
-            sSQL = _T("[飲料單]")
+            sTitle = _T("[飲料單]")
         End If
 
         ' Printing starts here
@@ -277,7 +277,7 @@ Partial Public Class frmTM88
         'Create Document Title
         'Page setup for the Title
         '-------------------------------------------------------------------------
-        vsp.DocName = sSQL & "_" & _T("出單機") & ":" & sKPortPrinter & "_" & _T("桌次") & "_" & oOrderh.OrderPID & "] @" & pvOrderTime
+        vsp.DocName = sTitle & "_" & _T("出單機") & ":" & sKPortPrinter & "_" & _T("桌次") & "_" & oOrderh.OrderPID & "] @" & pvOrderTime
         vsp.StartDoc()
         vsp.FontName = "Arial"
 
@@ -303,7 +303,7 @@ Partial Public Class frmTM88
             .FontSize = 17
             .FontBold = False
 
-            .Paragraph = sSQL & " " & vQCell
+            .Paragraph = sTitle & " " & vQCell
 
             If vQRemark <> "" Then
                 .LineSpacing = 110
@@ -386,7 +386,7 @@ Partial Public Class frmTM88
             dAmt = ValFS(oRS("Amt") & "")
             vQPrice = ValFS(oRS("Price") & "")
             sPriceCap = oRS("PriceCap") & ""
-            sOPort = oRS("Remark") & ""
+            sRemark = oRS("Remark") & ""
 
             ' For names ending in ")", the size captions "例" and "小" are dropped.
             If RightFS(sItemName, 1) = ")" Then
@@ -416,7 +416,7 @@ Partial Public Class frmTM88
                         sItemName = "〜" & sItemName
                         vSubTotQty = vSubTotQty + vQQty
                     Case "S3"
-                        GoTo TEST2
+                        GoTo NextItem
                     Case "A1", "AN"
                         sItemName = " (" & sItemName & ")"
                         vSubTotQty = vSubTotQty + vQQty
@@ -432,8 +432,8 @@ Partial Public Class frmTM88
                     If sPriceCap <> "" Then
                         vQItemName = vQItemName & "-" & sPriceCap
                     End If
-                    If sOPort <> "" Then
-                        vQItemName = vQItemName & " [" & sOPort & "]"
+                    If sRemark <> "" Then
+                        vQItemName = vQItemName & " [" & sRemark & "]"
                     End If
 
                     vQCell = vQItemName
@@ -456,8 +456,8 @@ Partial Public Class frmTM88
                     If sPriceCap <> "" Then
                         vQItemName = vQItemName & "-" & sPriceCap
                     End If
-                    If sOPort <> "" Then
-                        vQItemName = vQItemName & "[" & sOPort & "]"
+                    If sRemark <> "" Then
+                        vQItemName = vQItemName & "[" & sRemark & "]"
                     End If
                     If msKPAlertQty = "Y" Then
                         vQCell = vQQty & "#" & vQItemName & "#"
@@ -481,7 +481,7 @@ Partial Public Class frmTM88
                 iSeq = iSeq + ValFS(dAmt)
 
             End If
-TEST2:
+NextItem:
             oRS.MoveNext()
         Loop
         vsp.DrawLine(mvXLT, vsp.CurrentY, mvXLT + mvWidth, vsp.CurrentY)
