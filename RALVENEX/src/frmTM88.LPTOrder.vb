@@ -14,7 +14,7 @@ Partial Public Class frmTM88
         Dim vPriceCap, vServType As Object
         Dim vOrderUserID, vOrderDate As Object
         Dim vTblRemark
-        Dim vpTmp, vRow, vListNoTmp, vQtyTmp, vRemarkTmp As Object
+        Dim vpTmp, vRow, vAmtTmp, vQtyTmp, vTotAmtTmp As Object
         Dim vToNo As Object
         Dim vRecordCount
         Dim vRemark2A As Object
@@ -25,7 +25,7 @@ Partial Public Class frmTM88
         Dim vp
         Dim LPTport As IntPtr
         Dim vNoByDate As String
-        Dim vItemCode As Object
+        Dim vRemarkTmp As Object
         Dim vOrderPID
 
         On Error GoTo L4
@@ -347,26 +347,26 @@ Partial Public Class frmTM88
                     Do While vRow >= 1
                         vpTmp = fgTmp(vRow, 0)
                         vQtyTmp = fgTmp(vRow, 1)
-                        vListNoTmp = fgTmp(vRow, 2)
-                        vItemCode = fgTmp(vRow, 3)
-                        vRemarkTmp = fgTmp(vRow, 4)
+                        vAmtTmp = fgTmp(vRow, 2)
+                        vRemarkTmp = fgTmp(vRow, 3)
+                        vTotAmtTmp = fgTmp(vRow, 4)
                         vQty = vQty - vQtyTmp
-                        vAmt = vAmt - vListNoTmp
+                        vAmt = vAmt - vAmtTmp
                         vpTmp = vItemText & "  x " & vQtyTmp
                         If LenB(vpTmp) > 30 Then
                             vp = FixLenLeft(vpTmp, 30)
                             If msPrintOrderNoAmt <> "Y" Then
-                                vp = vp & " " & FixLenRight(vRemarkTmp, 7)
+                                vp = vp & " " & FixLenRight(vTotAmtTmp, 7)
                             End If
                             PortPut(LPTport, vp & vbCrLf)
                         Else
                             vp = FixLenLeft(vpTmp, 30)
                             If msPrintOrderNoAmt <> "Y" Then
-                                vp = vp & " " & FixLenRight(vRemarkTmp, 7)
+                                vp = vp & " " & FixLenRight(vTotAmtTmp, 7)
                             End If
                             PortPut(LPTport, vp & vbCrLf)
                         End If
-                        vp = "  -> " & vItemCode
+                        vp = "  -> " & vRemarkTmp
                         PortPut(LPTport, vp & vbCrLf)
                         fgTmp(vRow, 0) = ""
                         vRow = fgTmp.FindRow(vItemName, 1, 0)
