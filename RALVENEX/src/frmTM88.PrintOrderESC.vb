@@ -10,15 +10,15 @@ Partial Public Class frmTM88
         Dim lPrinter As IntPtr
         On Error GoTo ERR_PROC
         Dim rs As FitsRS
-        Dim oOH As ORDERH, sTmp As Object, sErr As String = ""
+        Dim oOH As ORDERH, sErr As String = ""
         Dim sBuf As String, sKPType As String = ""
         Dim dAmt As Object, dCheckAmt As Object, sCap As Object, sRemark As Object
-        Dim dSC As Object, sCheckDate As Object, sFileDate As Object
-        Dim sOrderTime As Object, iCount As Object, sItemType As Object, sServType As Object, sTak As Object
-        Dim dQty As Object, dTAmt As Object, dAmt1 As Object, sMemo1 As Object, sNo As String
+        Dim dSC As Object, sOrderDate As Object, sRemarkHead As Object
+        Dim sOrderTime As Object, iCount As Object, sItemType As Object, sServType As Object, sTakeOut As Object
+        Dim dQty As Object, dNoSvcAmt As Object, dAmt1 As Object, sMemo1 As Object
         Dim iTmp As Object, sItemName As Object, sPrintAll As Object, sBf As Object
-        Dim dSCTotal As Integer, dAmtTotal As Integer, iTotalCount As Object
-        Dim idr As Object, strTmp As Object, dbTmpQty As Object, dbTmpPrice As Object, strItemNo As Object, dbTmpAmt As Object
+        Dim dOrderAmt As Integer, dDeductAmt As Integer, iTotalCount As Object
+        Dim idr As Object, strTmp As Object, dbTmpQty As Object, dbTmpAmt As Object, strTmpRemark As Object, dbTmpTotAmt As Object
         Const sZero As String = "0000"
         PrintOrderESC = False
         If Not bmBase.EP_Open(pvPrinter, lPrinter) Then
@@ -26,18 +26,17 @@ Partial Public Class frmTM88
             frmMsg.ShowMsg(sErr)
             GoTo EXIT_PROC
         End If
-        sCheckDate = ""
-        If pvOrderDate <> "" Then sCheckDate = pvOrderDate
+        sOrderDate = ""
+        If pvOrderDate <> "" Then sOrderDate = pvOrderDate
         oOH = New ORDERH
         ' 空白是以null比對
-        sTmp = pvOrderPID
         vSQL = " SELECT *"
         vSQL = vSQL & " From ORDERH"
-        vSQL = vSQL & " Where OrderPID = " & QuotStr(sTmp)
-        If sCheckDate = "" Then
+        vSQL = vSQL & " Where OrderPID = " & QuotStr(pvOrderPID)
+        If sOrderDate = "" Then
             vSQL = vSQL & "   AND OPDate Is Null"
         Else
-            vSQL = vSQL & "   AND OrderDate = " & QuotDate(sCheckDate)
+            vSQL = vSQL & "   AND OrderDate = " & QuotDate(sOrderDate)
         End If
         rs = FitsDB.goFC.Execute(vSQL, 0)
         If rs.EOF = True Then
@@ -59,10 +58,10 @@ Partial Public Class frmTM88
         If Mid(sMemo1, 1, 3) = _T("桌數") & ":" Then
             vSQL = "SELECT TblName, OrderPID, OrderAmt "
             vSQL = vSQL & " From OrderH "
-            If sCheckDate = "" Then
+            If sOrderDate = "" Then
                 vSQL = vSQL & " WHERE OPDate is NULL "
             Else
-                vSQL = vSQL & " WHERE OrderDate = " & QuotDate(sCheckDate)
+                vSQL = vSQL & " WHERE OrderDate = " & QuotDate(sOrderDate)
             End If
             vSQL = vSQL & "   AND Remark = " & QuotStr(_T("主:") & oOH.TblName)
             vSQL = vSQL & " order by areano , tblno "
@@ -78,10 +77,10 @@ Partial Public Class frmTM88
             vSQL = vSQL & " From ORDERI i Left Join MenuItem mi "
             vSQL = vSQL & "   On i.TypeNo = mi.TypeNo and i.Itemname = mi.ItemName "
             vSQL = vSQL & " WHERE i.OrderPID = " & QuotStr(pvOrderPID)
-            If sCheckDate = "" Then
+            If sOrderDate = "" Then
                 vSQL = vSQL & "   AND i.OPDate Is Null"
             Else
-                vSQL = vSQL & "   AND i.OrderDate = " & QuotStr(sCheckDate)
+                vSQL = vSQL & "   AND i.OrderDate = " & QuotStr(sOrderDate)
             End If
             vSQL = vSQL & "   AND not ( itemname like '%..' ) "
             If (mvPrintOrderListAll = "Y" Or pvOrderTime = "") Then
@@ -94,10 +93,10 @@ Partial Public Class frmTM88
             vSQL = " SELECT *"
             vSQL = vSQL & " From ORDERI"
             vSQL = vSQL & " Where OrderPID = " & QuotStr(pvOrderPID)
-            If sCheckDate = "" Then
+            If sOrderDate = "" Then
                 vSQL = vSQL & "   AND OPDate Is Null"
             Else
-                vSQL = vSQL & "   AND OrderDate = " & QuotStr(sCheckDate)
+                vSQL = vSQL & "   AND OrderDate = " & QuotStr(sOrderDate)
             End If
             vSQL = vSQL & "   AND not ( itemname like '%..' )  "
             If (mvPrintOrderListAll = "Y" Or pvOrderTime = "") Then
@@ -122,11 +121,10 @@ Partial Public Class frmTM88
         If (pvCopy <> "" AndAlso pvCopy = "Y") Then
         ElseIf pvOrderTime = "" Then
             mvPrintSNo = _T("補印明細")
-        ElseIf (sCheckDate <> "") Then
+        ElseIf (sOrderDate <> "") Then
             mvPrintSNo = _T("補印明細")
         Else
-            sNo = "O"
-            If bmADODB.GetNextXXNo(sNo, bmBK3.gvNoByDate, mvPrintSNo, sKPType, Nothing) = False Then
+            If bmADODB.GetNextXXNo("O", bmBK3.gvNoByDate, mvPrintSNo, sKPType, Nothing) = False Then
                 sErr = _T("點單編號錯誤") & ":" & bmBK3.gvNoByDate
                 bmADODB.WriteAPLog(App.EXEName, "GetNextXXNo", sErr)
                 mvPrintSNo = 0
@@ -146,10 +144,10 @@ Partial Public Class frmTM88
         bmBase.EP_Put(pvPrinter, lPrinter, sBuf)
         sBuf = Chr(27) & "a" & Chr(1) 'center,left
         bmBase.EP_Put(pvPrinter, lPrinter, sBuf)
-        sTak = ""
-        If Val(oOH.AreaNo) >= 90 Or oOH.TblNo = 0 Then sTak = _T("外帶")
+        sTakeOut = ""
+        If Val(oOH.AreaNo) >= 90 Or oOH.TblNo = 0 Then sTakeOut = _T("外帶")
         Select Case Mid(oOH.TblName, 1, 2)
-            Case _T("外帶"), _T("外賣"), _T("外送") : sTak = _T("外帶")
+            Case _T("外帶"), _T("外賣"), _T("外送") : sTakeOut = _T("外帶")
         End Select
 
         If mvPrintTakeOutNo = "Y" Then
@@ -163,7 +161,7 @@ Partial Public Class frmTM88
         If msPrintNoSeqNo = "Y" Then
             sBuf = _T("點單") & "> " & oOH.TblName  '桌號不訂要印編號
         Else
-            If sTak = "" Then
+            If sTakeOut = "" Then
                 sBuf = _T("點單") & "> " & oOH.TblName & " - " & CStr(oOH.TblSeq)
             Else
                 sBuf = _T("點單") & "* " & oOH.TblName & " - " & CStr(oOH.TblSeq) & ""
@@ -220,7 +218,7 @@ Partial Public Class frmTM88
         dCheckAmt = 0 : iCount = 0 : iTotalCount = 0
         sOrderTime = ""
         sPrintAll = mvPrintOrderListAll
-        dTAmt = 0
+        dNoSvcAmt = 0
         iTmp = 0
         Do While Not rs.EOF
             If mvChkOrderSort = "Y" Then
@@ -236,14 +234,14 @@ Partial Public Class frmTM88
             sRemark = rs.Item("Remark") & ""
             sOrderTime = rs.Item("OrderTime") & ""
             sServType = rs.Item("ServType") & ""
-            sFileDate = Mid(rs.Item("Remark") & "", 1, 2)
+            sRemarkHead = Mid(rs.Item("Remark") & "", 1, 2)
             If Mid(sItemName, Len(sItemName), 1) = ")" Then
                 Select Case sCap
                     Case _T("例"), _T("小") : sCap = ""
                     Case Else
                 End Select
             End If
-            If sFileDate = _T("外帶") Then
+            If sRemarkHead = _T("外帶") Then
                 sServType = _T("外帶")
             End If
 
@@ -284,13 +282,13 @@ Partial Public Class frmTM88
             End Select
             Select Case sItemType
                 Case "NS", "NI", "SN", "SX", "AN", "TN", "IA"
-                    dTAmt = dTAmt + dAmt1 '外帶不加服務費
+                    dNoSvcAmt = dNoSvcAmt + dAmt1 '外帶不加服務費
                 Case Else
                     If mvTakeOutNS = "Y" Then
                         If Val(oOH.AreaNo) >= 90 Or oOH.TblNo = 0 Then
-                            dTAmt = dTAmt + dAmt1
+                            dNoSvcAmt = dNoSvcAmt + dAmt1
                         ElseIf sServType = _T("外帶") Then
-                            dTAmt = dTAmt + dAmt1
+                            dNoSvcAmt = dNoSvcAmt + dAmt1
                         End If
                     End If
             End Select
@@ -308,26 +306,26 @@ Partial Public Class frmTM88
                     Do While idr >= 1
                         strTmp = fgTmp.Item(idr, 0)
                         dbTmpQty = fgTmp.Item(idr, 1)
-                        dbTmpPrice = fgTmp.Item(idr, 2)
-                        strItemNo = fgTmp.Item(idr, 3)
-                        dbTmpAmt = fgTmp.Item(idr, 4)
+                        dbTmpAmt = fgTmp.Item(idr, 2)
+                        strTmpRemark = fgTmp.Item(idr, 3)
+                        dbTmpTotAmt = fgTmp.Item(idr, 4)
                         dQty = dQty - dbTmpQty
-                        dAmt1 = dAmt1 - dbTmpPrice
+                        dAmt1 = dAmt1 - dbTmpAmt
                         strTmp = sBf & "  x " & dbTmpQty
                         If LenB(strTmp) > 30 Then
                             sBuf = FixLenLeft(strTmp, 30)
                             If msPrintOrderNoAmt <> "Y" Then
-                                sBuf = sBuf & " " & FixLenRight(dbTmpAmt, 7)
+                                sBuf = sBuf & " " & FixLenRight(dbTmpTotAmt, 7)
                             End If
                             bmBase.EP_Put(pvPrinter, lPrinter, sBuf & vbCrLf)
                         Else
                             sBuf = FixLenLeft(strTmp, 30)
                             If msPrintOrderNoAmt <> "Y" Then
-                                sBuf = sBuf & " " & FixLenRight(dbTmpAmt, 7)
+                                sBuf = sBuf & " " & FixLenRight(dbTmpTotAmt, 7)
                             End If
                             bmBase.EP_Put(pvPrinter, lPrinter, sBuf & vbCrLf)
                         End If
-                        sBuf = "  -> " & strItemNo
+                        sBuf = "  -> " & strTmpRemark
                         bmBase.EP_Put(pvPrinter, lPrinter, sBuf & vbCrLf)
                         fgTmp.Item(idr, 0) = ""
                         idr = fgTmp.FindRow(sItemName, 1, 0)
@@ -377,7 +375,7 @@ SKIP_FOR_NEXT:
                 If mvPrintOrderListAll = "Y" Then
 
 
-                    dSC = Int((((dCheckAmt - dTAmt) * 10) / 100) + 0.5)
+                    dSC = Int((((dCheckAmt - dNoSvcAmt) * 10) / 100) + 0.5)
                     sBuf = "  " & _T("服務費") & ": " & Format(dSC, gAmtFmt) & _T("元") & ""
                     bmBase.EP_Put(pvPrinter, lPrinter, sBuf & vbCrLf)
                     sBuf = Chr(27) & "!" & Chr(48)
@@ -391,21 +389,21 @@ SKIP_FOR_NEXT:
                     sBuf = Chr(28) & "!" & Chr(0)
                     bmBase.EP_Put(pvPrinter, lPrinter, sBuf)
                 Else
-                    dSCTotal = 0 : dAmtTotal = 0
-                    CalcOrderService(sCheckDate, oOH.OrderPID, oOH.AreaNo, oOH.TblNo, oOH.TblName, dSC, dSCTotal, dAmtTotal)
-                    sBuf = "  " & _T("總消費") & ": " & Format(dSCTotal, gAmtFmt) & _T("元") & ""
+                    dOrderAmt = 0 : dDeductAmt = 0
+                    CalcOrderService(sOrderDate, oOH.OrderPID, oOH.AreaNo, oOH.TblNo, oOH.TblName, dSC, dOrderAmt, dDeductAmt)
+                    sBuf = "  " & _T("總消費") & ": " & Format(dOrderAmt, gAmtFmt) & _T("元") & ""
                     bmBase.EP_Put(pvPrinter, lPrinter, sBuf & vbCrLf)
                     sBuf = "  " & _T("服務費") & ": " & Format(dSC, gAmtFmt) & _T("元 ") & ""
                     bmBase.EP_Put(pvPrinter, lPrinter, sBuf & vbCrLf)
-                    If dAmtTotal <> 0 Then
-                        sBuf = "  " & _T("抵扣額") & ": " & Format(dAmtTotal, gAmtFmt) & _T("元 ") & ""
+                    If dDeductAmt <> 0 Then
+                        sBuf = "  " & _T("抵扣額") & ": " & Format(dDeductAmt, gAmtFmt) & _T("元 ") & ""
                         bmBase.EP_Put(pvPrinter, lPrinter, sBuf & vbCrLf)
                     End If
                     sBuf = Chr(27) & "!" & Chr(48)
                     bmBase.EP_Put(pvPrinter, lPrinter, sBuf)
                     sBuf = Chr(28) & "!" & Chr(12)
                     bmBase.EP_Put(pvPrinter, lPrinter, sBuf)
-                    dAmt = dSCTotal + dSC + dAmtTotal
+                    dAmt = dOrderAmt + dSC + dDeductAmt
                     sBuf = "    " & _T("合計") & ": " & Format(dAmt, gAmtFmt) & _T("元") & ""
                     bmBase.EP_Put(pvPrinter, lPrinter, sBuf & vbCrLf)
                     sBuf = Chr(27) & "!" & Chr(0) 'sys font
