@@ -37,8 +37,7 @@ Partial Public Class frmTM88
         If pvOrderDate <> "" Then sOPDate = pvOrderDate
 
         Dim oOrderH As New ORDERH
-        Dim sOrderPID As Object
-        Dim oItem As Object
+        Dim sListAllFlag As Object
         Dim sOrderH_Remark As Object
         Dim sItemName As Object
         Dim sItemType As Object
@@ -46,26 +45,24 @@ Partial Public Class frmTM88
         Dim sItemAmt As Object
         Dim sPriceCap As Object
         Dim sRemark As Object
-        Dim sOrderH_DC As Object
+        Dim sRemarkHead As Object
         Dim sOrderTime As Object
         Dim sOrderH_OrderUserID As Object
         Dim sServType As Object
-        Dim sAreaNo As Object
+        Dim sTakeOut As Object
         Dim sItemLine As Object
         Dim iCnt As Object
         Dim iListNo As Object
-        Dim sRefKPType_1 As Object
+        Dim sNoSvcAmt As Object
         Dim sSumAmt As Object
         Dim sTotalAmt As Object
         Dim sTotalQty As Object
         Dim lRow As Object
 
         '---------------------------------------------------------------------------------------------------
-        sOrderPID = pvOrderPID
-        '---------------------------------------------------------------------------------------------------
         vSQL = " SELECT *"
         vSQL = vSQL & " From ORDERH"
-        vSQL = vSQL & " Where OrderPID = " & QuotStr(sOrderPID, False)
+        vSQL = vSQL & " Where OrderPID = " & QuotStr(pvOrderPID, False)
         ' With no order date, only orders whose OPDate is null are read. Otherwise the order is
         ' matched on OrderDate.
         If sOPDate = "" Then
@@ -225,15 +222,15 @@ PrintM1:
         EP_Put(pvPrinter, hTM88, sCmd)
         sCmd = Chr(27) & "a" & Chr(0) '靠左列印
         EP_Put(pvPrinter, hTM88, sCmd)
-        sAreaNo = ""
+        sTakeOut = ""
 
         If Val(oOrderH.AreaNo) >= 90 Or oOrderH.TblNo = 0 Then
-            sAreaNo = _T("外帶", "")
+            sTakeOut = _T("外帶", "")
         Else
             '判斷桌號欄位，若為「外帶」即給予「外帶」區號
             Select Case Mid(oOrderH.TblName, 1, 2)
                 Case _T("外帶", ""), _T("外賣", ""), _T("外送", "")
-                    sAreaNo = _T("外帶", "")
+                    sTakeOut = _T("外帶", "")
             End Select
         End If
         ' The take-out number, taken from TblSeq, is printed only for table names starting with
@@ -241,8 +238,7 @@ PrintM1:
         If mvPrintTakeOutNo = "Y" Then
             Select Case Mid(oOrderH.TblName, 1, 2)
                 Case _T("外帶", ""), _T("外賣", "")
-                    sCmd = "      " + _T("號碼", "") & ": " & oOrderH.TblSeq & ""
-                    sValue = sCmd
+                    sValue = "      " + _T("號碼", "") & ": " & oOrderH.TblSeq & ""
                     EP_Put(pvPrinter, hTM88, sValue + vbCrLf)
             End Select
         End If
@@ -316,11 +312,11 @@ PrintM1:
         iCnt = 0
         sTotalQty = 0
         sOrderTime = ""
-        ' The list-all flag is copied into oItem and cleared at the first row whose OrderTime
+        ' The list-all flag is copied into sListAllFlag and cleared at the first row whose OrderTime
         ' equals pvOrderTime. This means the divider between earlier rounds and the current round
         ' prints at most once.
-        oItem = mvPrintOrderListAll
-        sRefKPType_1 = 0
+        sListAllFlag = mvPrintOrderListAll
+        sNoSvcAmt = 0
         iListNo = 0
         Do Until rs.EOF
 
@@ -342,7 +338,7 @@ PrintM1:
             sServType = rs("ServType") & ""
             ' An item remark starting with the take-out word forces ServType to take-out for that
             ' row.
-            sOrderH_DC = Mid(rs("Remark") & "", 1, 2)
+            sRemarkHead = Mid(rs("Remark") & "", 1, 2)
 
             '20150729
             If Mid(sItemName, Len(sItemName), 1) = ")" Then
@@ -352,11 +348,11 @@ PrintM1:
                 End Select
             End If
 
-            If sOrderH_DC = _T("外帶", "") Then
+            If sRemarkHead = _T("外帶", "") Then
                 sServType = _T("外帶", "")
             End If
 
-            If oItem = "Y" Then
+            If sListAllFlag = "Y" Then
                 If sOrderTime = pvOrderTime Then
                     If iCnt = 0 Then
                         '不動作
@@ -364,7 +360,7 @@ PrintM1:
                         sValue = " ~~~~~~~~~~~~~~~~~~~~~~~~~~~~ "
                         EP_Put(pvPrinter, hTM88, sValue + vbCrLf)
                     End If
-                    oItem = ""
+                    sListAllFlag = ""
                 End If
             End If
 
@@ -396,14 +392,14 @@ PrintM1:
                 Select Case sItemType
                     Case "NS", "NI", "SN", "SX", "AN", "TN", "IA"
                         '20160711 (處理飲料加冰飲料項外帶金額的點單，不可列印_未漂白，未包裝等Itemno，價格加到飲料項的)-----
-                        sRefKPType_1 = sRefKPType_1 + sItemAmt
+                        sNoSvcAmt = sNoSvcAmt + sItemAmt
                     Case Else
                         '20150615 (取消NO_SELL_ITEM這個ITEMCLASS判斷)-----
                         If mvTakeOutNS = "Y" Then
                             If Val(oOrderH.AreaNo) >= 90 Or oOrderH.TblNo = 0 Then '外帶
-                                sRefKPType_1 = sRefKPType_1 + sItemAmt
+                                sNoSvcAmt = sNoSvcAmt + sItemAmt
                             ElseIf sServType = _T("外帶", "") Then
-                                sRefKPType_1 = sRefKPType_1 + sItemAmt
+                                sNoSvcAmt = sNoSvcAmt + sItemAmt
                             End If
                         End If
                 End Select
@@ -428,40 +424,40 @@ PrintM1:
                         lRow = fgTmp.FindRow(sItemName, 1, 0)
                         Do Until lRow < 1
                             '-----------------------------------------------------------
-                            Dim sKey1 As Object
-                            Dim sKey2 As Object
-                            Dim sKey3 As Object
-                            Dim sKey4 As Object
-                            Dim sKey5 As Object
+                            Dim sGridLine As Object
+                            Dim sGridQty As Object
+                            Dim sGridAmt As Object
+                            Dim sGridRemark As Object
+                            Dim sGridTotAmt As Object
 
-                            sKey1 = fgTmp.Item(lRow, 0)
-                            sKey2 = fgTmp.Item(lRow, 1)
-                            sKey3 = fgTmp.Item(lRow, 2)
-                            sKey4 = fgTmp.Item(lRow, 3)
-                            sKey5 = fgTmp.Item(lRow, 4)
+                            sGridLine = fgTmp.Item(lRow, 0)
+                            sGridQty = fgTmp.Item(lRow, 1)
+                            sGridAmt = fgTmp.Item(lRow, 2)
+                            sGridRemark = fgTmp.Item(lRow, 3)
+                            sGridTotAmt = fgTmp.Item(lRow, 4)
 
                             '-----------------------------------------------------------
-                            iQty = iQty - sKey2
-                            sItemAmt = sItemAmt - sKey3
+                            iQty = iQty - sGridQty
+                            sItemAmt = sItemAmt - sGridAmt
 
-                            sKey1 = sItemLine & "  x " & sKey2
-                            If LenB(sKey1) > 24 Then
-                                sCmd = FixLenLeft(sKey1, 24)
+                            sGridLine = sItemLine & "  x " & sGridQty
+                            If LenB(sGridLine) > 24 Then
+                                sCmd = FixLenLeft(sGridLine, 24)
                                 If msPrintOrderNoAmt <> "Y" Then
-                                    sCmd = sCmd & " " & FixLenRight(sKey5, 5)
+                                    sCmd = sCmd & " " & FixLenRight(sGridTotAmt, 5)
                                 Else
                                 End If
                                 EP_Put(pvPrinter, hTM88, sCmd + vbCrLf)
                             Else
-                                sCmd = FixLenLeft(sKey1, 24)
+                                sCmd = FixLenLeft(sGridLine, 24)
                                 If msPrintOrderNoAmt <> "Y" Then
-                                    sCmd = sCmd & " " & FixLenRight(sKey5, 5)
+                                    sCmd = sCmd & " " & FixLenRight(sGridTotAmt, 5)
                                 Else
                                 End If
                                 EP_Put(pvPrinter, hTM88, sCmd + vbCrLf)
                             End If
                             '訂單備註的
-                            sValue = "  -> " & sKey4
+                            sValue = "  -> " & sGridRemark
                             EP_Put(pvPrinter, hTM88, sValue + vbCrLf)
                             '20151019 (LPT印表,列印下標為銷帳TmpFG的lrow會不對)-----
                             fgTmp.Item(lRow, 0) = ""
