@@ -6,13 +6,13 @@ Partial Public Class frmTM88
         TM_LPTCheck = False
 
         Dim rs As FitsRS : Dim rsH As FitsRS : Dim rsCheck As FitsRS
-        Dim s, s1, s11, sGUinoTitle, sGUino As String
+        Dim s, sInvHead0, sInvHead1, sInvHead2, sInvHead3 As String
         Dim sPayTypeDscp As String
 
         Dim cmdLine As String = "", strPrint As String = ""
         Dim nPort As IntPtr
         Dim msPrintCashier As String = ""
-        Dim sCardType As String, sCardType1 As String
+        Dim sInvNo As String, sCardType As String
 
         Dim vCheckAmt
         Dim vOrderAmt, vService, vTax, vDeduct, vDeductAmt, sRemark
@@ -100,8 +100,8 @@ Partial Public Class frmTM88
                     End If
                 End If
 
+                sInvNo = ""
                 sCardType = ""
-                sCardType1 = ""
                 If vBillTime <> "" And _
                     msPrintCheckInvNo = "Y" Then    '列印發票號碼
                     vSQL = "Select * From INVOICE "
@@ -110,12 +110,12 @@ Partial Public Class frmTM88
                     vSQL = vSQL & " ORDER BY InvNo"
                     rs = goFC.Execute(vSQL)
                     Do Until rs.EOF
-                        If sCardType = "" Then
-                            sCardType = rs("InvNo") & ""
-                            sCardType1 = rs("CardType") & ""
+                        If sInvNo = "" Then
+                            sInvNo = rs("InvNo") & ""
+                            sCardType = rs("CardType") & ""
                         Else
-                            sCardType = sCardType & "/" & rs("InvNo") & ""
-                            sCardType1 = sCardType1 & "/" & rs("CardType") & ""
+                            sInvNo = sInvNo & "/" & rs("InvNo") & ""
+                            sCardType = sCardType & "/" & rs("CardType") & ""
                         End If
                         rs.MoveNext()
                     Loop
@@ -123,12 +123,12 @@ Partial Public Class frmTM88
 
                 If sPayTypeDscp = _T("信用卡", "") Then
                     If gvInputCardType = "Y" Then
-                        mvPayTypeDscp = mvPayTypeDscp & "" & sCardType1
+                        mvPayTypeDscp = mvPayTypeDscp & "" & sCardType
                     End If
                 End If
 
-                Dim vOrderDate As String, vOrderUserID As String, vPreBillID As String
-                vOrderDate = "" : vOrderUserID = "" : vPreBillID = ""
+                Dim vTblName As String, vTblSeq As String, vPreBillID As String
+                vTblName = "" : vTblSeq = "" : vPreBillID = ""
                 If msPrintCheckSort = "Y" Then
                     vSQL = "SELECT i.OrderPID, i.TblName, i.TblSeq, i.TypeNo "
                     vSQL = vSQL & "   , i.ItemType, i.ItemName "
@@ -150,8 +150,8 @@ Partial Public Class frmTM88
                 rs = goFC.Execute(vSQL)
                 If Not rs.EOF Then
                     vOrderPID = rs!OrderPID & ""
-                    vOrderDate = rs!TblName & ""
-                    vOrderUserID = rs!TblSeq & ""
+                    vTblName = rs!TblName & ""
+                    vTblSeq = rs!TblSeq & ""
                     mvOrderPID = vOrderPID
                 Else
                     vSQL = "SELECT *"
@@ -161,8 +161,8 @@ Partial Public Class frmTM88
                     rsH = goFC.Execute(vSQL)
                     If Not rsH.EOF Then
                         vOrderPID = rsH!OrderPID & ""
-                        vOrderDate = rsH!TblName & ""
-                        vOrderUserID = rsH!TblSeq & ""
+                        vTblName = rsH!TblName & ""
+                        vTblSeq = rsH!TblSeq & ""
                     End If
                 End If
 
@@ -180,9 +180,9 @@ Partial Public Class frmTM88
                 End Select
 
                 If mvPrintTakeOutNo = "Y" Then
-                    Select Case Mid(vOrderDate, 1, 2)
+                    Select Case Mid(vTblName, 1, 2)
                         Case _T("外帶", ""), _T("外賣", "")
-                            cmdLine = "      " & _T("號碼", "") & ": " & vOrderUserID & ""
+                            cmdLine = "      " & _T("號碼", "") & ": " & vTblSeq & ""
                             Call PortPut(nPort, cmdLine & vbCrLf)
                     End Select
                 End If
@@ -203,10 +203,10 @@ Partial Public Class frmTM88
                     If mvPrintCheckNoTblName = "Y" Then
                     Else
                         If msPrintNoSeqNo = "Y" Then
-                            cmdLine = "     " & vOrderDate
+                            cmdLine = "     " & vTblName
                             Call PortPut(nPort, cmdLine & vbCrLf)
                         Else
-                            cmdLine = "     " & vOrderDate & "-" & vOrderUserID
+                            cmdLine = "     " & vTblName & "-" & vTblSeq
                             Call PortPut(nPort, cmdLine & vbCrLf)
                         End If
                     End If
@@ -214,9 +214,9 @@ Partial Public Class frmTM88
                     If mvPrintCheckNoTblName = "Y" Then
                     Else
                         If msPrintNoSeqNo = "Y" Then
-                            cmdLine = "[" & _T("帳單", "") & "] " & vOrderDate
+                            cmdLine = "[" & _T("帳單", "") & "] " & vTblName
                         Else
-                            cmdLine = "[" & _T("帳單", "") & "] " & vOrderDate & "-" & vOrderUserID
+                            cmdLine = "[" & _T("帳單", "") & "] " & vTblName & "-" & vTblSeq
                         End If
                         Call PortPut(nPort, cmdLine & vbCrLf)
                     End If
@@ -232,33 +232,33 @@ Partial Public Class frmTM88
                 Call PortPut(nPort, cmdLine)
 
 
-                s1 = "" : s11 = "" : sGUinoTitle = "" : sGUino = ""
+                sInvHead0 = "" : sInvHead1 = "" : sInvHead2 = "" : sInvHead3 = ""
                 If msPrintCheckInvHead = "Y" Then
-                    If goFC.GetParamValue("InvHead0", s1) = True Then
-                        s1 = UCase(s1)
+                    If goFC.GetParamValue("InvHead0", sInvHead0) = True Then
+                        sInvHead0 = UCase(sInvHead0)
                     End If
-                    If goFC.GetParamValue("InvHead1", s11) = True Then
-                        s11 = UCase(s11)
+                    If goFC.GetParamValue("InvHead1", sInvHead1) = True Then
+                        sInvHead1 = UCase(sInvHead1)
                     End If
-                    If goFC.GetParamValue("InvHead2", sGUinoTitle) = True Then
-                        sGUinoTitle = UCase(sGUinoTitle)
+                    If goFC.GetParamValue("InvHead2", sInvHead2) = True Then
+                        sInvHead2 = UCase(sInvHead2)
                     End If
-                    If goFC.GetParamValue("InvHead3", sGUino) = True Then
-                        sGUino = UCase(sGUino)
+                    If goFC.GetParamValue("InvHead3", sInvHead3) = True Then
+                        sInvHead3 = UCase(sInvHead3)
                     End If
-                    cmdLine = "" & s1
+                    cmdLine = "" & sInvHead0
                     Call PortPut(nPort, cmdLine & vbCrLf)
-                    If s11 <> "" Then
-                        cmdLine = s11
+                    If sInvHead1 <> "" Then
+                        cmdLine = sInvHead1
                         Call PortPut(nPort, cmdLine & vbCrLf)
                     End If
-                    If sGUinoTitle <> "" Then
-                        cmdLine = sGUinoTitle
+                    If sInvHead2 <> "" Then
+                        cmdLine = sInvHead2
                         Call PortPut(nPort, cmdLine & vbCrLf)
                     End If
-                    If s11 & sGUinoTitle = "" Then sGUino = ""
-                    If sGUino <> "" Then
-                        cmdLine = sGUino
+                    If sInvHead1 & sInvHead2 = "" Then sInvHead3 = ""
+                    If sInvHead3 <> "" Then
+                        cmdLine = sInvHead3
                         Call PortPut(nPort, cmdLine & vbCrLf)
                     End If
                 End If
@@ -344,7 +344,7 @@ Partial Public Class frmTM88
 
                 If vBillTime <> "" And
                     msPrintCheckInvNo = "Y" Then    '列印發票號碼
-                    cmdLine = _T("發票號碼", "") & ": " & sCardType
+                    cmdLine = _T("發票號碼", "") & ": " & sInvNo
                     Call PortPut(nPort, cmdLine & vbCrLf)
                 End If
                 cmdLine = Chr(27) & Chr(33) & Chr(0)
@@ -386,7 +386,7 @@ Partial Public Class frmTM88
                     sItemName = vItemName
                     If vServType <> "" Then
                         If mvChkNoServType <> "Y" Then
-                            Select Case Mid(vOrderDate, 1, 2)
+                            Select Case Mid(vTblName, 1, 2)
                                 Case _T("外賣", ""), _T("外帶", ""), _T("外送", "")
                                 Case Else
                                     sItemName = sItemName & "[" & vServType & "]"
@@ -674,7 +674,7 @@ NextRecHid:
                     Call PortPut(nPort, s)
                 End If
 
-                If vOrderDate = _T("會員加值", "") Then
+                If vTblName = _T("會員加值", "") Then
                     If gvCustCheckType = "4" Then   '過渡期
                         s = _T("加值後餘額", "") & ": " & Format(vVIPPoint, "#,##0")
                         s = s & vbLf
