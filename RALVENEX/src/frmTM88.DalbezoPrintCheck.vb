@@ -22,7 +22,7 @@ Partial Public Class frmTM88
         Dim lvAmt, lvBillTime, lvBillTime2 As String
         Dim lvDiscount As Decimal
 
-        Dim lvID, lvMnemonic, lvMenuCodeNo As String
+        Dim lvItemName, lvMnemonic, lvMenuCodeNo As String
         Dim lvQID, lvTotalAmt, lvTaxAmt, lvTaxRate, lvTotalOrderAmt, lvListAmt, lvBillAmt As Integer
         Dim lvRoundAdj As Integer
         Dim lvRs, lvRs1, lvInvRs As FitsRS
@@ -33,7 +33,7 @@ Partial Public Class frmTM88
         Dim lvPrint, lvCenterID As String
         Dim lvBillNL, lvRecoveryPass, lvItemPName As String
         Dim lvCRC, lvPWErr As Integer
-        Dim lvTblName, lvTblSeq As String
+        Dim lvTblName As String
         Dim lvCheckNo, lvListAmtStr, lvServ, lvCheckServ As String
         Dim lvCustTotal, lvCustNO As String
         Dim lvTotalOrderAmtStr, lvRoundAdjStr As String
@@ -54,9 +54,9 @@ Partial Public Class frmTM88
         Dim lvPayPlusName As String
         Dim lvFreeTableAmt As Integer
 
-        Dim liCol, liRow, liRow2, liRow3, liRow4 As Integer
+        Dim liCol, liItemQty, liRow2, liRow3, liRow4 As Integer
 
-        Dim lvServType, lvRemark, lvTblGuessAmt, lvTblGuessSeq, lvCheckDiscAppNo As String
+        Dim lvServType, lvRemark, lvOrderPID, lvTblSeq, lvCheckDiscAppNo As String
         Dim lvMsgErr As String
         Dim lvRefServType As String
 
@@ -68,7 +68,7 @@ Partial Public Class frmTM88
         Dim lvServFT1, lvServFT2, lvServFT3 As String
         Dim lvFiller2, lvError, sDTType As String
 
-        Dim lvPrices, lvEscP_DH, lvInvHead0, lvInvHead1, lvInvHead2, lvInvHead3 As String
+        Dim lvItemLine, lvEscP_DH, lvInvHead0, lvInvHead1, lvInvHead2, lvInvHead3 As String
         Dim lvATax As Integer
 
         Dim ComPortID As IntPtr
@@ -238,8 +238,8 @@ Partial Public Class frmTM88
             End If
 
             lvTblName = ""
-            lvTblGuessAmt = ""
-            lvTblGuessSeq = ""
+            lvOrderPID = ""
+            lvTblSeq = ""
             vSQL = "SELECT *"
             vSQL = vSQL + " From ORDERI"
             vSQL = vSQL + " WHERE RefCheckNo = " & QuotStr(pvCheckNo)
@@ -249,10 +249,10 @@ Partial Public Class frmTM88
             lvRs1 = goFC.Execute(vSQL)
             If lvRs1.EOF = False Then
 
-                lvTblGuessAmt = lvRs1.Fields("OrderPID") & ""
+                lvOrderPID = lvRs1.Fields("OrderPID") & ""
                 lvTblName = lvRs1.Fields("TblName") & ""
-                lvTblGuessSeq = lvRs1.Fields("TblSeq") & ""
-                mvOrderPID = lvTblGuessAmt
+                lvTblSeq = lvRs1.Fields("TblSeq") & ""
+                mvOrderPID = lvOrderPID
 
             Else
                 vSQL = "SELECT *"
@@ -261,9 +261,9 @@ Partial Public Class frmTM88
                 vSQL = vSQL + " order by OrderPID "
                 lvRs = goFC.Execute(vSQL)
                 If lvRs.EOF = False Then
-                    lvTblGuessAmt = lvRs.Fields("OrderPID") & ""
+                    lvOrderPID = lvRs.Fields("OrderPID") & ""
                     lvTblName = lvRs.Fields("TblName") & ""
-                    lvTblGuessSeq = lvRs.Fields("TblSeq") & ""
+                    lvTblSeq = lvRs.Fields("TblSeq") & ""
                 End If
             End If
             lvCheckNo = pvCheckNo
@@ -279,7 +279,7 @@ Partial Public Class frmTM88
             If msPrintNoSeqNo = "Y" Then
                 PrintData = "[" + _T("帳單") + "]" + lvTblName + vbCrLf
             Else
-                PrintData = "[" + _T("帳單") + "]" + lvTblName + "-" + lvTblGuessSeq + vbCrLf
+                PrintData = "[" + _T("帳單") + "]" + lvTblName + "-" + lvTblSeq + vbCrLf
             End If
 
             Call PortPut(ComPortID, PrintData)
@@ -387,28 +387,28 @@ Partial Public Class frmTM88
                 Call PortPut(ComPortID, PrintData)
             End If
 
-            liRow = 0
+            liItemQty = 0
             liCol = 0
             lvATax = 0
 
             Do While lvRs1.EOF = False
 
-                lvID = lvRs1.Fields("ItemName") & ""
+                lvItemName = lvRs1.Fields("ItemName") & ""
                 lvItemType = lvRs1.Fields("ItemType") & ""
                 lvPriceCap = lvRs1.Fields("PriceCap") & ""
                 lvPrice = Val(lvRs1.Fields("Price") & "")
                 lvTypeNo = Val(lvRs1.Fields("TypeNo") & "")
                 lvQty = Val(lvRs1.Fields("Qty") & "")
                 lvListAmt = Val(lvRs1.Fields("Amt") & "")
-                lvTblGuessAmt = lvRs1.Fields("OrderPID") & ""
+                lvOrderPID = lvRs1.Fields("OrderPID") & ""
                 lvRefKPType = lvRs1.Fields("RefKPType") & ""
                 lvServType = lvRs1.Fields("ServType") & ""
                 lvRemark = lvRs1.Fields("Remark") & ""
 
                 '消費未含稅、消費含稅
-                If RightFS(lvID, 2) = ".." And lvPrice = 0 Then  '消費
+                If RightFS(lvItemName, 2) = ".." And lvPrice = 0 Then  '消費
                 Else
-                    lvItemPName = lvID
+                    lvItemPName = lvItemName
                     ' The service type is appended unless mvChkNoServType is "Y" or the table name
                     ' starts with 外賣, 外帶 or 外送.
                     If lvServType <> "" Then
@@ -427,37 +427,37 @@ Partial Public Class frmTM88
                     ' up in lvATax.
                     Select Case lvItemType
                         Case "S1", "SN"
-                            liRow = liRow + lvQty
+                            liItemQty = liItemQty + lvQty
                         Case "S2", "S3", "SX"
                             lvItemPName = " -" & lvItemPName
-                            liRow = liRow + lvQty
+                            liItemQty = liItemQty + lvQty
                         Case "A1", "T1", "AN", "TN"
                             lvItemPName = " (" & lvItemPName & ")"
                         Case "NT"
                             lvATax = lvATax + lvListAmt
-                            liRow = liRow + lvQty
+                            liItemQty = liItemQty + lvQty
                         Case Else
-                            liRow = liRow + lvQty
+                            liItemQty = liItemQty + lvQty
                     End Select
 
-                    lvPrices = ""
+                    lvItemLine = ""
                     If lvPriceCap = "" Then
-                        lvPrices = lvPrices & lvItemPName
+                        lvItemLine = lvItemLine & lvItemPName
                     Else
-                        lvPrices = lvPrices & lvItemPName & "-" & lvPriceCap
+                        lvItemLine = lvItemLine & lvItemPName & "-" & lvPriceCap
                     End If
-                    lvPrices = lvPrices & " x" & CStr(lvQty)        ' 判斷全行字節數
+                    lvItemLine = lvItemLine & " x" & CStr(lvQty)        ' 判斷全行字節數
                     ' LenB counts bytes, so wide characters take two columns. The line is 22
                     ' columns of text, a space, and a 5-column right-aligned amount, which gives
                     ' 28 columns and matches the dashed rule. For example, "Tea x2" with amount 45
                     ' fits on one line. A longer name goes on its own line, and the amount follows
                     ' on the next line.
-                    If LenB(lvPrices) <= 22 Then
-                        PrintData = FixLenLeft(lvPrices, 22)
+                    If LenB(lvItemLine) <= 22 Then
+                        PrintData = FixLenLeft(lvItemLine, 22)
                         PrintData = PrintData + " " + FixLenRight(CStr(lvListAmt), 5)
                         Call PortPut(ComPortID, PrintData + vbCrLf)
                     Else
-                        PrintData = lvPrices
+                        PrintData = lvItemLine
                         Call PortPut(ComPortID, PrintData + vbCrLf)
                         PrintData = Space(22) + " " + FixLenRight(CStr(lvListAmt), 5)
                         Call PortPut(ComPortID, PrintData + vbCrLf)
@@ -465,8 +465,8 @@ Partial Public Class frmTM88
 
 
                     If lvRemark <> "" Then
-                        lvPrices = "  **" + lvRemark
-                        PrintData = lvPrices
+                        lvItemLine = "  **" + lvRemark
+                        PrintData = lvItemLine
                         Call PortPut(ComPortID, PrintData + vbCrLf)
                     End If
                 End If
@@ -484,7 +484,7 @@ Partial Public Class frmTM88
             Call PortPut(ComPortID, PrintData + vbCrLf)
 
             ' The count is the sum of Qty over counted lines, not the number of rows.
-            PrintData = "          <" & _T("計") + ": " + CStr(liRow) + _T("份") & ">"
+            PrintData = "          <" & _T("計") + ": " + CStr(liItemQty) + _T("份") & ">"
             Call PortPut(ComPortID, PrintData + vbCrLf)
 
             ' The discount is printed as a negative amount, right-aligned in 8 columns. The
