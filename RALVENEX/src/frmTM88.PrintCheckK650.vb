@@ -19,7 +19,7 @@ Partial Public Class frmTM88
         Dim lrCK As FitsRS
         Dim lsText As String
         Dim lsItem As String
-        Dim lsTmp As String
+        Dim lsPrice As String
         Dim liAmt As Integer
         Dim liCheckAmt As Integer
         Dim lsChkNo As String
@@ -32,10 +32,10 @@ Partial Public Class frmTM88
         Dim lsInvHead3 As String
         Dim lsInvNo As String
         Dim lbType As String
-        Dim lsTmp2 As String
+        Dim lsItemLine As String
         Dim lsEscP_DH As String
         Dim ldeDiscount As Decimal
-        Dim liValue As Integer
+        Dim liItemQty As Integer
         Dim liOrderAmt As Integer
         Dim liQty As Integer
         Dim liDeductAmt As Integer
@@ -67,9 +67,9 @@ Partial Public Class frmTM88
         Dim lsRemark As String
         Dim lsItemRemark As String
         Dim lsProdName As String
-        Dim lsName As String
+        Dim lsTblName As String
         Dim lsTblNo As String
-        Dim lsNameNo As String
+        Dim lsTblSeq As String
 
         PrintCheck_K650 = False
         lsEscP_DH = ""
@@ -126,9 +126,9 @@ Partial Public Class frmTM88
         lsTBBegin = ""
         lsInvNo = ""
         lsBuf = ""
-        lsName = ""
+        lsTblName = ""
         lsTblNo = ""
-        lsNameNo = ""
+        lsTblSeq = ""
 
         '明細
         vSQL = "SELECT *"
@@ -142,8 +142,8 @@ Partial Public Class frmTM88
         ' parts.
         If Not lrCO.EOF Then
             lsPIDStr = lrCO!OrderPID & ""
-            lsName = lrCO!TblName & ""
-            lsNameNo = lrCO!TblSeq & ""
+            lsTblName = lrCO!TblName & ""
+            lsTblSeq = lrCO!TblSeq & ""
         Else
             vSQL = "SELECT *"
             vSQL = vSQL & " FROM ORDERH h "
@@ -153,8 +153,8 @@ Partial Public Class frmTM88
 
             If Not lrVMI.EOF Then
                 lsPIDStr = lrVMI!OrderPID & ""
-                lsName = lrVMI!TblName & ""
-                lsNameNo = lrVMI!TblSeq & ""
+                lsTblName = lrVMI!TblName & ""
+                lsTblSeq = lrVMI!TblSeq & ""
             End If
         End If
 
@@ -165,7 +165,7 @@ Partial Public Class frmTM88
         lsItem = Chr(28) & "!" & Chr(12) : bmBase.PortPut(lnPort, lsItem)
 
         lsItem = Chr(27) & "a" & Chr(0) : bmBase.PortPut(lnPort, lsItem)
-        lsItem = "[" & bmBase._T("帳單", "") & "]" & lsName & "-" & lsNameNo & vbNewLine
+        lsItem = "[" & bmBase._T("帳單", "") & "]" & lsTblName & "-" & lsTblSeq & vbNewLine
         bmBase.PortPut(lnPort, lsItem)
 
         lsItem = Chr(27) & "d" & Chr(1) : bmBase.PortPut(lnPort, lsItem)
@@ -239,9 +239,9 @@ Partial Public Class frmTM88
             lsItemName = lrCO!ItemName & ""
             lsItemType = lrCO!ItemType & ""
             lsPriceCap = lrCO!PriceCap & ""
-            lsTmp = Val(lrCO!Price & "")
+            lsPrice = Val(lrCO!Price & "")
             lsTypeNo = Val(lrCO!TypeNo & "")
-            liValue = Val(lrCO!Qty & "")
+            liItemQty = Val(lrCO!Qty & "")
             liAmt = Val(lrCO!Amt & "")
             lsPIDStr = lrCO!OrderPID & ""
             lsRefKPType = lrCO!RefKPType & ""
@@ -249,7 +249,7 @@ Partial Public Class frmTM88
             lsItemRemark = lrCO!Remark & ""
             ' Lines whose name ends in ".." and whose price is 0 are not printed and not counted
             ' in liQty.
-            If bmBase.RightFS(lsItemName, 2) = ".." And lsTmp = 0 Then
+            If bmBase.RightFS(lsItemName, 2) = ".." And lsPrice = 0 Then
                 GoTo NextCO
             End If
             lsProdName = lsItemName
@@ -258,44 +258,44 @@ Partial Public Class frmTM88
             ' parentheses and left out of the total count. S2/S3/SX are indented with " -".
             Select Case lsItemType
                 Case "S1", "SN"
-                    liQty = liQty + liValue
+                    liQty = liQty + liItemQty
                 Case "S2", "S3", "SX"
-                    lsProdName = " -" & lsProdName : liQty = liQty + liValue
+                    lsProdName = " -" & lsProdName : liQty = liQty + liItemQty
                 Case "A1", "T1", "AN", "TN"
                     lsProdName = " (" & lsProdName & ")"
                 Case "NT"
-                    liNTAmt = liNTAmt + liAmt : liQty = liQty + liValue
+                    liNTAmt = liNTAmt + liAmt : liQty = liQty + liItemQty
                 Case Else
-                    liQty = liQty + liValue
+                    liQty = liQty + liItemQty
             End Select
 
-            lsTmp2 = ""
+            lsItemLine = ""
             If lsPriceCap = "" Then
-                lsTmp2 = lsTmp2 + lsProdName
+                lsItemLine = lsItemLine + lsProdName
             Else
-                lsTmp2 = lsTmp2 + lsProdName + "-" + lsPriceCap
+                lsItemLine = lsItemLine + lsProdName + "-" + lsPriceCap
             End If
 
-            lsTmp2 = lsTmp2 & " x " & liValue
+            lsItemLine = lsItemLine & " x " & liItemQty
 
 
             ' The layout is 22 columns for name and quantity, a space, then the amount
             ' right-aligned in 5 columns, 28 columns in all. For example "Tea x 2" is padded to 22
             ' and followed by "   60". A longer text gets its own line, and the amount goes to the
             ' same column on the next line.
-            If bmBase.LenB(lsTmp2) <= 22 Then
-                lsItem = bmBase.FixLenLeft(lsTmp2, 22)
+            If bmBase.LenB(lsItemLine) <= 22 Then
+                lsItem = bmBase.FixLenLeft(lsItemLine, 22)
                 lsItem = lsItem & " " & bmBase.FixLenRight(liAmt, 5)
                 bmBase.PortPut(lnPort, lsItem & vbNewLine)
             Else
-                lsItem = lsTmp2 : bmBase.PortPut(lnPort, lsItem & vbNewLine)
+                lsItem = lsItemLine : bmBase.PortPut(lnPort, lsItem & vbNewLine)
                 lsItem = Space(22) & " " & bmBase.FixLenRight(liAmt, 5)
                 bmBase.PortPut(lnPort, lsItem & vbNewLine)
             End If
 
             ' The item remark prints on its own line under the item it belongs to.
             If lsItemRemark <> "" Then
-                lsTmp2 = "  **" & lsItemRemark : lsItem = lsTmp2 : bmBase.PortPut(lnPort, lsItem & vbNewLine)
+                lsItemLine = "  **" & lsItemRemark : lsItem = lsItemLine : bmBase.PortPut(lnPort, lsItem & vbNewLine)
             End If
 
 NextCO:
