@@ -7,13 +7,13 @@ Partial Public Class frmTM88
                          , ByVal pvKPItem As String, ByVal pvItemCount As Integer, ByVal pvServID As String)
         On Error GoTo ErrHandler
         PrintKPortItem = False
-        Dim vQty, vPrice, vAmt, vItemName, vLNO, vRTable, vOrderTime, vSQL, vStr, vRemark, vItemType, vPriceCap, vRNO, vOrderPID
+        Dim vQty, vPrice, vAmt, vItemName, vLNO, vTblName, vOrderTime, vTableFmt, vStr, vRemark, vItemType, vPriceCap, vRNO, vOrderPID
         Dim vNextType
         Dim vNextItemName, vNextQty
         Dim vErr As Boolean = False
         vRNO = pRST("RNo")
         vOrderPID = pRST("OrderPID")
-        vRTable = "" & pRST("TblName")
+        vTblName = "" & pRST("TblName")
         vOrderTime = pRST("OrderTime")
         vLNO = pRST("ListNo")
         vItemName = pRST("ItemName")
@@ -48,9 +48,9 @@ Partial Public Class frmTM88
             ' shows OrderPID in the table slot.
             Select Case gvHideTimeMark
                 Case "Y"
-                    .Text = pvPrintSNo & _T("  桌號: ") & vRTable & "" & vbCrLf
+                    .Text = pvPrintSNo & _T("  桌號: ") & vTblName & "" & vbCrLf
                 Case "P"
-                    .Text = pvPrintSNo & _T("  桌號: ") & vRTable & "" & vbCrLf
+                    .Text = pvPrintSNo & _T("  桌號: ") & vTblName & "" & vbCrLf
                 Case Else
                     .Text = pvPrintSNo & _T("  桌號: ") & vOrderPID & "" & vbCrLf
             End Select
@@ -78,7 +78,7 @@ Partial Public Class frmTM88
             .TextAlign = vbLeftTop
             ' Two-column table: the dish is left-aligned at 2800 wide, and the quantity or tag is
             ' centred at 850.
-            vSQL = "<2800|^850;"
+            vTableFmt = "<2800|^850;"
             .TableBorder = VSPrinter8Lib.TableBorderSettings.tbTopBottom
             .SpaceBefore = 50
             .LineSpacing = 110
@@ -104,7 +104,7 @@ Partial Public Class frmTM88
             If vQty = 0 And vAmt = 0 Then
                 vStr = _T("[快]") & vItemName & vRemark & _T("|快上;")
             End If
-            .AddTable(vSQL, "", vStr)
+            .AddTable(vTableFmt, "", vStr)
             ' Set menus print their following add-on rows (A1/T1/AN/TN) and consume them. On a
             ' non-add-on row the cursor steps back one, so that row is left unread.
             If vItemType = "S1" Or vItemType = "SN" Then
@@ -134,7 +134,7 @@ L_STOP:
                 .FontSize = 14
                 .FontBold = True
                 .Paragraph = ""
-                vStr = "" & vRTable
+                vStr = "" & vTblName
                 .Paragraph = vStr
             End If
             'BEEP KP Port
