@@ -31,7 +31,7 @@ Partial Public Class frmTM88
         Dim RNo As Object
         Dim ItemRemark As Object
         Dim ItemName As Object
-        Dim iSql As String
+        Dim sTitle As String
         Dim Qty As Object
         Dim PriceCap As Object
         Dim Remark As Object
@@ -48,8 +48,8 @@ Partial Public Class frmTM88
         Dim OrderPID As Object
         Dim TblName As Object
 
-        Dim mvFu, mvFuN
-        Dim c1, c2, c4 As Object
+        Dim vAddOns, vAddOnRemark
+        Dim c1, vTableFmt, vCapTail As Object
 
         RNo = pRST.Item("RNo")
         OrderPID = pRST.Item("OrderPID") & ""                           '送單單號(桌號+序號)
@@ -133,12 +133,11 @@ Partial Public Class frmTM88
             ' For example, station "K", print number "12", split 2 and name "A5" give "K-12-2
             ' A5".
             If pvSplitCount > 0 Then
-                iSql = pvKPName & "-" & pvPrintSNo & "-" & CStr(pvSplitCount) & "  " & sPrintName
+                sTitle = pvKPName & "-" & pvPrintSNo & "-" & CStr(pvSplitCount) & "  " & sPrintName
             Else
-                iSql = pvKPName & "-" & pvPrintSNo & " " & mvTblPreFix & " " & sPrintName
+                sTitle = pvKPName & "-" & pvPrintSNo & " " & mvTblPreFix & " " & sPrintName
             End If
-            c1 = iSql
-            .Text = c1
+            .Text = sTitle
             .FontBold = False
             .TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
             .CurrentX = 0
@@ -190,19 +189,19 @@ Partial Public Class frmTM88
             .FontBold = True
             .FontSize = mvKPItemFontSize
             .TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
-            c2 = "<2800|^850;"
+            vTableFmt = "<2800|^850;"
             .TableBorder = VSPrinter8Lib.TableBorderSettings.tbTopBottom
             .SpaceBefore = 30
             .LineSpacing = 110
 
             '價格放最後
-            c4 = ""
+            vCapTail = ""
             ' Moving PriceCap to the quantity column shifts 50 from the item column (2800 to 2750)
             ' to the quantity column (850 to 900). The total stays 3650.
             If mvKPPriceCapTail = "Y" Then
-                c2 = "<2750|^900;"
+                vTableFmt = "<2750|^900;"
                 If PriceCap <> "" Then
-                    c4 = PriceCap
+                    vCapTail = PriceCap
                 End If
             Else
                 If PriceCap <> "" Then
@@ -224,28 +223,28 @@ Partial Public Class frmTM88
             Select Case Qty
                 Case Is < 0
                     c1 = _T("[退]") & ItemName & " " & Remark & " " & CStr(Qty) & _T("|[退];")
-                    .AddTable(c2, "", c1)
+                    .AddTable(vTableFmt, "", c1)
                 Case 0
                     c1 = _T("[快]") & ItemName & Remark & _T("|快上;")
-                    .AddTable(c2, "", c1)
+                    .AddTable(vTableFmt, "", c1)
                 Case Is > 0
                     ' A split ticket stands for a single unit, so it prints quantity 1 whatever
                     ' the line's total.
                     If pvSplitCount > 0 Then
                         '快品無單一數量
-                        c1 = ItemName & Remark & "|" & "1" & c4 & ";"
-                        .AddTable(c2, "", c1)
+                        c1 = ItemName & Remark & "|" & "1" & vCapTail & ";"
+                        .AddTable(vTableFmt, "", c1)
                         Exit Select
                     End If
-                    c1 = ItemName & Remark & "|" & Qty & c4 & ";"
-                    .AddTable(c2, "", c1)
+                    c1 = ItemName & Remark & "|" & Qty & vCapTail & ";"
+                    .AddTable(vTableFmt, "", c1)
             End Select
 
             Select Case ItemType
                 ' When the current row is itself an add-on, no add-on list is gathered.
                 Case "A1", "T1", "AN", "TN"
                 Case Else
-                    mvFu = ""
+                    vAddOns = ""
                     ' Walks forward from the main item row and consumes each following add-on row
                     ' (A1, T1, AN, TN). On reaching a non-add-on row it steps back one, and at EOF
                     ' it returns to the last row. Either way pRST is left on the last row this
@@ -258,9 +257,9 @@ Partial Public Class frmTM88
                             Case "A1", "T1", "AN", "TN"
                                 RNo = ValFS(pRST.Item("RNo") & "")
                                 Qty = ValFS(pRST.Item("Qty") & "")
-                                mvFuN = pRST.Item("Remark") & ""            'ITEMRMK -> Remark (20160708)
-                                If mvFuN <> "" Then
-                                    mvFuN = "-" & mvFuN
+                                vAddOnRemark = pRST.Item("Remark") & ""            'ITEMRMK -> Remark (20160708)
+                                If vAddOnRemark <> "" Then
+                                    vAddOnRemark = "-" & vAddOnRemark
                                 End If
                                 ' In one-per-line mode, add-ons "A" qty 2 with remark "x" and "B"
                                 ' qty 1 print as "A*2 -x" and "B " on separate lines. Otherwise
@@ -271,16 +270,16 @@ Partial Public Class frmTM88
                                     Else
                                         Qty = ""
                                     End If
-                                    If mvFu = "" Then
-                                        mvFu = pRST.Item("ItemName") & Qty & " " & mvFuN
+                                    If vAddOns = "" Then
+                                        vAddOns = pRST.Item("ItemName") & Qty & " " & vAddOnRemark
                                     Else
-                                        mvFu = mvFu & vbCrLf & pRST.Item("ItemName") & Qty & " " & mvFuN
+                                        vAddOns = vAddOns & vbCrLf & pRST.Item("ItemName") & Qty & " " & vAddOnRemark
                                     End If
                                 Else
                                     If Qty > 1 Then
-                                        mvFu = mvFu & "/" & pRST.Item("ItemName") & "*" & Qty & mvFuN
+                                        vAddOns = vAddOns & "/" & pRST.Item("ItemName") & "*" & Qty & vAddOnRemark
                                     Else
-                                        mvFu = mvFu & "/" & pRST.Item("ItemName") & mvFuN
+                                        vAddOns = vAddOns & "/" & pRST.Item("ItemName") & vAddOnRemark
                                     End If
                                 End If
 
@@ -297,8 +296,8 @@ Partial Public Class frmTM88
                                 Exit Do
                         End Select
                     Loop
-                    If mvFu <> "" Then
-                        .AddTable("150|3500;", "", "|" & mvFu & ";")
+                    If vAddOns <> "" Then
+                        .AddTable("150|3500;", "", "|" & vAddOns & ";")
                     End If
             End Select
 
