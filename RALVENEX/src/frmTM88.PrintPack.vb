@@ -24,18 +24,17 @@ Partial Public Class frmTM88
         On Error GoTo ErrHand
         PrintPack = False
         Dim oORDERH As ORDERH
-        Dim vItemPrice As Object
-        Dim vHidePriceMark As Object
+        Dim vItemAmt As Object
+        Dim vNoBell As Object
         Dim vAddr1 As Object
         Dim vAddr2 As Object
         Dim vCustName As Object
-        Dim vItemNO As Object
+        Dim vFmt As Object
         Dim vItemCount As Object
         Dim vItemName As Object
-        Dim TypeName As Object
+        Dim vItemType As Object
         Dim vRemark As Object
         Dim vPriceCap As Object
-        Dim w_class3 As Object = psPackPrinter
 
         ' When PrintPackESC is "Y" the ESC routine prints the slip, and nothing below runs or sets
         ' up vsp.
@@ -43,25 +42,25 @@ Partial Public Class frmTM88
         If vPrintPackESC = "Y" Then
             PrintPack = PrintPackESC(psOrderPID, psOrderTime, psPackPrinter)
         Else
-            vsp.Device = w_class3
-            ' NoBell "Y" sets vHidePriceMark, which skips the control-font "C" written just before
+            vsp.Device = psPackPrinter
+            ' NoBell "Y" sets vNoBell, which skips the control-font "C" written just before
             ' EndDoc.
             If GetSetting("AP7", "KP", "NoBell", "") = "Y" Then
-                vHidePriceMark = True
+                vNoBell = True
             Else
-                vHidePriceMark = False
+                vNoBell = False
             End If
             oORDERH = New ORDERH
             vSQL = " SELECT *"
             vSQL = vSQL & " From ORDERH"
             vSQL = vSQL & " Where OPDate Is Null"
             vSQL = vSQL & "   AND OrderPID = " & QuotStr(psOrderPID, False)
-            Dim sSQL As String
+            Dim sPrintPackAddr As String
             Dim vQty As Object
             Dim vItemRemark As Object
             Dim vCustRemark As Object
             Dim vAmt As Object
-            Dim w_error As Object
+            Dim vSumQty As Object
             Dim vTel As Object
             Dim sDscp As String
             Dim sKPType As String
@@ -189,17 +188,17 @@ Partial Public Class frmTM88
                 .LineSpacing() = 110
                 .SpaceBefore() = 70
                 .TableBorder() = VSPrinter8Lib.TableBorderSettings.tbNone
-                ' The column format is kept in vItemNO and reused for every item row. The header
+                ' The column format is kept in vFmt and reused for every item row. The header
                 ' text and each row must follow the same column order, quantity first when
                 ' msKPAlertQty is "Y".
                 If msKPAlertQty = "Y" Then
-                    vItemNO = "^900#<2700"
+                    vFmt = "^900#<2700"
                     vRemark = _T("數量#      品名;", "")
                 Else
-                    vItemNO = "<2700#>900"
+                    vFmt = "<2700#>900"
                     vRemark = _T("      品名#數量;", "")
                 End If
-                .AddTable(vItemNO, "", vRemark)
+                .AddTable(vFmt, "", vRemark)
                 .FontBold() = False
                 .DrawLine(mvXLT, .CurrentY(), mvXLT + mvWidth, .CurrentY())
                 .CurrentY() = .CurrentY() + 100
@@ -207,12 +206,12 @@ Partial Public Class frmTM88
             End With 'vsp
 
             ' Items: ORDERI 明細
-            vAmt = 0 : vItemCount = 0 : w_error = 0
+            vAmt = 0 : vItemCount = 0 : vSumQty = 0
             While rs.EOF <> True
                 vItemName = rs("ItemName") & ""
-                TypeName = rs("ItemType") & ""
+                vItemType = rs("ItemType") & ""
                 vQty = ValFS(rs("Qty") & "")
-                vItemPrice = ValFS(rs("Amt") & "")
+                vItemAmt = ValFS(rs("Amt") & "")
                 vPriceCap = rs("PriceCap") & ""
                 vItemRemark = rs("Remark") & ""
                 vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
@@ -220,20 +219,20 @@ Partial Public Class frmTM88
                 vsp.FontBold() = False
                 vItemCount = vItemCount + 1
                 ' A1/AN and T1/TN rows are shown in parentheses and not added to the portion count
-                ' in w_error. Every other type is counted by quantity.
-                Select Case TypeName
+                ' in vSumQty. Every other type is counted by quantity.
+                Select Case vItemType
 
                     Case "S1", "SN"
-                        w_error = w_error + vQty
+                        vSumQty = vSumQty + vQty
                     Case "S2", "SX"
                         vItemName = " -" & vItemName
-                        w_error = w_error + vQty
+                        vSumQty = vSumQty + vQty
                     Case "A1", "AN"
                         vItemName = " (" & vItemName & ")"
                     Case "T1", "TN"
                         vItemName = " (" & vItemName & ")"
                     Case Else
-                        w_error = w_error + vQty
+                        vSumQty = vSumQty + vQty
 
                 End Select
 
@@ -254,10 +253,10 @@ Partial Public Class frmTM88
                 Else
                     vRemark = vRemark & "#" & vQty & ";"
                 End If
-                vsp.AddTable(vItemNO, "", vRemark)
+                vsp.AddTable(vFmt, "", vRemark)
                 ' The total includes Amt of every row, including the parenthesised ones that are
                 ' not counted as portions.
-                vAmt = vAmt + vItemPrice
+                vAmt = vAmt + vItemAmt
                 rs.MoveNext()
             End While
             vsp.DrawLine(mvXLT, vsp.CurrentY(), mvXLT + mvWidth, vsp.CurrentY())
@@ -268,9 +267,9 @@ Partial Public Class frmTM88
                 vsp.FontBold() = True
                 vsp.TableBorder() = VSPrinter8Lib.TableBorderSettings.tbNone
                 vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
-                vItemNO = ">1800#<1600;"
+                vFmt = ">1800#<1600;"
                 vRemark = _T("點單金額:", "") & "#" & FormatFS(vAmt, gAmtFmt) & "" & ";"
-                vsp.AddTable(vItemNO, "", vRemark, "", "", True)
+                vsp.AddTable(vFmt, "", vRemark, "", "", True)
             End If
             vsp.FontSize() = 14
             vsp.FontBold() = False
@@ -304,13 +303,13 @@ Partial Public Class frmTM88
                 sKPType = "" : sDscp = ""
                 While rs.EOF <> True
                     sKPType = rs("RefKPType") & ""
-                    w_error = ValFS(rs("SumQTy") & "")
+                    vSumQty = ValFS(rs("SumQTy") & "")
                     ' When no KPTYPE description is found, the code itself is shown with the
                     ' department suffix.
                     If GetCodeDscp("KPTYPE", sKPType, sDscp, "", Nothing) = False Then
                         sDscp = sKPType & _T("部門", "")
                     End If
-                    vRemark = "  " & sDscp & " : " & CStr(w_error) & _T("份", "")
+                    vRemark = "  " & sDscp & " : " & CStr(vSumQty) & _T("份", "")
                     vsp.Paragraph() = vRemark
                     rs.MoveNext()
                 End While
@@ -318,23 +317,23 @@ Partial Public Class frmTM88
             Else
                 ' Item count is rows printed, portions is quantity without A/T rows. For example,
                 ' main qty 2 plus add-on qty 1 gives items 2, portions 2.
-                vsp.Paragraph() = FormatFS(Now(), "MM/DD HH:mm") & " <" & _T("項", "") & CStr(vItemCount) & ", " & _T("份數:", "") & CStr(w_error) & "> "
+                vsp.Paragraph() = FormatFS(Now(), "MM/DD HH:mm") & " <" & _T("項", "") & CStr(vItemCount) & ", " & _T("份數:", "") & CStr(vSumQty) & "> "
             End If
 
-            sSQL = ""
+            sPrintPackAddr = ""
             ' A missing parameter counts as "N". The value is upper-cased, so "y" also enables
             ' address printing.
-            If goFC.GetParamValue("PrintPackAddr", sSQL) = False Then
-                sSQL = "N"
+            If goFC.GetParamValue("PrintPackAddr", sPrintPackAddr) = False Then
+                sPrintPackAddr = "N"
             Else
-                sSQL = UCase(sSQL)
+                sPrintPackAddr = UCase(sPrintPackAddr)
             End If
 
             ' Area 99 never prints customer details, whatever the parameter says.
             If ValFS(oORDERH.AreaNo) = 99 Then
-                sSQL = "N"
+                sPrintPackAddr = "N"
             End If
-            If sSQL = "Y" Then
+            If sPrintPackAddr = "Y" Then
                 ' Areas 91 and above look up the customer by name equal to the area text. A
                 ' delivery-prefixed area looks it up by the order remark as customer number.
                 If ValFS(oORDERH.AreaNo) >= 91 Or LeftFS(vArea, 2) = _T("外送", "") Then
@@ -383,12 +382,12 @@ Partial Public Class frmTM88
                 vsp.Paragraph() = " " & mvPrintPackRemark2
             End If
             vsp.FontBold() = False
-            If vHidePriceMark = False Then
+            If vNoBell = False Then
                 vsp.FontSize() = 10
                 vsp.FontName = "control"
                 vsp.CtlText() = "C"
             End If
-            vHidePriceMark = True
+            vNoBell = True
             vsp.EndDoc()
             PrintPack = True
         End If
