@@ -34,7 +34,7 @@ Partial Public Class frmTM88
 
         DoEvents()
 
-        Dim lsBuff As String, lsBuff2 As String
+        Dim lsBuff As String, lsEscP_DH As String
         Dim lrORDERH As New ORDERH
         ' Only an open order header counts: one whose OPDate is Null.
         vSQL = " SELECT *"
@@ -176,12 +176,12 @@ Partial Public Class frmTM88
         EP_Put(psPackPrinter, lnEscPort, lsBuff & vbCrLf)
 
         ' When EscP_DH is "Y", the item lines print in double height.
-        lsBuff2 = GetSetting("AP7", "KP", "EscP_DH", "")
-        If lsBuff2 = "Y" Then
+        lsEscP_DH = GetSetting("AP7", "KP", "EscP_DH", "")
+        If lsEscP_DH = "Y" Then
             lsBuff = Chr(27) & Chr(33) & Chr(16)
             EP_Put(psPackPrinter, lnEscPort, lsBuff)
 
-            lsBuff = Chr(28) & Chr(33) & Chr(CInt(8))
+            lsBuff = Chr(28) & Chr(33) & Chr(8)
             EP_Put(psPackPrinter, lnEscPort, lsBuff)
         End If
 
@@ -409,7 +409,7 @@ Partial Public Class frmTM88
                 lsBuff = Chr(27) & Chr(33) & " "
                 EP_Put(psPackPrinter, lnEscPort, lsBuff)
 
-                lsBuff = Chr(28) & Chr(33) & Chr(CInt(4))
+                lsBuff = Chr(28) & Chr(33) & Chr(4)
                 EP_Put(psPackPrinter, lnEscPort, lsBuff)
                 lsBuff = _T("客戶：", "") & lvPackCustName
                 EP_Put(psPackPrinter, lnEscPort, lsBuff & vbCrLf)
