@@ -14,21 +14,21 @@ Partial Public Class frmTM88
         Dim LogMsg As String, ErrMsg As String
         Dim OrderH As ORDERH
         Dim Amt As Object
-        Dim AreaName As String
-        Dim PrtCustTotal As Object, TColWidth As Object, WrkTotQty As Object
+        Dim AreaRemark As String
+        Dim PrtCustTotal As Object, TColWidth As Object, WrkLineCnt As Object
         Dim PrtItemName As Object, ItemName As Object, PrtRemark As Object, ItemType As Object
         Dim PrintItemCnt As String
         Dim KSMark As Object, RefKPPrinterName As Object
         Dim RefKPColor As String
-        Dim Head As Object, StrTemp As Object, WrkSmallKS As Object, WrkItemTypes As Object
+        Dim Head As Object, StrTemp As Object, WrkRedFont As Object, WrkListNo As Object
         Dim KSNo As String
         Dim vCriteria As Object, OrderUserID As Object, Price As Object, PriceCap As Object
         Dim PrtKPortRED As Object, DocStarted As Object
         Dim ItemNo As String
-        Dim SaleQty As Object, Remark As Object, RefKPType As Object, LogUserID As Object, ServType As Object
+        Dim SaleQty As Object, Remark As Object, RefKPType As Object, vRNo As Object, ServType As Object
         Dim X As Object
         Dim TotAmt As Decimal = 0
-        Dim TotKPItemCnt As Object, vOK As Object, TypeNo As Object
+        Dim TotKPItemCnt As Object, vTakeOut As Object, TypeNo As Object
         Dim WrkRemark As Object, WrkStr As Object, WrkQty As Object, WrkItemType As Object
         Dim ItemCode As Object, SetMark As Object, PrintItemAll As Object
 
@@ -106,21 +106,21 @@ Partial Public Class frmTM88
             End While
         End If
         '----- check it is an take out order
-        vOK = False
+        vTakeOut = False
         ' An order counts as take-out when AreaNo is 90 or more, or when OrderPID starts with one
-        ' of these four prefixes. vOK drives skipping, red printing and slip suppression later on.
+        ' of these four prefixes. vTakeOut drives skipping, red printing and slip suppression later on.
         If OrderH.AreaNo >= 90 Then
-            vOK = True
+            vTakeOut = True
         Else
             Select Case LeftFS(pvOrderPID, 2)
                 Case _T("外賣"), _T("外帶"), _T("外送"), _T("(外")
-                    vOK = True
+                    vTakeOut = True
             End Select
         End If
         ' When take-out is excluded from the kitchen, nothing is printed and success is still
         ' reported.
         If mvKPNoTakeOut = "Y" Then
-            If vOK = True Then
+            If vTakeOut = True Then
                 rtn = True
                 Return rtn
             End If
@@ -129,9 +129,9 @@ Partial Public Class frmTM88
         vSQL = "Select * From TBLAREA"
         vSQL = vSQL & " WHERE AreaNo = " & OrderH.AreaNo
         rcd1 = goFC.Execute(vSQL)
-        AreaName = ""
+        AreaRemark = ""
         If Not rcd1.EOF Then
-            AreaName = rcd1!Remark & ""
+            AreaRemark = rcd1!Remark & ""
         End If
         vSQL = " SELECT *"
         vSQL = vSQL & " From ORDERI"
@@ -249,13 +249,13 @@ Partial Public Class frmTM88
             Else
                 ' An area whose remark is exactly "RED" prints its header in red, and every slip
                 ' in that area is printed with PrintKPortRed.
-                If AreaName = "RED" Then    ' 出菜單號為紅色
+                If AreaRemark = "RED" Then    ' 出菜單號為紅色
                     vsp.FontBold = False
                     vsp.FontName = "8 cpi (RED)"
                     vsp.FontSize = 8
                     vsp.Paragraph = "<RED>"
                 Else
-                    If mvKPTakeOutRED = "Y" And vOK = True Then   ' 外帶 出菜單號為紅色
+                    If mvKPTakeOutRED = "Y" And vTakeOut = True Then   ' 外帶 出菜單號為紅色
                         vsp.FontBold = False
                         vsp.FontName = "8 cpi (RED)"
                         vsp.FontSize = 8
@@ -408,8 +408,8 @@ Partial Public Class frmTM88
                 End If
             End If
         End If
-        WrkItemTypes = 0
-        WrkTotQty = 0
+        WrkListNo = 0
+        WrkLineCnt = 0
         TotKPItemCnt = 0
         While rcd2.EOF = False
             ItemName = rcd2!ItemName & ""
@@ -438,11 +438,11 @@ Partial Public Class frmTM88
                     vsp.CurrentY = vsp.CurrentY + 200
                 Else
                     If mvSortByType = "Y" Or mvSortByType = "ITEM" Then
-                        WrkItemTypes = WrkItemTypes + 1
+                        WrkListNo = WrkListNo + 1
                     Else
-                        WrkItemTypes = ValFS(rcd2!ListNo & "")
+                        WrkListNo = ValFS(rcd2!ListNo & "")
                     End If
-                    WrkSmallKS = False
+                    WrkRedFont = False
                     PrtItemName = ItemName
                     ItemType = rcd2!ItemType & ""
                     SaleQty = ValFS(rcd2!Qty & "")
@@ -502,20 +502,20 @@ Partial Public Class frmTM88
                         End If
                     End If
                     ' Add-ons are shown in parentheses and left out of both totals. Set components
-                    ' get a " -" prefix. TotKPItemCnt sums quantities, while WrkTotQty counts
+                    ' get a " -" prefix. TotKPItemCnt sums quantities, while WrkLineCnt counts
                     ' lines.
                     Select Case ItemType
                         Case "S1", "SN"
-                            WrkTotQty = WrkTotQty + 1
+                            WrkLineCnt = WrkLineCnt + 1
                             TotKPItemCnt = TotKPItemCnt + SaleQty
                         Case "S2", "S3", "SX"
-                            WrkTotQty = WrkTotQty + 1
+                            WrkLineCnt = WrkLineCnt + 1
                             PrtItemName = " -" & PrtItemName
                             TotKPItemCnt = TotKPItemCnt + SaleQty
                         Case "A1", "T1", "AN", "TN"
                             PrtItemName = " -(" & PrtItemName & ")"
                         Case Else
-                            WrkTotQty = WrkTotQty + 1
+                            WrkLineCnt = WrkLineCnt + 1
                             TotKPItemCnt = TotKPItemCnt + SaleQty
                     End Select
                     If PriceCap <> "" Then
@@ -535,7 +535,7 @@ Partial Public Class frmTM88
                                     vsp.Text = _T("  ..<<換菜>>.. ") & vbCrLf
                                     vsp.FontName = "Arial"
                                     vsp.FontSize = gvKPFontSize
-                                    WrkSmallKS = True
+                                    WrkRedFont = True
                                 End If
                         End Select
                     End If
@@ -555,7 +555,7 @@ Partial Public Class frmTM88
                             vsp.CurrentY = vsp.CurrentY - 250
                             vsp.FontName = "Arial"
                             vsp.FontSize = gvKPFontSize
-                            WrkSmallKS = True
+                            WrkRedFont = True
                         Else
                             ' With mvKPItemRed2, any line with quantity over 1 is highlighted in
                             ' red.
@@ -566,7 +566,7 @@ Partial Public Class frmTM88
                                 vsp.CurrentY = vsp.CurrentY - 300
                                 vsp.FontName = "Arial"
                                 vsp.FontSize = gvKPFontSize
-                                WrkSmallKS = True
+                                WrkRedFont = True
                             End If
                         End If
                         If Remark = "" Then
@@ -576,11 +576,11 @@ Partial Public Class frmTM88
                         End If
                         StrTemp = StrTemp & "|" & SaleQty
                     Else
-                        WrkTotQty = WrkTotQty - 1
+                        WrkLineCnt = WrkLineCnt - 1
                         vsp.FontName = "8 cpi (RED)"
                         vsp.FontSize = 12
                         vsp.Text = _T("  ..<<通知>>.. ") & vbCrLf
-                        WrkSmallKS = True
+                        WrkRedFont = True
                         If Remark = "" Then
                             If PriceCap <> "" Then
                                 StrTemp = PrtItemName & _T(" 退") & (SaleQty * (-1)) & PriceCap & _T("|退")
@@ -633,14 +633,14 @@ Partial Public Class frmTM88
                     vsp.AddTable(TColWidth, "", StrTemp)
                     ' After any red marker, a blank "8 cpi" line switches back to black before the
                     ' next item.
-                    If WrkSmallKS = True Then
+                    If WrkRedFont = True Then
                         vsp.FontName = "8 cpi"
                         vsp.FontSize = 12
                         vsp.Text = "          " & vbCrLf
                         vsp.CurrentY = vsp.CurrentY - 300
                         vsp.FontName = "Arial"
                         vsp.FontSize = gvKPFontSize
-                        WrkSmallKS = False
+                        WrkRedFont = False
                     End If
                     TotAmt = TotAmt + Amt
                     '-----
@@ -739,7 +739,7 @@ PrintItemSlip:
         End If
         ' Take-out can be excluded from slips while still printing the summary.
         If mvTakeOutNoSlip = "Y" Then
-            If vOK = True Then
+            If vTakeOut = True Then
                 rtn = True
                 Return rtn
             End If
@@ -802,7 +802,7 @@ PrintItemSlip:
                         WriteAPLog("BKKPortSrv", _T("補印菜條"), LogMsg)
                     End If
                     PrtKPortRED = False
-                    If vOK = True Then
+                    If vTakeOut = True Then
                         If mvKPTakeOutRED = "Y" Then PrtKPortRED = True
                     Else
                         Select Case ServType
@@ -820,7 +820,7 @@ PrintItemSlip:
                             PrtKPortRED = True
                         End If
                     End If
-                    If AreaName = "RED" Or PrtKPortRED = True Then
+                    If AreaRemark = "RED" Or PrtKPortRED = True Then
                         PrintKPortRed(rcd2, ItemNo, 0, OrderH.CustTotal, RefKPPrinterName)
                     Else
                         PrintKPortShortSize(rcd2, ItemNo, 0, OrderH.CustTotal, RefKPPrinterName)
@@ -868,7 +868,7 @@ PrintItemSlip:
                 ItemName = rcd2!ItemName & ""
                 ItemType = rcd2!ItemType & ""
                 SaleQty = ValFS(rcd2!Qty & "")
-                LogUserID = rcd2!RNo & ""
+                vRNo = rcd2!RNo & ""
                 KSMark = rcd2!KSMark & ""
                 ServType = rcd2!ServType & ""
                 ' With mvBELL_ALL, every slip row re-arms the bell.
@@ -909,7 +909,7 @@ PrintItemSlip:
                         ' The next run then sees a non-empty KSMark and prints this row as a
                         ' reprint instead of drawing a new number.
                         vSQL = "UPDATE ORDERI SET KSMark = " & QuotStr(ItemNo)
-                        vSQL = vSQL & " WHERE RNo = " & ValFS(LogUserID)
+                        vSQL = vSQL & " WHERE RNo = " & ValFS(vRNo)
                         goFC.Execute(vSQL, vRecAffected)
                         ' When the time mark is hidden, only the printed label is shortened, to
                         ' "-C" plus the last two digits (for example "0123" becomes "-C23"). The
@@ -936,7 +936,7 @@ PrintItemSlip:
                             If SaleQty > 1 Then PrintItemAll = True
                     End Select
                     PrtKPortRED = False
-                    If vOK = True Then
+                    If vTakeOut = True Then
                         If mvKPTakeOutSplit <> "Y" Then PrintItemAll = False
                         If mvKPTakeOutRED = "Y" Then PrtKPortRED = True
                     Else
@@ -954,14 +954,14 @@ PrintItemSlip:
                     ' slip for the whole quantity.
                     If PrintItemAll = True Then
                         For X = 1 To SaleQty
-                            If AreaName = "RED" Or PrtKPortRED = True Then
+                            If AreaRemark = "RED" Or PrtKPortRED = True Then
                                 PrintKPortRed(rcd2, ItemNo, X, OrderH.CustTotal, RefKPPrinterName)
                             Else
                                 PrintKPortShortSize(rcd2, ItemNo, X, OrderH.CustTotal, RefKPPrinterName)
                             End If
                         Next
                     Else
-                        If AreaName = "RED" Or PrtKPortRED = True Then
+                        If AreaRemark = "RED" Or PrtKPortRED = True Then
                             PrintKPortRed(rcd2, ItemNo, 0, OrderH.CustTotal, RefKPPrinterName)
                         Else
                             PrintKPortShortSize(rcd2, ItemNo, 0, OrderH.CustTotal, RefKPPrinterName)
