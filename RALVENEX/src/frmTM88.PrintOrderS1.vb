@@ -16,7 +16,7 @@ Partial Public Class frmTM88
         Dim rs1 As FitsRS
         Dim vFileDate As String
         Dim vMsg As String = ""
-        Dim vOrderTime As String
+        Dim vSlipNoText As String
         Dim vSlipNo As String = ""
         Dim oh As ORDERH
         Dim vAmt As Decimal
@@ -25,20 +25,19 @@ Partial Public Class frmTM88
         Dim vRemark As Object
         Dim vI As Object
         Dim vItemName As String
-        Dim vTake As Object
+        Dim vItemType As Object
         Dim vSum As Object
         Dim vPrintOrderListAll As String
         Dim vNoAmtTotal As Integer
         Dim vOrderAmt As Decimal
-        Dim vBuffCust As String
-        Dim vUIN As Object
+        Dim vRowOrderTime As String
+        Dim vOrderUserID As Object
         Dim vPRICE As Object
         Dim vPriceCap As String
         Dim vPOPDate As String
-        Dim vPrinter As String
         Dim vQty As Decimal
         Dim vItemRemark As String
-        Dim vServicePID As Decimal
+        Dim vServiceAmt As Decimal
         Dim vServType As Object
         Dim vAmtTotal As Object
         Dim vSum1 As Object
@@ -48,8 +47,6 @@ Partial Public Class frmTM88
         If pvOrderDate <> "" Then
             vPOPDate = pvOrderDate '「桌單列印查詢」未設定營業日時傳入該列印的OrderDate
         End If
-
-        vPrinter = pvPrinter
 
         '參數設定-是否使用58mm印表機 , 並且不使用預設的報表列印
 
@@ -74,7 +71,7 @@ Partial Public Class frmTM88
 
         End If
 
-        vsp.Device = vPrinter
+        vsp.Device = pvPrinter
         oh = New ORDERH
 
         vSQL = " SELECT *"
@@ -204,17 +201,17 @@ Partial Public Class frmTM88
             End If
 
 
-            vOrderTime = ""
+            vSlipNoText = ""
 
             ' The staff shown on the slip comes from the first item row only.
-            vUIN = rs("OrderUserID") & ""
+            vOrderUserID = rs("OrderUserID") & ""
 
             ' An empty order time marks a reprint: the header shows the order id with 補印明細 and no
             ' slip number is drawn.
             If pvOrderTime = "" Then
-                vOrderTime = pvOrderPID & " " & _T("補印明細")
+                vSlipNoText = pvOrderPID & " " & _T("補印明細")
             Else
-                ' Only a non-copy print draws a new slip number; for a copy vOrderTime stays empty
+                ' Only a non-copy print draws a new slip number; for a copy vSlipNoText stays empty
                 ' and the header line carries no number. vSlipNo is reused here as an output
                 ' argument.
                 If pvCopy = "" Or pvCopy <> "Y" Then
@@ -240,9 +237,9 @@ Partial Public Class frmTM88
                         Case "Y"
                             ' Only the third and fourth digits of the four-digit number are kept,
                             ' e.g. 37 -> "0037" -> "O37", and 1234 -> "O34".
-                            vOrderTime = _T("點單號") & " - " & "O" & Mid(Format(vBatchNo, "0000"), 3, 2)
+                            vSlipNoText = _T("點單號") & " - " & "O" & Mid(Format(vBatchNo, "0000"), 3, 2)
                         Case Else
-                            vOrderTime = _T("點單號") & " - " & Format(vBatchNo, "0000")
+                            vSlipNoText = _T("點單號") & " - " & Format(vBatchNo, "0000")
                     End Select
 
                 End If
@@ -318,22 +315,22 @@ Partial Public Class frmTM88
 
                 If msPrintNoSeqNo = "Y" Then
                     If mvPrintOrderNoTime = "Y" Then
-                        .CtlText = " " & _T("客數") & ": " & oh.CustTotal & "   " & _T("人員") & ":" & FixLenLeft(vUIN, 6) & vbCrLf
+                        .CtlText = " " & _T("客數") & ": " & oh.CustTotal & "   " & _T("人員") & ":" & FixLenLeft(vOrderUserID, 6) & vbCrLf
                     Else
                         If ValFS(oh.CustTotal) > 0 Then
                             .CtlText = "  " & _T("客數") & ": " & oh.CustTotal & vbCrLf
                         End If
 
-                        .CtlText = _T("點單時間") & ":" & vOrderTime1 & "   " & _T("人員") & ":" & FixLenLeft(vUIN, 6) & vbCrLf
+                        .CtlText = _T("點單時間") & ":" & vOrderTime1 & "   " & _T("人員") & ":" & FixLenLeft(vOrderUserID, 6) & vbCrLf
                     End If
 
                 Else
                     If mvPrintOrderNoCustID = "Y" Then
-                        .CtlText = vOrderTime & "      " & _T("時間") & ":" & vOrderTime1 & vbCrLf
+                        .CtlText = vSlipNoText & "      " & _T("時間") & ":" & vOrderTime1 & vbCrLf
                     Else
                         ' No line break follows the slip number, so the guest count, or a bare
                         ' line break when there are no guests, finishes the same line.
-                        .CtlText = vOrderTime & ""
+                        .CtlText = vSlipNoText & ""
                         If ValFS(oh.CustTotal) > 0 Then
                             .CtlText = "     " & _T("客數") & ":" & oh.CustTotal & vbCrLf
 
@@ -343,9 +340,9 @@ Partial Public Class frmTM88
                         End If
 
                         If mvPrintOrderNoTime = "Y" Then
-                            .CtlText = _T("人員:") & " " & FixLenLeft(vUIN, 6) & vbCrLf
+                            .CtlText = _T("人員:") & " " & FixLenLeft(vOrderUserID, 6) & vbCrLf
                         Else
-                            .CtlText = _T("點單:") & " " & vOrderTime1 & "   " & _T("人員:") & FixLenLeft(vUIN, 6) & vbCrLf
+                            .CtlText = _T("點單:") & " " & vOrderTime1 & "   " & _T("人員:") & FixLenLeft(vOrderUserID, 6) & vbCrLf
                         End If
 
 
@@ -398,14 +395,14 @@ Partial Public Class frmTM88
                 Else
                     vFmt = "2400#>450#>800"
                 End If
-                vBuffCust = ""
+                vRowOrderTime = ""
 
                 vPrintOrderListAll = CType(mvPrintOrderListAll, String)
                 vNoAmtTotal = 0
 
                 Do While Not rs.EOF
                     vItemName = rs("ItemName") & ""
-                    vTake = rs("ItemType") & ""
+                    vItemType = rs("ItemType") & ""
                     vQty = Val(rs("Qty") & "")
                     vPRICE = Val(rs("Price") & "")
                     vAmt = Val(rs("Amt") & "")
@@ -418,7 +415,7 @@ Partial Public Class frmTM88
 
                     End If
 
-                    vBuffCust = rs("OrderTime") & ""
+                    vRowOrderTime = rs("OrderTime") & ""
 
                     vServType = rs("ServType") & ""
                     ' For names ending in ")", the 例 and 小 price captions are dropped; for other
@@ -464,7 +461,7 @@ Partial Public Class frmTM88
                             End If
                         End If
 
-                        Select Case vTake
+                        Select Case vItemType
                             Case "S1", "SN"
                             Case "S2", "SX"
                                 vItemName = "〜" & vItemName
@@ -489,7 +486,7 @@ Partial Public Class frmTM88
                         ' listed types always, and with mvTakeOutNS, every row when AreaNo is 90
                         ' or above or TblNo is 0, and otherwise only 外帶 rows. It is an Integer, so
                         ' each addition is rounded to a whole number.
-                        Select Case vTake
+                        Select Case vItemType
                             Case "NS", "NI", "SN", "SX", "AN", "TN"
                                 vNoAmtTotal = vNoAmtTotal + vAmt
                             Case Else
@@ -545,7 +542,7 @@ Partial Public Class frmTM88
                         ' the full list. It is drawn once, at the first row whose OrderTime equals
                         ' pvOrderTime, and skipped when that row is also the first counted item.
                         If vPrintOrderListAll = "Y" Then
-                            If vBuffCust = pvOrderTime Then
+                            If vRowOrderTime = pvOrderTime Then
                                 If vI = 1 Then
                                     vPrintOrderListAll = ""
                                 Else
@@ -606,25 +603,25 @@ nextR:
                         ' Rounds half up. For example, a subtotal of 1005, nothing exempt and a
                         ' rate of 10 gives 100.5 + 0.5 = 101. A rate that is not a number counts
                         ' as 0.
-                        vServicePID = Int((vAmtTotal - vNoAmtTotal) * Val(mvServiceRate) / 100 + 0.5)
-                        vSum = _T("服務費") & ":" & "#" & FormatFS(vServicePID, gAmtFmt) & _T("元") & ";"
+                        vServiceAmt = Int((vAmtTotal - vNoAmtTotal) * Val(mvServiceRate) / 100 + 0.5)
+                        vSum = _T("服務費") & ":" & "#" & FormatFS(vServiceAmt, gAmtFmt) & _T("元") & ";"
 
                         vsp.AddTable(vFmt, , vSum)
 
-                        vTotal = vAmtTotal + vServicePID
+                        vTotal = vAmtTotal + vServiceAmt
                         vSum = _T("合計") & ":" & "#" & FormatFS(vTotal, gAmtFmt) & _T("元") & ";"
 
                         vsp.AddTable(vFmt, , vSum)
                     Else
                         Dim vRebate As Decimal = 0
-                        Call CalcOrderService(vPOPDate, oh.OrderPID, oh.AreaNo, oh.TblNo, oh.TblName, vServicePID, vOrderAmt, vRebate)
+                        Call CalcOrderService(vPOPDate, oh.OrderPID, oh.AreaNo, oh.TblNo, oh.TblName, vServiceAmt, vOrderAmt, vRebate)
 
                         vSum = _T("總消費") & ":" & "#" & FormatFS(vOrderAmt, gAmtFmt) & _T("元") & ";"
                         vsp.AddTable(vFmt, , vSum)
 
                         ' The service charge is added to the total even when its line is hidden.
                         If mvCalcService = "Y" Then
-                            vSum = _T("服務費") & ":" & "#" & FormatFS(vServicePID, gAmtFmt) & _T("元") & ";"
+                            vSum = _T("服務費") & ":" & "#" & FormatFS(vServiceAmt, gAmtFmt) & _T("元") & ";"
                             vsp.AddTable(vFmt, , vSum)
                         End If
 
@@ -635,7 +632,7 @@ nextR:
 
                         ' vRebate is added rather than subtracted, so it lowers the total only
                         ' when it is negative.
-                        vTotal = vOrderAmt + vServicePID + vRebate
+                        vTotal = vOrderAmt + vServiceAmt + vRebate
                         vSum = _T("總金額") & ":" & "#" & FormatFS(vTotal, gAmtFmt) & _T("元") & ";"
                         vsp.AddTable(vFmt, , vSum)
                     End If
