@@ -15,8 +15,8 @@ Partial Public Class frmTM88 : Inherits System.Windows.Forms.Form
         Dim mvRS As FitsRS
         Dim mvPrice, mvAmt, mvItemType
 
-        Dim vQty, mvTotPrice, mvOrderAmt, mvDeduct, mvCalcAmt
-        Dim mvServType, mvRefKPType, vS1
+        Dim vServiceAmt, mvNoSvcAmt, mvOrderAmt, mvDeduct, mvCalcAmt
+        Dim mvServType, mvRefKPType, vRemarkHead
 
         Dim vTblType As String
 
@@ -33,7 +33,7 @@ Partial Public Class frmTM88 : Inherits System.Windows.Forms.Form
         bmADODB.vSQL = bmADODB.vSQL & " ORDER BY RNo "
 
         mvRS = FitsDB.goFC.Execute(bmADODB.vSQL, 0)
-        mvTotPrice = 0
+        mvNoSvcAmt = 0
         mvCalcAmt = 0
         mvOrderAmt = 0
 
@@ -45,30 +45,30 @@ Partial Public Class frmTM88 : Inherits System.Windows.Forms.Form
             mvAmt = Val(mvRS.Item("Amt") & "")
             mvServType = mvRS.Item("ServType") & ""
             mvRefKPType = mvRS.Item("RefKPType") & ""
-            vS1 = Mid(mvRS.Item("Remark") & "", 1, 2)
+            vRemarkHead = Mid(mvRS.Item("Remark") & "", 1, 2)
             ' A remark starting with the take-out marker overrides the line's ServType.
-            If vS1 = bmBase._T("外帶", "") Then
+            If vRemarkHead = bmBase._T("外帶", "") Then
                 mvServType = bmBase._T("外帶", "")
             End If
-            ' Every line counts toward the order total; mvTotPrice collects only amounts left out
+            ' Every line counts toward the order total; mvNoSvcAmt collects only amounts left out
             ' of the service base.
             mvOrderAmt = mvOrderAmt + mvAmt
 
             Select Case mvItemType
                 Case "NI"
-                    mvTotPrice = mvTotPrice + mvAmt
+                    mvNoSvcAmt = mvNoSvcAmt + mvAmt
                     mvCalcAmt = mvCalcAmt + mvAmt
 
 
                 Case "NM" '納入小計 但不計算服務費
-                    mvTotPrice = mvTotPrice + mvAmt
+                    mvNoSvcAmt = mvNoSvcAmt + mvAmt
                     mvCalcAmt = mvCalcAmt + mvAmt
                     '2015/07/30 - TakeOutService
                 Case "NS", "SN", "SX", "AN", "TN"
-                    mvTotPrice = mvTotPrice + mvAmt
+                    mvNoSvcAmt = mvNoSvcAmt + mvAmt
                     '2011/11/16: Calculate II for returning Food and Bev
                 Case "IA"
-                    mvTotPrice = mvTotPrice + mvAmt
+                    mvNoSvcAmt = mvNoSvcAmt + mvAmt
                     '2015/07/30 - TakeOutService
                     '2016/02/02 - TakeOutNotService, TakeOutNS
                 Case Else
@@ -76,17 +76,17 @@ Partial Public Class frmTM88 : Inherits System.Windows.Forms.Form
                     ' area 90 and above or table 0, otherwise only take-out lines.
                     If mvTakeOutNS = "Y" Then
                         If Val(pvAreaNo) >= 90 Or (pvTblNo = 0) Then
-                            mvTotPrice = mvTotPrice + mvAmt
+                            mvNoSvcAmt = mvNoSvcAmt + mvAmt
                         Else
                             If mvServType = bmBase._T("外帶", "") Then
-                                mvTotPrice = mvTotPrice + mvAmt
+                                mvNoSvcAmt = mvNoSvcAmt + mvAmt
                             End If
                         End If
                     End If
             End Select
             mvRS.MoveNext()
         End While
-        vQty = 0
+        vServiceAmt = 0
         If mvCalcService = "Y" Then
             vTblType = ""
             bmADODB.vSQL = "Select * From TBLINFO"
@@ -102,16 +102,16 @@ Partial Public Class frmTM88 : Inherits System.Windows.Forms.Form
                     ' Service base is order total minus excluded amounts, rounded half up; DS
                     ' tables pay double rate. Example: total 1000, excluded 200, rate 10 gives
                     ' Int(800*10*2/100+0.5) = 160.
-                    vQty = Int((mvOrderAmt - mvTotPrice) * Val(mvServiceRate) * 2 / 100 + 0.5)
+                    vServiceAmt = Int((mvOrderAmt - mvNoSvcAmt) * Val(mvServiceRate) * 2 / 100 + 0.5)
                 Case "NS"
-                    vQty = 0
+                    vServiceAmt = 0
                 Case Else
                     '2015/09/02 - Fix S. tbl ServRate
                     If Strings.Right(CStr(pvTblName), 2) = "+S" Then
-                        vQty = Int((mvOrderAmt - mvTotPrice) * Val(mvServiceRate) * 2 / 100 + 0.5)
+                        vServiceAmt = Int((mvOrderAmt - mvNoSvcAmt) * Val(mvServiceRate) * 2 / 100 + 0.5)
                     Else
                         ' Single rate: the same example gives Int(800*10/100+0.5) = 80.
-                        vQty = Int((mvOrderAmt - mvTotPrice) * Val(mvServiceRate) / 100 + 0.5)
+                        vServiceAmt = Int((mvOrderAmt - mvNoSvcAmt) * Val(mvServiceRate) / 100 + 0.5)
                     End If
 
             End Select
@@ -120,13 +120,13 @@ Partial Public Class frmTM88 : Inherits System.Windows.Forms.Form
             If Strings.Right(CStr(pvTblName), 2) = "+S" Then
                 ' With service calculation off, only tables named with a "+S" suffix are charged,
                 ' at the single rate.
-                vQty = Int((mvOrderAmt - mvTotPrice) * Val(mvServiceRate) / 100 + 0.5)
+                vServiceAmt = Int((mvOrderAmt - mvNoSvcAmt) * Val(mvServiceRate) / 100 + 0.5)
             Else
-                vQty = 0
+                vServiceAmt = 0
             End If
 
         End If
-        pvService = vQty
+        pvService = vServiceAmt
         pvOrderAmt = mvOrderAmt
         pvDeductAmt = mvDeduct
         CalcOrderService = True
