@@ -241,7 +241,7 @@ Partial Public Class frmTM88
 
         Dim sQty
         Dim sItem As String
-        Dim sCustSeq
+        Dim sTableFmt
         Dim sRemark
         Dim sTime As String
         Dim sTmp As String
@@ -296,7 +296,7 @@ Partial Public Class frmTM88
         vsp.FontSize = 18
         vsp.TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
         ' A centred 700-twip quantity column and a left-aligned 3000-twip item column.
-        sCustSeq = "^700|<3000;"
+        sTableFmt = "^700|<3000;"
         vsp.TableBorder = VSPrinter8Lib.TableBorderSettings.tbNone
         vsp.PenColor = Color.Red
         ' Ruled lines span 3700 twips, the 700 + 3000 table width, so they frame the item rows
@@ -304,11 +304,11 @@ Partial Public Class frmTM88
         vsp.DrawLine(mvXLT, vsp.CurrentY, mvXLT + 3700, vsp.CurrentY)
         vsp.TextColor = Color.Black
         sTmp = sQty & "|" & sItem & ";"
-        vsp.AddTable(sCustSeq, "", sTmp)
+        vsp.AddTable(sTableFmt, "", sTmp)
         vsp.TextColor = Color.Red
         ' The empty first column puts the remark under the item name rather than the quantity.
         sTmp = "|" & sRemark & ";"
-        vsp.AddTable(sCustSeq, "", sTmp)
+        vsp.AddTable(sTableFmt, "", sTmp)
         vsp.DrawLine(mvXLT, vsp.CurrentY, mvXLT + 3700, vsp.CurrentY)
 
         vsp.FontBold = False
@@ -345,40 +345,37 @@ Err_Renamed:
     ''' </summary>
     Public Sub EP_SetSpace(pvPrinter As String, piPtr As IntPtr)
         On Error GoTo Err_Renamed
-        Dim sEscP_SpaceLetters
-        Dim iEscP_SpaceLetters As Integer
-        Dim sEscP_SpaceCRLF
-        Dim iEscP_SpaceCRLF As Integer
+        Dim sLineSpacing
+        Dim iLineSpacing As Integer
+        Dim sCharSpacing
+        Dim iCharSpacing As Integer
 
         Dim sTmp As String = ""
-        Dim piPtr1 As IntPtr
-
-        piPtr1 = piPtr
 
         ' Stored by GetSetting under the AP7\KP section; an absent or zero value falls back to 70.
-        sEscP_SpaceLetters = GetSetting("AP7", "KP", "EscP_SpaceL")
-        iEscP_SpaceLetters = ValFS(sEscP_SpaceLetters)
+        sLineSpacing = GetSetting("AP7", "KP", "EscP_SpaceL")
+        iLineSpacing = ValFS(sLineSpacing)
         ' Only a negative setting reaches the skip below, so a line-spacing command is otherwise
         ' always sent.
-        If iEscP_SpaceLetters = 0 Then iEscP_SpaceLetters = 70
-        If iEscP_SpaceLetters > 0 Then
+        If iLineSpacing = 0 Then iLineSpacing = 70
+        If iLineSpacing > 0 Then
             ' ESC 3 n takes a single byte, so n must stay within 0 to 255.
-            sTmp = Chr(27) + "3" + Chr(iEscP_SpaceLetters) '設定行列間距
-            EP_Put(pvPrinter, piPtr1, sTmp)
+            sTmp = Chr(27) + "3" + Chr(iLineSpacing) '設定行列間距
+            EP_Put(pvPrinter, piPtr, sTmp)
         End If
 
-        sEscP_SpaceCRLF = GetSetting("AP7", "KP", "EscP_SpaceC")
-        iEscP_SpaceCRLF = ValFS(sEscP_SpaceCRLF)
+        sCharSpacing = GetSetting("AP7", "KP", "EscP_SpaceC")
+        iCharSpacing = ValFS(sCharSpacing)
         ' A missing or zero value becomes 1, so character spacing is sent unless the setting is
         ' negative.
-        If iEscP_SpaceCRLF = 0 Then iEscP_SpaceCRLF = 1
-        If iEscP_SpaceCRLF > 0 Then
+        If iCharSpacing = 0 Then iCharSpacing = 1
+        If iCharSpacing > 0 Then
             ' FS S sets double-byte character spacing (left 0, right n), and ESC SP sets
             ' single-byte right spacing; both use the same value so mixed text lines up.
-            sTmp = Chr(28) + "S" + Chr(0) + Chr(iEscP_SpaceCRLF) '設定行間距
-            EP_Put(pvPrinter, piPtr1, sTmp)
-            sTmp = Chr(27) + " " + Chr(iEscP_SpaceCRLF) '設定行間距
-            EP_Put(pvPrinter, piPtr1, sTmp)
+            sTmp = Chr(28) + "S" + Chr(0) + Chr(iCharSpacing) '設定行間距
+            EP_Put(pvPrinter, piPtr, sTmp)
+            sTmp = Chr(27) + " " + Chr(iCharSpacing) '設定行間距
+            EP_Put(pvPrinter, piPtr, sTmp)
         End If
 
         Exit Sub
@@ -391,34 +388,31 @@ Err_Renamed:
     ''' </summary>
     Sub EscSetSpace(piPtr As IntPtr)
         On Error GoTo Err_Renamed
-        Dim sEscP_SpaceLetters
-        Dim iEscP_SpaceLetters As Integer
-        Dim sEscP_SpaceCRLF
-        Dim iEscP_SpaceCRLF As Integer
+        Dim sLineSpacing
+        Dim iLineSpacing As Integer
+        Dim sCharSpacing
+        Dim iCharSpacing As Integer
 
         Dim sTmp As String = ""
-        Dim piPtr1 As IntPtr
 
-        piPtr1 = piPtr
-
-        sEscP_SpaceLetters = GetSetting("AP7", "KP", "EscP_SpaceL")
-        iEscP_SpaceLetters = ValFS(sEscP_SpaceLetters)
+        sLineSpacing = GetSetting("AP7", "KP", "EscP_SpaceL")
+        iLineSpacing = ValFS(sLineSpacing)
         ' An absent or zero value falls back to 70, as in EP_SetSpace.
-        If iEscP_SpaceLetters = 0 Then iEscP_SpaceLetters = 70
-        If iEscP_SpaceLetters > 0 Then
-            sTmp = Chr(27) + "3" + Chr(iEscP_SpaceLetters) '設定行列間距
-            EscP_Text(piPtr1, sTmp)
+        If iLineSpacing = 0 Then iLineSpacing = 70
+        If iLineSpacing > 0 Then
+            sTmp = Chr(27) + "3" + Chr(iLineSpacing) '設定行列間距
+            EscP_Text(piPtr, sTmp)
         End If
 
-        sEscP_SpaceCRLF = GetSetting("AP7", "KP", "EscP_SpaceC")
-        iEscP_SpaceCRLF = ValFS(sEscP_SpaceCRLF)
+        sCharSpacing = GetSetting("AP7", "KP", "EscP_SpaceC")
+        iCharSpacing = ValFS(sCharSpacing)
         ' An absent or zero value becomes 1, as in EP_SetSpace.
-        If iEscP_SpaceCRLF = 0 Then iEscP_SpaceCRLF = 1
-        If iEscP_SpaceCRLF > 0 Then
-            sTmp = Chr(28) + "S" + Chr(0) + Chr(iEscP_SpaceCRLF) '設定行間距
-            EscP_Text(piPtr1, sTmp)
-            sTmp = Chr(27) + " " + Chr(iEscP_SpaceCRLF) '設定行間距
-            EscP_Text(piPtr1, sTmp)
+        If iCharSpacing = 0 Then iCharSpacing = 1
+        If iCharSpacing > 0 Then
+            sTmp = Chr(28) + "S" + Chr(0) + Chr(iCharSpacing) '設定行間距
+            EscP_Text(piPtr, sTmp)
+            sTmp = Chr(27) + " " + Chr(iCharSpacing) '設定行間距
+            EscP_Text(piPtr, sTmp)
         End If
 
         Exit Sub
