@@ -17,7 +17,7 @@ Partial Public Class frmTM88
         On Error GoTo ErrorHandler
 
         Dim ss As String
-        Dim vntItem As Object
+        Dim vTMXLT As Object
 
         '初使化各個Control
         Call bmBase.initCaption(Me)
@@ -388,9 +388,9 @@ Partial Public Class frmTM88
         End If
 
         '2010/12/20 抬頭印表機設定
-        vntItem = GetSetting("AP7", "TM", "TMXLT", "")
-        If vntItem = "" Then vntItem = "90"
-        mvXLT = Val(vntItem)
+        vTMXLT = GetSetting("AP7", "TM", "TMXLT", "")
+        If vTMXLT = "" Then vTMXLT = "90"
+        mvXLT = Val(vTMXLT)
 
         ' An out-of-range left margin falls back to 90. Val gives 0 for non-numeric text, and 0
         ' passes the range check: "abc" yields 0, while "350" or "-5" yields 90.
