@@ -13,8 +13,8 @@ Partial Public Class frmTM88
         ' error leaves it False.
         On Error GoTo ErrProc
 
-        Dim bOK As String
-        Dim rsQA0501, rsQA0518 As FitsRS
+        Dim sLogMsg As String
+        Dim rsPOH, rsPOI As FitsRS
         Dim vPrintName As String
         Dim vMemo As String = ""
         Dim vFmt1, vFmt2 As String
@@ -55,18 +55,18 @@ Partial Public Class frmTM88
             vsp.Device = vPrintName
         End If
 
-        bOK = ""
+        sLogMsg = ""
 
         '讀取訂單資料...
         vSQL = "Select * From PO_H "
         vSQL = vSQL & " Where orderno = " & QuotStr(psOrderNo, False)
-        rsQA0501 = goFC.Execute(vSQL, 0)
+        rsPOH = goFC.Execute(vSQL, 0)
         ' With no header row nothing is printed and StartDoc is never reached. The function
         ' returns False after logging.
-        If rsQA0501.EOF Then
-            bOK = _T("查不到訂單資料:" & psOrderNo, "")
+        If rsPOH.EOF Then
+            sLogMsg = _T("查不到訂單資料:" & psOrderNo, "")
             '寫入 LOG ...
-            Call bmADODB.WriteAPLog(App.EXEName, "Print_PO", bOK, Nothing)
+            Call bmADODB.WriteAPLog(App.EXEName, "Print_PO", sLogMsg, Nothing)
             GoTo ExitProc
         End If
 
@@ -118,22 +118,22 @@ Partial Public Class frmTM88
             ' amount blocks.
             .CurrentY = .CurrentY + 200
 
-            vTitle = _T("訂單編號:", "") & rsQA0501("OrderNo") & ""
+            vTitle = _T("訂單編號:", "") & rsPOH("OrderNo") & ""
             .Paragraph = vTitle
-            vTitle = _T("訂貨日期:", "") & rsQA0501("OrderDate") & ""
+            vTitle = _T("訂貨日期:", "") & rsPOH("OrderDate") & ""
             .Paragraph = vTitle
-            vTitle = _T("交貨日期:", "") & rsQA0501("ShipDate") & ""
+            vTitle = _T("交貨日期:", "") & rsPOH("ShipDate") & ""
             .Paragraph = vTitle
-            vTitle = "交貨時間:" & rsQA0501("ShipTime") & ""
+            vTitle = "交貨時間:" & rsPOH("ShipTime") & ""
             .Paragraph = vTitle
-            vTitle = _T("取貨方式:", "") & rsQA0501("ShipTerm") & ""
+            vTitle = _T("取貨方式:", "") & rsPOH("ShipTerm") & ""
             .Paragraph = vTitle
 
 
             .CurrentY = .CurrentY + 150
-            vTitle = _T("客戶姓名:", "") & rsQA0501("CustName") & ""
+            vTitle = _T("客戶姓名:", "") & rsPOH("CustName") & ""
             .Paragraph = vTitle
-            vMemo = rsQA0501("Tel1") & ""
+            vMemo = rsPOH("Tel1") & ""
             ' Phone, recipient, address, payment and invoice lines print only when their field is
             ' non-empty. Order number, dates, pickup method, customer name, amounts and remark
             ' always print, even when blank.
@@ -141,40 +141,40 @@ Partial Public Class frmTM88
                 vTitle = _T("電話: ", "") & vMemo
                 .Paragraph = vTitle
             End If
-            vMemo = rsQA0501("Tel2") & ""
+            vMemo = rsPOH("Tel2") & ""
             If vMemo <> "" Then
                 vTitle = _T("手機: ", "") & vMemo
                 .Paragraph = vTitle
             End If
 
             .CurrentY = .CurrentY + 150
-            vMemo = rsQA0501("ShipCustName") & ""
+            vMemo = rsPOH("ShipCustName") & ""
             If vMemo <> "" Then
                 vTitle = _T("收貨人:", "") & vMemo
                 .Paragraph = vTitle
             End If
-            vMemo = rsQA0501("ShipAddr") & ""
+            vMemo = rsPOH("ShipAddr") & ""
             If vMemo <> "" Then
                 vTitle = _T("收貨地址:", "") & vMemo
                 .Paragraph = vTitle
             End If
-            vMemo = rsQA0501("ShipTel1") & ""
+            vMemo = rsPOH("ShipTel1") & ""
             If vMemo <> "" Then
                 vTitle = _T("收貨人電話: ", "") & vMemo
                 .Paragraph = vTitle
             End If
-            vMemo = rsQA0501("ShipTel2") & ""
+            vMemo = rsPOH("ShipTel2") & ""
             If vMemo <> "" Then
                 vTitle = _T("收貨人手機: ", "") & vMemo
                 .Paragraph = vTitle
             End If
 
-            vMemo = rsQA0501("PayType") & ""
+            vMemo = rsPOH("PayType") & ""
             If vMemo <> "" Then
                 vTitle = _T("付款別: ", "") & vMemo
                 .Paragraph = vTitle
             End If
-            vMemo = rsQA0501("InvType") & ""
+            vMemo = rsPOH("InvType") & ""
             If vMemo <> "" Then
                 vTitle = _T("發票別:", "") & vMemo
                 .Paragraph = vTitle
@@ -182,13 +182,13 @@ Partial Public Class frmTM88
 
             .CurrentY = .CurrentY + 150
             ' Deposit and total both use the shared gAmtFmt amount format.
-            vTitle = _T("訂金:", "") & FormatFS(rsQA0501("PayedAmt") & "", gAmtFmt)
+            vTitle = _T("訂金:", "") & FormatFS(rsPOH("PayedAmt") & "", gAmtFmt)
             .Paragraph = vTitle
 
-            vTitle = _T("金額:", "") & FormatFS(rsQA0501("Amt") & "", gAmtFmt)
+            vTitle = _T("金額:", "") & FormatFS(rsPOH("Amt") & "", gAmtFmt)
             .Paragraph = vTitle
 
-            vTitle = _T("備註:", "") & rsQA0501("Remark") & ""
+            vTitle = _T("備註:", "") & rsPOH("Remark") & ""
             .Paragraph = vTitle
 
             .MarginLeft = 300
@@ -218,8 +218,8 @@ Partial Public Class frmTM88
             vSQL = "Select * From PO_I Where orderno = " & QuotStr(psOrderNo, False)
             ' ListNo order fixes the row order of the item table.
             vSQL = vSQL & " Order By ListNo "
-            rsQA0518 = goFC.Execute(vSQL, 0)
-            While rsQA0518.EOF = False
+            rsPOI = goFC.Execute(vSQL, 0)
+            While rsPOI.EOF = False
 
                 Dim vSepPara() As String
                 Dim vSepPara1 As String
@@ -231,10 +231,10 @@ Partial Public Class frmTM88
 
                 vChar = ""
 
-                ItemName1 = rsQA0518("ItemName") & ""
+                ItemName1 = rsPOI("ItemName") & ""
                 CU1 = ""
-                remark1 = rsQA0518("Remark") & ""
-                PriceCap1 = rsQA0518("PriceCap") & ""
+                remark1 = rsPOI("Remark") & ""
+                PriceCap1 = rsPOI("PriceCap") & ""
                 ' With a price cap the name cell reads item-cap, so "A" and "B" give "A-B".
                 If PriceCap1 <> "" Then vShortName = ItemName1 & "-" & PriceCap1 Else vShortName = ItemName1
 
@@ -272,13 +272,13 @@ NextItem:
                 ' Cells are separated by | and the row ends with ;, matching TableSep, so a value
                 ' holding either character becomes extra cells or rows.
                 vTitle = vTitle & vShortName & "|"
-                vTitle = vTitle & rsQA0518("Price") & "|"
-                vTitle = vTitle & rsQA0518("Qty") & "|"
+                vTitle = vTitle & rsPOI("Price") & "|"
+                vTitle = vTitle & rsPOI("Qty") & "|"
                 vTitle = vTitle & vRemark1 & ";"
                 ' The final True appends this row to the table begun by the caption row, so all
                 ' items share one table and the caption format.
                 .AddTable(vFmt1, vFmt2, vTitle, "", "", True)
-                rsQA0518.MoveNext()
+                rsPOI.MoveNext()
             End While
 
             If Remark <> "" Then
@@ -319,8 +319,8 @@ ErrProc:
         ' or error, and True only after PrintDoc.
         On Error GoTo ErrProc
 
-        Dim bOK As String
-        Dim rsQA0501, rsQA0518 As FitsRS
+        Dim sLogMsg As String
+        Dim rsPOH, rsPOI As FitsRS
         Dim vPrintName As String
         Dim vMemo As String = ""
         Dim vFmt1, vFmt2 As String
@@ -355,17 +355,17 @@ ErrProc:
             vsp.Device = vPrintName
         End If
 
-        bOK = ""
+        sLogMsg = ""
 
         '讀取訂單資料...
         vSQL = "Select * From PO_H "
         vSQL = vSQL & " Where orderno = " & QuotStr(psOrderNo, False)
-        rsQA0501 = goFC.Execute(vSQL, 0)
+        rsPOH = goFC.Execute(vSQL, 0)
         ' A missing order logs a message and returns False without starting a document.
-        If rsQA0501.EOF Then
-            bOK = _T("查不到訂單資料:" & psOrderNo, "")
+        If rsPOH.EOF Then
+            sLogMsg = _T("查不到訂單資料:" & psOrderNo, "")
             '寫入 LOG ...
-            Call bmADODB.WriteAPLog(App.EXEName, "Print_PO", bOK, Nothing)
+            Call bmADODB.WriteAPLog(App.EXEName, "Print_PO", sLogMsg, Nothing)
             GoTo ExitProc
         End If
 
@@ -411,73 +411,73 @@ ErrProc:
 
             .CurrentY = .CurrentY + 200
 
-            vTitle = _T("訂單編號:", "") & rsQA0501("OrderNo") & ""
+            vTitle = _T("訂單編號:", "") & rsPOH("OrderNo") & ""
             .Paragraph = vTitle
-            vTitle = _T("訂貨日期:", "") & rsQA0501("OrderDate") & ""
+            vTitle = _T("訂貨日期:", "") & rsPOH("OrderDate") & ""
             .Paragraph = vTitle
-            vTitle = _T("交貨日期:", "") & rsQA0501("ShipDate") & ""
+            vTitle = _T("交貨日期:", "") & rsPOH("ShipDate") & ""
             .Paragraph = vTitle
-            vTitle = "交貨時間:" & rsQA0501("ShipTime") & ""
+            vTitle = "交貨時間:" & rsPOH("ShipTime") & ""
             .Paragraph = vTitle
-            vTitle = _T("取貨方式:", "") & rsQA0501("ShipTerm") & ""
+            vTitle = _T("取貨方式:", "") & rsPOH("ShipTerm") & ""
             .Paragraph = vTitle
 
 
             .CurrentY = .CurrentY + 150
-            vTitle = _T("客戶姓名:", "") & rsQA0501("CustName") & ""
+            vTitle = _T("客戶姓名:", "") & rsPOH("CustName") & ""
             .Paragraph = vTitle
-            vMemo = rsQA0501("Tel1") & ""
+            vMemo = rsPOH("Tel1") & ""
             If vMemo <> "" Then
                 vTitle = _T("電話: ", "") & vMemo
                 .Paragraph = vTitle
             End If
-            vMemo = rsQA0501("Tel2") & ""
+            vMemo = rsPOH("Tel2") & ""
             If vMemo <> "" Then
                 vTitle = _T("手機: ", "") & vMemo
                 .Paragraph = vTitle
             End If
 
             .CurrentY = .CurrentY + 150
-            vMemo = rsQA0501("ShipCustName") & ""
+            vMemo = rsPOH("ShipCustName") & ""
             If vMemo <> "" Then
                 vTitle = _T("收貨人:", "") & vMemo
                 .Paragraph = vTitle
             End If
-            vMemo = rsQA0501("ShipAddr") & ""
+            vMemo = rsPOH("ShipAddr") & ""
             If vMemo <> "" Then
                 vTitle = _T("收貨地址:", "") & vMemo
                 .Paragraph = vTitle
             End If
-            vMemo = rsQA0501("ShipTel1") & ""
+            vMemo = rsPOH("ShipTel1") & ""
             If vMemo <> "" Then
                 vTitle = _T("收貨人電話: ", "") & vMemo
                 .Paragraph = vTitle
             End If
-            vMemo = rsQA0501("ShipTel2") & ""
+            vMemo = rsPOH("ShipTel2") & ""
             If vMemo <> "" Then
                 vTitle = _T("收貨人手機: ", "") & vMemo
                 .Paragraph = vTitle
             End If
 
-            vMemo = rsQA0501("PayType") & ""
+            vMemo = rsPOH("PayType") & ""
             If vMemo <> "" Then
                 vTitle = _T("付款別: ", "") & vMemo
                 .Paragraph = vTitle
             End If
-            vMemo = rsQA0501("InvType") & ""
+            vMemo = rsPOH("InvType") & ""
             If vMemo <> "" Then
                 vTitle = _T("發票別:", "") & vMemo
                 .Paragraph = vTitle
             End If
 
             .CurrentY = .CurrentY + 150
-            vTitle = _T("訂金:", "") & FormatFS(rsQA0501("PayedAmt") & "", gAmtFmt)
+            vTitle = _T("訂金:", "") & FormatFS(rsPOH("PayedAmt") & "", gAmtFmt)
             .Paragraph = vTitle
 
-            vTitle = _T("金額:", "") & FormatFS(rsQA0501("Amt") & "", gAmtFmt)
+            vTitle = _T("金額:", "") & FormatFS(rsPOH("Amt") & "", gAmtFmt)
             .Paragraph = vTitle
 
-            vTitle = _T("備註:", "") & rsQA0501("Remark") & ""
+            vTitle = _T("備註:", "") & rsPOH("Remark") & ""
             .Paragraph = vTitle
 
             .MarginLeft = 300
@@ -502,8 +502,8 @@ ErrProc:
 
             vSQL = "Select * From PO_I Where orderno = " & QuotStr(psOrderNo, False)
             vSQL = vSQL & " Order By ListNo "
-            rsQA0518 = goFC.Execute(vSQL, 0)
-            While rsQA0518.EOF = False
+            rsPOI = goFC.Execute(vSQL, 0)
+            While rsPOI.EOF = False
 
                 Dim vSepPara() As String
                 Dim vSepPara1 As String
@@ -515,10 +515,10 @@ ErrProc:
 
                 vChar = ""
 
-                ItemName1 = rsQA0518("ItemName") & ""
+                ItemName1 = rsPOI("ItemName") & ""
                 CU1 = ""
-                remark1 = rsQA0518("Remark") & ""
-                PriceCap1 = rsQA0518("PriceCap") & ""
+                remark1 = rsPOI("Remark") & ""
+                PriceCap1 = rsPOI("PriceCap") & ""
                 If PriceCap1 <> "" Then vShortName = ItemName1 & "-" & PriceCap1 Else vShortName = ItemName1
 
                 vRemark1 = remark1
@@ -553,12 +553,12 @@ NextItem:
 
                 vTitle = ""
                 vTitle = vTitle & vShortName & "|"
-                vTitle = vTitle & rsQA0518("Price") & "|"
-                vTitle = vTitle & rsQA0518("Qty") & "|"
+                vTitle = vTitle & rsPOI("Price") & "|"
+                vTitle = vTitle & rsPOI("Qty") & "|"
                 vTitle = vTitle & vRemark1 & ";"
                 ' True appends the row to the captioned table using the same column format.
                 .AddTable(vFmt1, vFmt2, vTitle, "", "", True)
-                rsQA0518.MoveNext()
+                rsPOI.MoveNext()
             End While
 
             If Remark <> "" Then
