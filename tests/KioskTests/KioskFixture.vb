@@ -150,7 +150,20 @@ Public Class KioskFixture
                     End Function)
     End Function
 
+    ''' <summary>
+    ''' Ends the kiosk with its tests: its forms and their timers go with its UI thread, so that the
+    ''' forms later tests open on threads of their own don't draw beside it (two threads drawing at
+    ''' once can crash Mono's X11 driver).
+    ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
+        Read(Function()
+                 For Each oForm As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) Not f.InvokeRequired).ToList()
+                     oForm.Dispose()
+                 Next
+                 Application.ExitThread()
+                 Return True
+             End Function)
+        moUI.Join(10000)
         Devices.Dispose()
     End Sub
 
