@@ -246,7 +246,7 @@ ErrExit:
             sMsg = bmBase._T("中斷退幣機的連接失敗", "")
             bmBase.WriteLog(sMsg)
             frmMsg.ShowMsg(sMsg, "", False)
-            GoTo ErrExit
+            Exit Sub
         End If
 
         sMsg = bmBase._T("中斷退幣機的連接", "")
@@ -1266,6 +1266,7 @@ errHandle:
         Dim iReadCount As Integer
         Dim bData() As Byte, bCmd As Byte()
         Dim sMsg As String = ""
+        Dim dTime As DateTime
 
         If Not bmBase.PortOpen("COM5", lPort, 9600, 0, 1000) Then
             sMsg = bmBase._T("連接退鈔機失敗:", "") & "COM5"
@@ -1282,12 +1283,14 @@ errHandle:
         bmBase.PortPut(lPort, bCmd)
         '
         iReadCount = 0
+        dTime = Now()
 
-        ' This loop has no time limit; it ends only once at least one byte has been read.
+        ' The loop ends once at least one byte has been read, or after 3 seconds without an
+        ' answer; then byte 4 is not "r" and the result is False.
         Do
             bmBase.PortRead(lPort, bData, 10, iReadCount)
             bmBase.DoEvents()
-        Loop Until iReadCount > 0
+        Loop Until iReadCount > 0 Or Math.Abs(DateDiff(DateInterval.Second, dTime, Now())) > 3
 
 
         '

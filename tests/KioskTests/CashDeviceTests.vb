@@ -120,6 +120,17 @@ Public Class CashDeviceTests
         Finally
             File.Move("COM6.off", "COM6")
         End Try
+
+        ' A dispenser that doesn't answer (COM5 leads to a printer): CheckNDE gives up.
+        File.Move("COM5", "COM5.off")
+        Try
+            Process.Start(New ProcessStartInfo("/bin/ln", "-s COM3 COM5") With {.UseShellExecute = False}).WaitForExit()
+            Dim oCheck As Task(Of Boolean) = Task.Run(Function() CheckNDE())
+            Assert.True(oCheck.Wait(15000) AndAlso Not oCheck.Result)
+        Finally
+            File.Delete("COM5")
+            File.Move("COM5.off", "COM5")
+        End Try
     End Sub
 
     ' Both only log what the hopper answers; emptying shows in what the hopper holds.
@@ -135,7 +146,18 @@ Public Class CashDeviceTests
             Assert.Contains("重置退幣機OK", sLog)
             Assert.Contains("退幣完成", sLog)
             Assert.Equal("50:0 10:5 5:5 1:5", CashLeft("hopper"))
+
+            ' Without the hopper the port neither opens nor closes: DumpCoin says so and returns.
+            File.Move("COM6", "COM6.off")
+            Dim oDump As Task = Task.Run(Sub()
+                                             DumpCoin("50")
+                                             For Each oForm As Form In Application.OpenForms.OfType(Of frmMsg).ToList
+                                                 oForm.Dispose()
+                                             Next
+                                         End Sub)
+            Assert.True(oDump.Wait(10000))
         Finally
+            If File.Exists("COM6.off") Then File.Move("COM6.off", "COM6")
             gLOGFile = ""
         End Try
     End Sub
