@@ -39,11 +39,11 @@ Public Class fmMain
 
         Dim lsEP As String = getIni("EndPoint") '靜態伺服主機,不提供時請用動態
         If lsEP = "" Then
-            lsEP = "http://invoice.syvovex.com.tw:80/InvoiceEntitySync/InvoiceAPI"
+            lsEP = "https://invoice.syvovex.com.tw/InvoiceEntitySync/InvoiceAPI"
         End If
         ' Binding and address are built in code; only the EndPoint value in the INI file changes
-        ' the target.
-        Dim binding As New System.ServiceModel.BasicHttpBinding()
+        ' the target. An https address is sent over TLS.
+        Dim binding As New System.ServiceModel.BasicHttpBinding(If(lsEP.StartsWith("https:", StringComparison.OrdinalIgnoreCase), System.ServiceModel.BasicHttpSecurityMode.Transport, System.ServiceModel.BasicHttpSecurityMode.None))
         binding.Name = "InvoiceAPIPortBinding"
         Dim endpoint As New System.ServiceModel.EndpointAddress(lsEP)
         _invClient = New SyvovexService.InvoiceAPIClient(binding, endpoint)
@@ -1001,12 +1001,12 @@ ErrorSave:
             GoTo now
         End If
         WriteLog(lsApply)
-        '已取回發票號碼則reset 申請號碼
-        SaveSetting("BK35", "IP", "ApplyNo", "")
         If Not CheckReturnCode(lsApply, psYear & "/" & psTerm, True) Then
             GetInvNo = False
             GoTo now
         End If
+        '已取回發票號碼則reset 申請號碼
+        SaveSetting("BK35", "IP", "ApplyNo", "")
 
         Dim lsArray() As String
 

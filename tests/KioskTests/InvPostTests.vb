@@ -119,6 +119,10 @@ Public Class InvPostTests
         Assert.Equal("", GetSetting("BK35", "IP", "ApplyNo"))
         RunInvPost("getterm 2025,05")
         Assert.Matches("^XY00000050,XY00000099,\d+,114,05$", File.ReadAllText(Path.Combine(msInv, "invNextTerm.txt")))
+        ' A take that the service refuses keeps the saved apply number for the next run.
+        SaveSetting("BK35", "IP", "ApplyNo", "12345678114070009")
+        RunInvPost("getnext 2025,07")
+        Assert.Equal("12345678114070009", GetSetting("BK35", "IP", "ApplyNo"))
     End Sub
 
     <Fact>
