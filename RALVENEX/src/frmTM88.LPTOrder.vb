@@ -152,7 +152,7 @@ Partial Public Class frmTM88
         vp = Chr(27) & "a" & Chr(0)
         PortPut(LPTport, vp)
 
-        vOrderUserID = TM_Data("UserID") & ""
+        vOrderUserID = TM_Data("OrderUserID") & ""
         If pvCopy <> "" AndAlso pvCopy = "Y" Then
         Else
             If pvOrderTime = "" Then '補印明細
